@@ -1,0 +1,23 @@
+Imports DalnoFen.Types
+Public Class SeparatorFormControl
+    Inherits FormControlDesigner
+    Public Sub New()
+        MyBase.New()
+        Me.Type = FormControlType.Seperator
+        Me.Header = "Trennlinie"
+        Me.Category = CategoryTypeEnum.Design
+        Me.SetImage = "appbar_minus"
+        Me.Description = "Mit der Trennlinie können Sie Eingabefelder im Standard-Modus optisch voneinander trennen."
+        Me.ShowMinMax = False
+        Me.ShowRequired = False
+        Me.Mode = TimeMode.Standard
+        ' Draws a black line of height 1; the input-related options are switched off because the
+        ' separator holds no value.
+        Me.Height = 1
+        Me.Color = Drawing.Color.Black
+        Me.ShowTimeStamp = False
+        Me.ShowReadOnly = False
+        Me.UseInPlaceHolder = False
+        Me.ShowStyling = True
+    End Sub
+End Class

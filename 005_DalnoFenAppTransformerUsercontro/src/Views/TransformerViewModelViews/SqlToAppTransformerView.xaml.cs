@@ -1,0 +1,28 @@
+using DalnoFen.AppTransformer.Usercontrol.ViewModels;
+using System.Windows;
+using System.Windows.Controls;
+using System.Windows.Input;
+
+namespace DalnoFen.AppTransformer.Usercontrol.Views.TransformerViewModelViews
+{
+    /// <summary>
+    /// Interaction logic for SqlToAppTransformerView.xaml
+    /// </summary>
+    public partial class SqlToAppTransformerView : UserControl
+    {
+        public SqlToAppTransformerView()
+        {
+            InitializeComponent();
+        }
+
+        /// <summary>
+        /// Handles double-clicks on every grid cell through the cell style. DataContext must be a
+        /// TransformerViewModel whose MainViewModel is already set.
+        /// </summary>
+        private void DataGridCell_PreviewMouseDoubleClick(object sender, MouseButtonEventArgs e)
+        {
+            (this.DataContext as TransformerViewModel).MainViewModel.CommonHelper.SetCmbBoxToEditMode(sender, e);
+
+        }
+    }
+}

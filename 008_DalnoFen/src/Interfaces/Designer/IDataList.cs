@@ -1,0 +1,25 @@
+using System.Collections.Generic;
+using System.ComponentModel;
+using DalnoFen.Interfaces.BriteNex;
+using Newtonsoft.Json;
+using Newtonsoft.Json.Serialization;
+
+namespace DalnoFen.Interfaces.Designer
+{
+    /// <summary>
+    /// Opt-in serialization, so Items carries no JsonProperty and is never written; only Name and
+    /// HashValue reach the JSON.
+    /// </summary>
+    [JsonObject(MemberSerialization.OptIn, ItemNullValueHandling = NullValueHandling.Ignore, NamingStrategyType = typeof(CamelCaseNamingStrategy))]
+    public interface IDataList : ISyncable, INotifyPropertyChanged
+    {
+        IList<IValue> Items { get;  }
+        [JsonProperty]
+        string Name { get; set; }
+        /// <summary>
+        /// Serialized next to Name as a plain string.
+        /// </summary>
+        [JsonProperty]
+        string HashValue { get; set; }
+    }
+}

@@ -1,0 +1,16 @@
+using Newtonsoft.Json;
+using Newtonsoft.Json.Converters;
+
+namespace DalnoFen.Types
+{
+	/// <summary>
+	/// Written by name, not by index.
+	/// </summary>
+	[JsonConverter(typeof(StringEnumConverter))]
+	public enum ImageModeEnum
+	{
+		None,
+		Popup,
+		Zoom
+	}
+}

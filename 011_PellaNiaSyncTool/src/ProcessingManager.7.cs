@@ -1,0 +1,100 @@
+using System;
+using System.Linq;
+using System.Collections.Generic;
+using System.Threading.Tasks;
+using System.Transactions;
+using DalnoFen.Interfaces.Pris;
+using DalnoFen.Interfaces.Results;
+using DalnoFen.Models.Pris;
+using DalnoFen.Models.Result;
+namespace PellaNia.SyncTool
+{
+    public partial class ProcessingManager
+    {
+        /// <summary>
+        /// For each mapping, writes every result whose FormId matches its EformId, one transaction
+        /// per result. A result whose write succeeds is removed from notProceededResults.
+        /// </summary>
+        public async Task ProcessResultsAsync(IList<Mapping> mappings,
+            IList<DalnoFen.Models.Result.Result> results,
+            MainViewModel mainViewModel,
+            Dictionary<Guid?, IResult> notProceededResults)
+        {
+            foreach (var mapping in mappings)
+            {
+                var resultsWhichCanBeSynchronized = results.Where(mResult => Guid.Equals(mResult.FormId, mapping.EformId));
+
+                foreach (var mResult in resultsWhichCanBeSynchronized)
+                {
+                    // A lookup by GroupId across all mappings, not only the current one. If no
+                    // mapping matches, numberedMapping stays null and is still passed on to
+                    // ProcessResultAsync.
+                    var numberedMapping = mappings.FirstOrDefault(m => m.GroupId == mResult.GroupId);
+
+                    if (numberedMapping != null)
+                    {
+                        var tableToUpdate = numberedMapping.Tables
+                            .Where(t => !string.IsNullOrWhiteSpace(t.TaskIdField));
+
+                        foreach (var taskMappingTable in tableToUpdate)
+                        {
+                            var mappingTable = mapping.Tables.FirstOrDefault(t => t.Name == taskMappingTable.Name);
+                            if (mappingTable != null)
+                            {
+                                // Copies TaskIdField onto the current mapping's table of the same
+                                // name. This changes the shared Mapping object, so later results
+                                // and later passes also see the new value.
+                                mappingTable.TaskIdField = taskMappingTable.TaskIdField;
+                            }
+                        }
+                    }
+
+                    // Saves the counters so that a failed result leaves no partial insert or
+                    // update counts behind.
+                    var oldInsertedRecordCount = _summary.InsertedRecordCount;
+                    var oldUpdatedRecordCount = _summary.UpdatedRecordCount;
+
+                    // Async flow has to be enabled so the ambient transaction survives the await
+                    // inside ProcessResultAsync. Disposing the scope without Complete rolls the
+                    // writes back.
+                    using (var scope = new TransactionScope(TransactionScopeAsyncFlowOption.Enabled))
+                    {
+                        try
+                        {
+                            if (!await ProcessResultAsync(mResult,
+                                mResult.InputFields.ToList(),
+                                mapping,
+                                numberedMapping,
+                                mainViewModel))
+                            {
+                                _summary.InsertedRecordCount = oldInsertedRecordCount;
+                                _summary.UpdatedRecordCount = oldUpdatedRecordCount;
+                                _summary.UnsuccessfulProcessedResultCount++;
+                                // Skips Complete, so this result's writes are rolled back on
+                                // dispose.
+                                continue;
+                            }
+                            scope.Complete();
+                            _summary.SuccessfulProcessedResultCount++;
+
+                            if (notProceededResults != null)
+                            {
+                                if (mResult.Id != null && notProceededResults.ContainsKey(mResult.Id))
+                                {
+                                    notProceededResults.Remove(mResult.Id);
+                                }
+                            }
+                        }
+                        catch (Exception ex)
+                        {
+                            // On an exception the counters are not restored and no count is
+                            // incremented. The scope is still not completed, so the writes are
+                            // rolled back.
+                            mainViewModel?.AddLogInfo(ex.Message, LogLevelEnum.Error, false, false);
+                        }
+                    }
+                }
+            }
+        }
+    }
+}
