@@ -1,4 +1,5 @@
 using DalnoFen.JsonConverter;
+using DecimalConverter = DalnoFen.JsonConverter.DecimalConverter;
 using DalnoFen.Types;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Converters;

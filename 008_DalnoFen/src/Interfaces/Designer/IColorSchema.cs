@@ -1,6 +1,7 @@
 using System.ComponentModel;
 using System.Drawing;
 using DalnoFen.JsonConverter;
+using DecimalConverter = DalnoFen.JsonConverter.DecimalConverter;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Serialization;
 

@@ -1,4 +1,5 @@
 using DalnoFen.JsonConverter;
+using DecimalConverter = DalnoFen.JsonConverter.DecimalConverter;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;

@@ -2,6 +2,7 @@ using System;
 using System.ComponentModel;
 using DalnoFen.Interfaces.BriteNex;
 using DalnoFen.JsonConverter;
+using DecimalConverter = DalnoFen.JsonConverter.DecimalConverter;
 using DalnoFen.Types;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Converters;

@@ -1,0 +1,11 @@
+namespace DalnoFen.Interfaces.Tasks
+{
+	public interface ITaskType
+	{
+		string Name
+		{
+			get;
+			set;
+		}
+	}
+}
