@@ -3,7 +3,7 @@ using Newtonsoft.Json;
 
 namespace DalnoFen.Models
 {
-    public class JsonInterfaceConverter<I,T> : JsonConverter
+    public class JsonInterfaceConverter<I,T> : Newtonsoft.Json.JsonConverter
     {
         public override bool CanWrite => false;
         public override bool CanRead => true;

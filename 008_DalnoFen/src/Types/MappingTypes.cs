@@ -13,6 +13,7 @@ namespace DalnoFen.Types
 	{
 		Result,
 		Task,
-		DataList
+		DataList,
+		WorkflowAndCaseExport
 	}
 }

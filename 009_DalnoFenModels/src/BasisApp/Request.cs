@@ -65,7 +65,7 @@ namespace DalnoFen.Models.BasisApp
 			}
 		}
 
-		[DefaultValue(State.Unknown)]
+		[DefaultValue(State.None)]
 		public State Status
 		{
 			get => _status;
@@ -79,7 +79,7 @@ namespace DalnoFen.Models.BasisApp
 			}
 		}
 
-		[DefaultValue(PackageTypeEnum.None)]
+		[DefaultValue(PackageTypeEnum.Default)]
 		public PackageTypeEnum Type
 		{
 			get => _type;
@@ -212,7 +212,7 @@ namespace DalnoFen.Models.BasisApp
 			}
 		}
 
-		public Request() : this (null, null, PackageTypeEnum.None)
+		public Request() : this (null, null, PackageTypeEnum.Default)
 		{
 		}
 

@@ -63,7 +63,7 @@ public class Condition :
         }
     }
 
-    [DefaultValue(OperatorTypeEnum.Contains)]
+    [DefaultValue(OperatorTypeEnum.CONTAINS)]
     public OperatorTypeEnum Operator
     {
         get => @operator;

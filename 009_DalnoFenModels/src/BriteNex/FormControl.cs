@@ -802,14 +802,14 @@ namespace DalnoFen.Models.BriteNex
             {
                 switch (Type)
                 {
-                    case FormControlType.Photo:
+                    case FormControlType.Camera:
                     case FormControlType.Drawing:
                     case FormControlType.Audio:
                     case FormControlType.BarcodeGenerator:
-                        return ResultDataTypeEnum.File;
+                        return ResultDataTypeEnum.Base64Binary;
                     case FormControlType.Checkbox:
                         return ResultDataTypeEnum.Boolean;
-                    case FormControlType.Chronometer:
+                    case FormControlType.DateTime:
                         switch (Mode)
                         {
                             case TimeMode.Time:
@@ -819,15 +819,15 @@ namespace DalnoFen.Models.BriteNex
                             default:
                                 return ResultDataTypeEnum.DateTime;
                         }
-                    case FormControlType.GPSLocation:
-                    case FormControlType.Map:
-                        return ResultDataTypeEnum.Location;
-                    case FormControlType.Repeatset:
-                        return ResultDataTypeEnum.Collection;
+                    case FormControlType.Gps:
+                    case FormControlType.Location:
+                        return ResultDataTypeEnum.Gps;
+                    case FormControlType.Repeat:
+                        return ResultDataTypeEnum.StringCollection;
                     case FormControlType.Signature:
                         return ResultDataTypeEnum.Signature;
-                    case FormControlType.Scale:
-                        return ResultDataTypeEnum.Number;
+                    case FormControlType.RatingScale:
+                        return ResultDataTypeEnum.Double;
                     default:
                         return ResultDataTypeEnum.String;
                 }
@@ -910,11 +910,11 @@ namespace DalnoFen.Models.BriteNex
                 var type = Type;
                 switch (type)
                 {
-                    case FormControlType.Photo:
+                    case FormControlType.Camera:
                         return "Foto";
                     case FormControlType.Checkbox:
                         return "Kontrollkästchen";
-                    case FormControlType.Chronometer:
+                    case FormControlType.DateTime:
                         switch (Mode)
                         {
                             case (TimeMode.Time):
@@ -929,68 +929,67 @@ namespace DalnoFen.Models.BriteNex
                         return "Zeichnung";
                     case FormControlType.Document:
                         return "Dokument";
-                    case FormControlType.GPSLocation:
+                    case FormControlType.Gps:
                         return "GPS-Koordinaten";
                     case FormControlType.Group:
                         return "Gruppe";
                     case FormControlType.Image:
                         return "Bild";
-                    case FormControlType.Dropdown:
+                    case FormControlType.Options:
                         return "Auswahlliste";
-                    case FormControlType.Option:
+                    case FormControlType.RadioButton:
                         return "Optionsfelder";
-                    case FormControlType.Scale:
+                    case FormControlType.RatingScale:
                         return "Punkteskala";
-                    case FormControlType.Repeatset:
+                    case FormControlType.Repeat:
                         return "Wiederholung";
                     case FormControlType.Signature:
                         return "Unterschrift";
-                    case FormControlType.Rating:
+                    case FormControlType.StarRating:
                         return "Bewertungssterne";
-                    case FormControlType.Section:
+                    case FormControlType.Text:
                         return "Beschreibungstext";
                     case FormControlType.Textbox:
                         switch (TextMode)
                         {
-                            case TextboxMode.Default:
-                            case TextboxMode.Text:
-                            case TextboxMode.Barcode:
+                            case TextboxMode.IsSingleLine:
+                            case TextboxMode.IsNumber:
                                 return "Textfeld";
-                            case TextboxMode.MultiLine:
+                            case TextboxMode.IsMultiLine:
                                 return "Mehrzeiliges Textfeld";
-                            case TextboxMode.EMail:
+                            case TextboxMode.IsMailInput:
                                 return "E-Mail";
-                            case TextboxMode.Int:
-                            case TextboxMode.Double:
+                            case TextboxMode.IsNumeric:
+                            case TextboxMode.IsDouble:
                                 return "Zahlenfeld";
-                            case TextboxMode.Phone:
+                            case TextboxMode.IsPhoneNumber:
                                 return "Telefonnummer";
-                            case TextboxMode.WebSite:
+                            case TextboxMode.IsUrl:
                                 return "Webseite";
                         }
                         break;
                     case FormControlType.Barcode:
                         return "Barcode / QR-Code";
-                    case FormControlType.Line:
+                    case FormControlType.Separator:
                         return "Trennlinie";
                     case FormControlType.Formula:
                         switch (FormulaMode)
                         {
-                            case FormulaModeEnum.Calculation:
+                            case FormulaModeEnum.Numbers:
                                 return "Rechenergebnis";
-                            case FormulaModeEnum.Text:
+                            case FormulaModeEnum.String:
                                 return "Textergebnis";
-                            case FormulaModeEnum.Timespan:
+                            case FormulaModeEnum.DateTime:
                                 return "Zeitraumergebnis";
                         }
                         break;
                     case FormControlType.Audio:
                         return "Audio-Aufnahme";
-                    case FormControlType.Map:
+                    case FormControlType.Location:
                         return "Karte";
-                    case FormControlType.CompletionLookup:
+                    case FormControlType.DataSet:
                         return "Datensatz-Auswahl";
-                    case FormControlType.AutocompleteBox:
+                    case FormControlType.AutoComplete:
                         return "Autocomplete";
                     case FormControlType.Slider:
                         return "Schieberegler";
@@ -1331,7 +1330,7 @@ namespace DalnoFen.Models.BriteNex
                     }
 
                     // check AND-Link
-                    if (VisibilityCondition.Link == LinkTypeEnum.And && !conditionsResult.LastOrDefault())
+                    if (VisibilityCondition.Link == LinkTypeEnum.AND && !conditionsResult.LastOrDefault())
                     {
                         IsVisible = !VisibilityCondition.IsVisible;
                         Console.WriteLine(InputFieldName + " set to " + IsVisible);
@@ -1339,7 +1338,7 @@ namespace DalnoFen.Models.BriteNex
                     }
 
                     // check OR-Link
-                    if (VisibilityCondition.Link == LinkTypeEnum.Or && conditionsResult.LastOrDefault())
+                    if (VisibilityCondition.Link == LinkTypeEnum.OR && conditionsResult.LastOrDefault())
                     {
                         IsVisible = VisibilityCondition.IsVisible;
                         Console.WriteLine(InputFieldName + " set to " + IsVisible);
@@ -1354,7 +1353,7 @@ namespace DalnoFen.Models.BriteNex
                 // Only reached when no short-circuit fired. It catches a false that was followed
                 // by a true within the same condition, which the last-result check above cannot
                 // see.
-                if (VisibilityCondition.Link == LinkTypeEnum.And)
+                if (VisibilityCondition.Link == LinkTypeEnum.AND)
                 {
                     //all conditions must be true
                     if (conditionsResult.Where(c => c == false).Count() == 0)
@@ -1362,7 +1361,7 @@ namespace DalnoFen.Models.BriteNex
                     else
                         IsVisible = !VisibilityCondition.IsVisible;
                 }
-                else if (VisibilityCondition.Link == LinkTypeEnum.Or)
+                else if (VisibilityCondition.Link == LinkTypeEnum.OR)
                 {
                     // at least one conditions must be true
                     if (conditionsResult.Where(c => c == true).Count() > 0)
@@ -1382,10 +1381,10 @@ namespace DalnoFen.Models.BriteNex
         private bool IsStringLengthOperator(OperatorTypeEnum op)
         {
             // Operators that compare text length against a number rather than comparing values.
-            if (op == OperatorTypeEnum.StrValOfLen
-                || op == OperatorTypeEnum.StrValNotOfLen
-                || op == OperatorTypeEnum.StrValLengthLess
-                || op == OperatorTypeEnum.StrValLengthGreater)
+            if (op == OperatorTypeEnum.LENGTHEQUALS
+                || op == OperatorTypeEnum.LENGTHNOTEQUALS
+                || op == OperatorTypeEnum.LENGTHLESS
+                || op == OperatorTypeEnum.LENGTHGREATER)
                 return true;
             return false;
         }
@@ -1402,18 +1401,18 @@ namespace DalnoFen.Models.BriteNex
 			// '.' culture, "1,5" -> "1.5".
 			char decimalSep = System.Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator.ToCharArray()[0];
 			
-			if (cond.Operator == OperatorTypeEnum.IsVisible )
+			if (cond.Operator == OperatorTypeEnum.VISIBLE )
             {
-				// Any condition value other than the text of OperatorTypeEnum.True means "expect
+				// Any condition value other than the text of OperatorTypeEnum.TRUE means "expect
 				// hidden". A null ic or Parent compares null to a bool and so always yields false.
-				var isvisible = cond.Value == OperatorTypeEnum.True.ToString();
+				var isvisible = cond.Value == OperatorTypeEnum.TRUE.ToString();
                 conditions_result.Add(ic?.Parent?.IsVisible == isvisible);
             }
                 
             else
                 switch (ic.Parent.Type)
                 {
-                    case FormControlType.Rating:
+                    case FormControlType.StarRating:
                         {
                             var condValue = cond.Value;
                             var resultValue = ic.Values?.FirstOrDefault()?.Content;
@@ -1427,8 +1426,8 @@ namespace DalnoFen.Models.BriteNex
                             conditions_result.Add(b);
                             break;
                         }
-                    case FormControlType.Dropdown:
-                    case FormControlType.Option:
+                    case FormControlType.Options:
+                    case FormControlType.RadioButton:
                     case FormControlType.Formula:
                         var condVal = cond.Value;
                         var resultVal = ic.Values?.FirstOrDefault()?.Content;
@@ -1443,7 +1442,7 @@ namespace DalnoFen.Models.BriteNex
                             // Timespan formulas compare in days. Example: "1.12:00:00" -> 1.5.
                             // ToString uses the current culture, so the result may hold ',' and
                             // then goes through the double path.
-                            if (ic.Parent.FormulaMode == FormulaModeEnum.Timespan
+                            if (ic.Parent.FormulaMode == FormulaModeEnum.DateTime
                                 && TimeSpan.TryParse(resultVal, out TimeSpan span))
                             {
                                 resultVal = span.TotalDays.ToString();
@@ -1478,12 +1477,12 @@ namespace DalnoFen.Models.BriteNex
                         break;
                     case FormControlType.Checkbox:
                         // check if there is a value 
-                        var datatype = ResultDataTypeEnum.BoleanChecked;
+                        var datatype = ResultDataTypeEnum.True;
                         // Only False looks for an unchecked entry; every other operator looks for
                         // a checked one. Content must also equal the condition value exactly.
-                        if (cond.Operator == OperatorTypeEnum.False)
+                        if (cond.Operator == OperatorTypeEnum.FALSE)
                         {
-                            datatype = ResultDataTypeEnum.BoleanUnchecked;
+                            datatype = ResultDataTypeEnum.False;
                         }
 
                         if (ic.Values.Where(c => c.Content == cond.Value && c.DataType == datatype).Any())
@@ -1491,7 +1490,7 @@ namespace DalnoFen.Models.BriteNex
                         else
                             conditions_result.Add(false);
                         break;
-                    case FormControlType.GPSLocation:
+                    case FormControlType.Gps:
                     case FormControlType.Signature:
                         {
                             var condValue = cond.Value;
@@ -1507,7 +1506,7 @@ namespace DalnoFen.Models.BriteNex
                             conditions_result.Add(b);
                             break;
                         }
-                    case FormControlType.Photo:
+                    case FormControlType.Camera:
                     case FormControlType.Drawing:
                         var condVal2 = cond.Value;
                         // Deleted entries do not count. Example: three photos, one deleted,
@@ -1519,7 +1518,7 @@ namespace DalnoFen.Models.BriteNex
                         var result2 = CompareCondition(cond.Operator, comp2);
                         conditions_result.Add(result2);
                         break;
-                    case FormControlType.Repeatset:
+                    case FormControlType.Repeat:
                         var condVal3 = cond.Value;
                         // Counts repeat items; ic.Items must not be null here.
                         var resultVal3 = ic.Items.Count();
@@ -1532,7 +1531,7 @@ namespace DalnoFen.Models.BriteNex
                     // Stored content is an index into the "Rows" values visible to userId, blank
                     // CustomData meaning visible to all. The index is turned into the text of that
                     // row's preview columns before comparing.
-                    case FormControlType.CompletionLookup:
+                    case FormControlType.DataSet:
                         bool result4 = false;
                         var condVal4 = cond.Value;
                         var resultVal4 = ic.Values?.FirstOrDefault()?.Content;
@@ -1584,8 +1583,8 @@ namespace DalnoFen.Models.BriteNex
                             }
                         }
                         // Same operator set as IsStringLengthOperator.
-                        if (cond.Operator == OperatorTypeEnum.StrValOfLen || cond.Operator == OperatorTypeEnum.StrValNotOfLen || 
-                            cond.Operator == OperatorTypeEnum.StrValLengthGreater || cond.Operator == OperatorTypeEnum.StrValLengthLess)
+                        if (cond.Operator == OperatorTypeEnum.LENGTHEQUALS || cond.Operator == OperatorTypeEnum.LENGTHNOTEQUALS || 
+                            cond.Operator == OperatorTypeEnum.LENGTHGREATER || cond.Operator == OperatorTypeEnum.LENGTHLESS)
                         {
                             result4 = CompareCondition(cond.Operator, string.IsNullOrWhiteSpace(condVal4) ? 0 : System.Int32.Parse(condVal4), string.IsNullOrWhiteSpace(resultVal4) ? "" : resultVal4);
                         }
@@ -1597,7 +1596,7 @@ namespace DalnoFen.Models.BriteNex
                         conditions_result.Add(result4);
                         break;
                     case FormControlType.Barcode:
-                    case FormControlType.AutocompleteBox:
+                    case FormControlType.AutoComplete:
                     case FormControlType.Textbox:
                         var result5 = false;
                         var condVal5 = cond.Value;
@@ -1605,8 +1604,8 @@ namespace DalnoFen.Models.BriteNex
 
                         // Barcode and Int text modes compare as integers. A blank condition value
                         // instead compares text against "", so Is matches only an empty entry.
-                        if (ic.Parent.TextMode == TextboxMode.Barcode
-                            || ic.Parent.TextMode == TextboxMode.Int)
+                        if (ic.Parent.TextMode == TextboxMode.IsNumber
+                            || ic.Parent.TextMode == TextboxMode.IsNumeric)
                         {
                             if (string.IsNullOrWhiteSpace(condVal5)) {
                                 condVal5 = "";
@@ -1639,7 +1638,7 @@ namespace DalnoFen.Models.BriteNex
                                 }
                             }
                         }
-                        else if (ic.Parent.TextMode == TextboxMode.Double)
+                        else if (ic.Parent.TextMode == TextboxMode.IsDouble)
                         {
                             if (string.IsNullOrWhiteSpace(condVal5)) {
                                 condVal5 = "";
@@ -1697,7 +1696,7 @@ namespace DalnoFen.Models.BriteNex
                     // The condition value is parsed with en-US rules, the entered value with the
                     // current culture. Either side that is blank or fails to parse stays
                     // DateTime.MinValue.
-                    case FormControlType.Chronometer:
+                    case FormControlType.DateTime:
                         var result6 = false;
                         var condVal6 = cond.Value;
                         var resultVal6 = ic.Values?.FirstOrDefault()?.Content;
@@ -1710,7 +1709,7 @@ namespace DalnoFen.Models.BriteNex
                         result6 = CompareCondition(cond.Operator, condDate, resultDate, ic.Parent.Mode);
                         conditions_result.Add(result6);
                         break;
-                    case FormControlType.Scale:
+                    case FormControlType.RatingScale:
                         // Scale conditions must implement ICustomData; otherwise the cast throws
                         // and is caught by HandleVisibilityCondition. CustomData names the scale
                         // row to read.
@@ -1781,17 +1780,17 @@ namespace DalnoFen.Models.BriteNex
                     TimeSpan resultTSValue = new TimeSpan(result_value.Hour, result_value.Minute, 0);
                     switch (op)
                     {
-                        case (OperatorTypeEnum.Is):
+                        case (OperatorTypeEnum.EQUALS):
                             return (resultTSValue == condTSValue);
-                        case (OperatorTypeEnum.IsNot):
+                        case (OperatorTypeEnum.NOTEQUALS):
                             return !(resultTSValue == condTSValue);
-                        case (OperatorTypeEnum.After):
+                        case (OperatorTypeEnum.GREATER):
                             return (resultTSValue > condTSValue);
-                        case (OperatorTypeEnum.Before):
+                        case (OperatorTypeEnum.LESS):
                             return (resultTSValue < condTSValue);
-                        case (OperatorTypeEnum.AfterOrEqual):
+                        case (OperatorTypeEnum.GREATEROREQUAL):
                             return (resultTSValue >= condTSValue);
-                        case (OperatorTypeEnum.BeforeOrEqual):
+                        case (OperatorTypeEnum.LESSOREQUAL):
                             return (resultTSValue <= condTSValue);
                     }
                     break;
@@ -1801,17 +1800,17 @@ namespace DalnoFen.Models.BriteNex
                     long resultDateVal = (new DateTime(result_value.Year, result_value.Month, result_value.Day)).Ticks;
                     switch (op)
                     {
-                        case (OperatorTypeEnum.Is):
+                        case (OperatorTypeEnum.EQUALS):
                             return (resultDateVal == condTDateVal);
-                        case (OperatorTypeEnum.IsNot):
+                        case (OperatorTypeEnum.NOTEQUALS):
                             return !(resultDateVal == condTDateVal);
-                        case (OperatorTypeEnum.After):
+                        case (OperatorTypeEnum.GREATER):
                             return (resultDateVal > condTDateVal);
-                        case (OperatorTypeEnum.Before):
+                        case (OperatorTypeEnum.LESS):
                             return (resultDateVal < condTDateVal);
-                        case (OperatorTypeEnum.AfterOrEqual):
+                        case (OperatorTypeEnum.GREATEROREQUAL):
                             return (resultDateVal >= condTDateVal);
-                        case (OperatorTypeEnum.BeforeOrEqual):
+                        case (OperatorTypeEnum.LESSOREQUAL):
                             return (resultDateVal <= condTDateVal);
                     }
                     break;
@@ -1820,17 +1819,17 @@ namespace DalnoFen.Models.BriteNex
                     long _resultDateVal = (new DateTime(result_value.Year, result_value.Month, result_value.Day, result_value.Hour, result_value.Minute, 0)).Ticks;
                     switch (op)
                     {
-                        case (OperatorTypeEnum.Is):
+                        case (OperatorTypeEnum.EQUALS):
                             return (_resultDateVal == condDateVal);
-                        case (OperatorTypeEnum.IsNot):
+                        case (OperatorTypeEnum.NOTEQUALS):
                             return !(_resultDateVal == condDateVal);
-                        case (OperatorTypeEnum.After):
+                        case (OperatorTypeEnum.GREATER):
                             return (_resultDateVal > condDateVal);
-                        case (OperatorTypeEnum.Before):
+                        case (OperatorTypeEnum.LESS):
                             return (_resultDateVal < condDateVal);
-                        case (OperatorTypeEnum.AfterOrEqual):
+                        case (OperatorTypeEnum.GREATEROREQUAL):
                             return (_resultDateVal >= condDateVal);
-                        case (OperatorTypeEnum.BeforeOrEqual):
+                        case (OperatorTypeEnum.LESSOREQUAL):
                             return (_resultDateVal <= condDateVal);
                     }
                     break;
@@ -1848,16 +1847,16 @@ namespace DalnoFen.Models.BriteNex
             bool retVal = false;
             switch (op)
             {
-                    case (OperatorTypeEnum.StrValOfLen):
+                    case (OperatorTypeEnum.LENGTHEQUALS):
                         retVal = (val2.Trim().Length == val1);
                         break;
-                    case (OperatorTypeEnum.StrValNotOfLen):
+                    case (OperatorTypeEnum.LENGTHNOTEQUALS):
                         retVal = !(val2.Trim().Length == val1);
                         break;
-                    case (OperatorTypeEnum.StrValLengthLess):
+                    case (OperatorTypeEnum.LENGTHLESS):
                         retVal = (val2.Trim().Length < val1);
                         break;
-                    case (OperatorTypeEnum.StrValLengthGreater):
+                    case (OperatorTypeEnum.LENGTHGREATER):
                         retVal = (val2.Trim().Length > val1);
                         break;
             }
@@ -1875,40 +1874,40 @@ namespace DalnoFen.Models.BriteNex
             bool retVal = false;
             switch (op)
             {
-                case (OperatorTypeEnum.Is):
+                case (OperatorTypeEnum.EQUALS):
                     retVal = (val1.Trim().ToLower() == val2.Trim().ToLower());
                     break;
-                case (OperatorTypeEnum.IsNot):
+                case (OperatorTypeEnum.NOTEQUALS):
                     retVal = !(val1.Trim().ToLower() == val2.Trim().ToLower());
                     break;
-                case (OperatorTypeEnum.After):
+                case (OperatorTypeEnum.GREATER):
                     retVal = (val2.Trim().Length > val1.Trim().Length);
                     break;
-                case (OperatorTypeEnum.Before):
+                case (OperatorTypeEnum.LESS):
                     retVal = (val2.Trim().Length < val1.Trim().Length);
                     break;
-                case (OperatorTypeEnum.AfterOrEqual):
+                case (OperatorTypeEnum.GREATEROREQUAL):
                     retVal = (val2.Trim().Length >= val1.Trim().Length);
                     break;
-                case (OperatorTypeEnum.BeforeOrEqual):
+                case (OperatorTypeEnum.LESSOREQUAL):
                     retVal = (val2.Trim().Length <= val1.Trim().Length);
                     break;
-                case (OperatorTypeEnum.Contains):
+                case (OperatorTypeEnum.CONTAINS):
                     retVal = (val2.Trim().Contains(val1.Trim()));
                     break;
-                case (OperatorTypeEnum.NotContains):
+                case (OperatorTypeEnum.NOTCONTAINS):
                     retVal = !(val2.Trim().Contains(val1.Trim()));
                     break;
-                case (OperatorTypeEnum.BeginWith):
+                case (OperatorTypeEnum.STARTSWITH):
                     retVal = (val2.Trim().StartsWith(val1.Trim()));
                     break;
-                case (OperatorTypeEnum.NotBeginWith):
+                case (OperatorTypeEnum.NOTSTARTSWITH):
                     retVal = !(val2.Trim().StartsWith(val1.Trim()));
                     break;
-                case (OperatorTypeEnum.EndWith):
+                case (OperatorTypeEnum.ENDSWITH):
                     retVal = (val2.Trim().EndsWith(val1.Trim()));
                     break;
-                case (OperatorTypeEnum.NotEndWith):
+                case (OperatorTypeEnum.NOTENDSWITH):
                     retVal = !(val2.Trim().EndsWith(val1.Trim()));
                     break;
             }
@@ -1925,22 +1924,22 @@ namespace DalnoFen.Models.BriteNex
             bool retVal = false;
             switch (op)
             {
-                case (OperatorTypeEnum.Is):
+                case (OperatorTypeEnum.EQUALS):
                     retVal = (comp == 0);
                     break;
-                case (OperatorTypeEnum.IsNot):
+                case (OperatorTypeEnum.NOTEQUALS):
                     retVal = (comp != 0);
                     break;
-                case (OperatorTypeEnum.After):
+                case (OperatorTypeEnum.GREATER):
                     retVal = (comp > 0);
                     break;
-                case (OperatorTypeEnum.Before):
+                case (OperatorTypeEnum.LESS):
                     retVal = (comp < 0);
                     break;
-                case (OperatorTypeEnum.AfterOrEqual):
+                case (OperatorTypeEnum.GREATEROREQUAL):
                     retVal = (comp >= 0);
                     break;
-                case (OperatorTypeEnum.BeforeOrEqual):
+                case (OperatorTypeEnum.LESSOREQUAL):
                     retVal = (comp <= 0);
                     break;
             }
@@ -2033,29 +2032,29 @@ namespace DalnoFen.Models.BriteNex
         {
             return IsLimitedInput
                 || Type == FormControlType.Barcode
-                || Type == FormControlType.Textfield
+                || Type == FormControlType.Textbox
                 || Type == FormControlType.Checkbox
-                || Type == FormControlType.Chronometer
-                || Type == FormControlType.GPSLocation
-                || Type == FormControlType.Dropdown
-                || Type == FormControlType.Option
+                || Type == FormControlType.DateTime
+                || Type == FormControlType.Gps
+                || Type == FormControlType.Options
+                || Type == FormControlType.RadioButton
                 || Type == FormControlType.Signature
                 || Type == FormControlType.Drawing
-                || Type == FormControlType.Scale
-                || Type == FormControlType.AutocompleteBox
+                || Type == FormControlType.RatingScale
+                || Type == FormControlType.AutoComplete
                 || Type == FormControlType.Slider
-                || Type == FormControlType.Rating
+                || Type == FormControlType.StarRating
                 || Type == FormControlType.Formula
                 || Type == FormControlType.Audio
-                || Type == FormControlType.Map
-                || Type == FormControlType.CompletionLookup
+                || Type == FormControlType.Location
+                || Type == FormControlType.DataSet
                 || Type == FormControlType.BarcodeGenerator;
         }
 
         private bool CheckIsLimitedInput()
         {
-            return Type == FormControlType.Photo
-                || Type == FormControlType.Repeatset
+            return Type == FormControlType.Camera
+                || Type == FormControlType.Repeat
                 || Type == FormControlType.Drawing
                 || Type == FormControlType.Textbox
                 || Type == FormControlType.Audio;
@@ -2069,15 +2068,15 @@ namespace DalnoFen.Models.BriteNex
             {
                 case Comparison.GreaterThan:
                     return compareResult > 0;
-                case Comparison.LessThan:
+                case Comparison.LowerThan:
                     return compareResult < 0;
-                case Comparison.Equal:
+                case Comparison.EqualTo:
                     return compareResult == 0;
-                case Comparison.GreaterThanOrEqual:
+                case Comparison.GreaterOrEqual:
                     return compareResult >= 0;
-                case Comparison.LessThanOrEqual:
+                case Comparison.LowerOrEqual:
                     return compareResult <= 0;
-                case Comparison.NotEqual:
+                case Comparison.NotEqualTo:
                     return compareResult != 0;
                 default:
                     throw new ArgumentOutOfRangeException(nameof(operation), operation, null);
@@ -2092,41 +2091,41 @@ namespace DalnoFen.Models.BriteNex
         {
             switch (Type)
             {
-                case FormControlType.Option:
-                case FormControlType.Dropdown:
-                case FormControlType.CompletionLookup:
-                case FormControlType.AutocompleteBox:
+                case FormControlType.RadioButton:
+                case FormControlType.Options:
+                case FormControlType.DataSet:
+                case FormControlType.AutoComplete:
                 case FormControlType.Checkbox:
-                    Category = CategoryTypeEnum.Selection;
+                    Category = CategoryTypeEnum.Selector;
                     break;
-                case FormControlType.Photo:
+                case FormControlType.Camera:
                 case FormControlType.Drawing:
                 case FormControlType.Audio:
                 case FormControlType.Slider:
                 case FormControlType.Signature:
-                case FormControlType.Rating:
+                case FormControlType.StarRating:
                 case FormControlType.Textbox:
                 case FormControlType.Barcode:
-                case FormControlType.Scale:
-                    Category = CategoryTypeEnum.Data;
+                case FormControlType.RatingScale:
+                    Category = CategoryTypeEnum.Input;
                     break;
-                case FormControlType.Chronometer:
-                case FormControlType.GPSLocation:
-                case FormControlType.Map:
-                    Category = CategoryTypeEnum.Time;
+                case FormControlType.DateTime:
+                case FormControlType.Gps:
+                case FormControlType.Location:
+                    Category = CategoryTypeEnum.DateTime;
                     break;
                 case FormControlType.Group:
-                case FormControlType.Repeatset:
-                    Category = CategoryTypeEnum.Grouping;
+                case FormControlType.Repeat:
+                    Category = CategoryTypeEnum.Structur;
                     break;
                 case FormControlType.Formula:
-                    Category = CategoryTypeEnum.Logic;
+                    Category = CategoryTypeEnum.Formula;
                     break;
                 case FormControlType.Document:
                 case FormControlType.Image:
-                case FormControlType.Section:
-                case FormControlType.Line:
-                    Category = CategoryTypeEnum.Layout;
+                case FormControlType.Text:
+                case FormControlType.Separator:
+                    Category = CategoryTypeEnum.Display;
                     break;
             }
         }
@@ -2139,7 +2138,7 @@ namespace DalnoFen.Models.BriteNex
         {
             switch (Type)
             {
-                case FormControlType.Photo:
+                case FormControlType.Camera:
                 case FormControlType.Audio:
                 case FormControlType.Drawing:
                     Requirements = new InputRequirements
@@ -2156,12 +2155,12 @@ namespace DalnoFen.Models.BriteNex
                     {
                         FormType = Type,
                         IsRequired = Required,
-                        Min = TextMode == TextboxMode.Double ? (double)MinimumDouble : (double)Minimum,
-                        Max = TextMode == TextboxMode.Double ? (double)MaximumDouble : (double)Maximum,
-                        IsEmail = TextMode == TextboxMode.EMail,
-                        IsNumber = TextMode == TextboxMode.Barcode,
-                        IsNumeric = TextMode == TextboxMode.Int,
-                        IsDouble = TextMode == TextboxMode.Double,
+                        Min = TextMode == TextboxMode.IsDouble ? (double)MinimumDouble : (double)Minimum,
+                        Max = TextMode == TextboxMode.IsDouble ? (double)MaximumDouble : (double)Maximum,
+                        IsEmail = TextMode == TextboxMode.IsMailInput,
+                        IsNumber = TextMode == TextboxMode.IsNumber,
+                        IsNumeric = TextMode == TextboxMode.IsNumeric,
+                        IsDouble = TextMode == TextboxMode.IsDouble,
                     };
                     break;
                 default:

@@ -71,7 +71,7 @@ namespace DalnoFen.Models.BriteNex
           {
             if (formControl.IsInputField)
             {
-              formControl.SummaryTitle = Layout.PredefinedDesign == Design.Stripe
+              formControl.SummaryTitle = Layout.PredefinedDesign == Design.Standard
                 ? (string.IsNullOrWhiteSpace(formControl.Label) ? formControl.InputFieldName : formControl.Label)
                 : page.Title;
             }

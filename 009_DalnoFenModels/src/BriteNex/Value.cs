@@ -370,7 +370,7 @@ namespace DalnoFen.Models.BriteNex
             (Conditions as System.Collections.ObjectModel.ObservableCollection<ICondition>).CollectionChanged +=
                 (sender, args) =>
                 {
-                    Types.ModificationHelper.CollectionChanged(sender, args, this);
+                    ModificationHelper.CollectionChanged(sender, args, this);
                 };
         }
 

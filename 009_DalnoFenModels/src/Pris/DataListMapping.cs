@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using Telvolia.Extensions;
 using DalnoFen.Interfaces;
 using DalnoFen.Interfaces.Pris;
 

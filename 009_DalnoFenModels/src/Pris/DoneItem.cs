@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Text;
-using Telvolia.Extensions;
 using DalnoFen.Interfaces;
 using DalnoFen.Interfaces.Pris;
 

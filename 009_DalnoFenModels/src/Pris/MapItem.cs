@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Text;
-using Telvolia.Extensions;
 using DalnoFen.Interfaces;
 using DalnoFen.Interfaces.Pris;
 using DalnoFen.Types;
@@ -267,7 +266,7 @@ namespace DalnoFen.Models.Pris
                         sb.AppendLine($"Geben Sie einen Baustein an.");
                     break;
                 case nameof(IndexName):
-                    if (ControlType == FormControlType.CheckBox.ToString() && !string.IsNullOrEmpty(Table) && !string.IsNullOrEmpty(Field) && string.IsNullOrEmpty(IndexName))
+                    if (ControlType == FormControlType.Checkbox.ToString() && !string.IsNullOrEmpty(Table) && !string.IsNullOrEmpty(Field) && string.IsNullOrEmpty(IndexName))
                         sb.AppendLine("Geben Sie für den Kontrollkästchen-Baustein einen Index an.");
                     break;
                 case nameof(Field):

@@ -184,9 +184,9 @@ namespace DalnoFen.Models.Pris
                 // Setting the flag therefore overwrites any other type, such as
                 // WorkflowAndCaseExport.
                 if (_isTaskMapping)
-                    MappingType = MappingTypes.TaskAndData;
+                    MappingType = MappingTypes.Task;
                 else
-                    MappingType = MappingTypes.Data;
+                    MappingType = MappingTypes.Result;
             }
         }
 
@@ -300,7 +300,7 @@ namespace DalnoFen.Models.Pris
                 if (IsValidatedEnabled)
                 {
                     // If type = Data
-                    if (MappingType == MappingTypes.Data)
+                    if (MappingType == MappingTypes.Result)
                     {
                         // All returns true for empty collections, so a mapping with no tables and
                         // no map items passes on the database alone. Database must be non-null
@@ -310,7 +310,7 @@ namespace DalnoFen.Models.Pris
                                        && MapItems.All(x => x.IsValid);
                     }
                     // If type = Task
-                    else if (MappingType == MappingTypes.TaskAndData)
+                    else if (MappingType == MappingTypes.Task)
                     {
                         // TaskMapping is read directly here, so it must be set for TaskAndData
                         // mappings while recomputing is on.

@@ -394,7 +394,7 @@ namespace DalnoFen.Models.Pris
                         // A data mapping needs a table name. Any non-empty name must appear as
                         // master or detail table in at least one relation of the mapping; the
                         // comparison is case-sensitive.
-                        if (mapping.MappingType == MappingTypes.Data && string.IsNullOrEmpty(Name)) errorMessage.AppendLine("Geben Sie eine Tabelle an.");
+                        if (mapping.MappingType == MappingTypes.Result && string.IsNullOrEmpty(Name)) errorMessage.AppendLine("Geben Sie eine Tabelle an.");
     
                         if (!string.IsNullOrEmpty(Name))
                         {

@@ -5,7 +5,6 @@ using System.ComponentModel;
 using System.Linq;
 using DalnoFen.Interfaces.BriteNex;
 using DalnoFen.Interfaces.Results;
-using DalnoFen.Models.BaseObjects;
 using DalnoFen.Types;
 using Newtonsoft.Json;
 

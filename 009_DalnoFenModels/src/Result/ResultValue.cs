@@ -6,7 +6,6 @@ namespace DalnoFen.Models.Result
     using DalnoFen.Interfaces.BriteNex;
     using DalnoFen.Interfaces.Results;
     using DalnoFen.Models.Tasks;
-    using DalnoFen.Models.Utilities;
     using DalnoFen.Types;
     using Newtonsoft.Json;
 

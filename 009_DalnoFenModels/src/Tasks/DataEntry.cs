@@ -55,7 +55,7 @@ namespace DalnoFen.Models.Tasks
         /// <summary>
         /// A new entry is Text without any change event being raised.
         /// </summary>
-        private ResultDataTypeEnum _dataType = ResultDataTypeEnum.Text;
+        private ResultDataTypeEnum _dataType = ResultDataTypeEnum.String;
         public ResultDataTypeEnum DataType
         {
             get => _dataType;

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using DalnoFen.Interfaces.Tasks;
-using DalnoFen.Models.BaseObjects;
 
 namespace DalnoFen.Models.Tasks
 {
@@ -33,6 +32,14 @@ namespace DalnoFen.Models.Tasks
                 _altitude = value;
                 OnPropertyChanged();
             }
+        }
+
+        /// <summary>
+        /// An altitude of 0 counts as unset and is left out of the JSON.
+        /// </summary>
+        public bool ShouldSerializeAltitude()
+        {
+            return Altitude != 0;
         }
 
         private DateTimeOffset _createdAt;

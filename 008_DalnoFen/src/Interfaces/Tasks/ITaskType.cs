@@ -1,6 +1,8 @@
+using System.ComponentModel;
+
 namespace DalnoFen.Interfaces.Tasks
 {
-	public interface ITaskType
+	public interface ITaskType : INotifyPropertyChanged
 	{
 		string Name
 		{
