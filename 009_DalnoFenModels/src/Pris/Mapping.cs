@@ -180,7 +180,7 @@ namespace DalnoFen.Models.Pris
                 IsChanged = true;
                 OnPropertyChanged();
 
-                // MappingType follows this flag: true gives TaskAndData and false gives Data.
+                // MappingType follows this flag: true gives Task and false gives Result.
                 // Setting the flag therefore overwrites any other type, such as
                 // WorkflowAndCaseExport.
                 if (_isTaskMapping)
