@@ -27,7 +27,8 @@ namespace DalnoFen.Portal
     /// </summary>
     public class RestService : IDalnoFenPortalService, IDisposable
     {
-        private static readonly Uri Api_2_0_BaseUri = new Uri("https://api.appportal.example/v2/v1/");
+        // DALNOFEN_PORTAL_BASE_URI points a run at another portal, e.g. http://127.0.0.1:5000/v2/v1/
+        private static readonly Uri Api_2_0_BaseUri = new Uri(Environment.GetEnvironmentVariable("DALNOFEN_PORTAL_BASE_URI") ?? "https://api.appportal.example/v2/v1/");
         private RestClient _httpClient { get; set; }
         #region Properties
 

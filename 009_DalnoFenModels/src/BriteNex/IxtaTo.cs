@@ -695,6 +695,9 @@ namespace DalnoFen.Models.BriteNex
       }
     }
 
+    [JsonIgnore]
+    public object Service { get; set; }
+
     #endregion
   }
 }

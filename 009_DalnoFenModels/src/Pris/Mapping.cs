@@ -4,6 +4,7 @@ using System.Collections.ObjectModel;
 using System.ComponentModel;
 using System.Linq;
 using System.Runtime.CompilerServices;
+using DalnoFen.Interfaces.BriteNex;
 using DalnoFen.Interfaces.Pris;
 using DalnoFen.Types;
 using Newtonsoft.Json;
@@ -42,6 +43,9 @@ namespace DalnoFen.Models.Pris
         /// A new mapping starts enabled. Turning it off counts as an edit and stamps ModifiedAt.
         /// </summary>
         private bool _isEnabled = true;
+        private bool _historicalResults;
+        private bool _filterActive;
+        private MappingCondition _mappingCondition;
 
         public DateTimeOffset CreatedAt
         {
@@ -392,6 +396,30 @@ namespace DalnoFen.Models.Pris
 
         [JsonProperty(ItemConverterType = typeof(JsonInterfaceConverter<IUserMapping, UserMapping>))]
         public IList<IUserMapping> UserMappings { get; } = new ObservableCollection<IUserMapping>();
+
+        [JsonIgnore]
+        public object PellaNiaPortalService { get; set; }
+
+        /// <summary>
+        /// Results of every app version are taken, not only of AppVersion.
+        /// </summary>
+        [JsonProperty]
+        public bool HistoricalResults { get => _historicalResults; set => SetProperty(ref _historicalResults, value); }
+
+        /// <summary>
+        /// When set, a result is taken only if every filter expression holds for its input fields.
+        /// </summary>
+        [JsonProperty]
+        public bool FilterActive { get => _filterActive; set => SetProperty(ref _filterActive, value); }
+
+        [JsonProperty(ItemConverterType = typeof(JsonInterfaceConverter<ICondition, BriteNex.Condition>))]
+        public IList<ICondition> FilterExpressions { get; } = new ObservableCollection<ICondition>();
+
+        /// <summary>
+        /// Date range of the task records read from the database.
+        /// </summary>
+        [JsonProperty]
+        public MappingCondition mappingCondition { get => _mappingCondition; set => SetProperty(ref _mappingCondition, value); }
 
         #endregion
 

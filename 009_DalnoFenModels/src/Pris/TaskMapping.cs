@@ -18,6 +18,7 @@ namespace DalnoFen.Models.Pris
         private string taskIdField;
         private string taskMetaDataHashValueField;
         private string taskSynchronizedTimeField;
+        private string taskDataField;
 
         public string AppNameField { get => appNameField; set => SetProperty(ref appNameField, value); }
 
@@ -43,5 +44,7 @@ namespace DalnoFen.Models.Pris
         public IList<ITaskProperty> TaskProperties { get; } = new ObservableCollection<ITaskProperty>();
 
         public string TaskSynchronizedTimeField { get => taskSynchronizedTimeField; set => SetProperty(ref taskSynchronizedTimeField, value); }
+
+        public string TaskDataField { get => taskDataField; set => SetProperty(ref taskDataField, value); }
     }
 }

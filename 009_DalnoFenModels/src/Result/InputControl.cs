@@ -229,6 +229,10 @@ namespace DalnoFen.Models.Result
             }
         }
 
+        private bool _excludeFromResult;
+
+        public bool ExcludeFromResult { get => _excludeFromResult; set => SetProperty(ref _excludeFromResult, value); }
+
         private List<string> _isVisibilityInitializedForInputFieldName = new List<string>();
 
         public List<string> IsVisibilityInitializedForInputFieldName

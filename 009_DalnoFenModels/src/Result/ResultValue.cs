@@ -35,6 +35,9 @@ namespace DalnoFen.Models.Result
         private IInputControl relation;
         private string customData;
         private bool isSelected;
+        private int itemIndex;
+        private bool defaultValue;
+        private string calculationTarget;
 
         #endregion Fields
 
@@ -339,6 +342,15 @@ namespace DalnoFen.Models.Result
                 this.OnPropertyChanged(nameof(IsSelected));
             }
         }
+
+        [JsonProperty(ItemConverterType = typeof(JsonInterfaceConverter<IInputControl, InputControl>))]
+        public IList<IInputControl> InputFields { get; } = new System.Collections.ObjectModel.ObservableCollection<IInputControl>();
+
+        public int ItemIndex { get => this.itemIndex; set => this.SetProperty(ref this.itemIndex, value); }
+
+        public bool DefaultValue { get => this.defaultValue; set => this.SetProperty(ref this.defaultValue, value); }
+
+        public string CalculationTarget { get => this.calculationTarget; set => this.SetProperty(ref this.calculationTarget, value); }
 
         #endregion public Properties
 

@@ -45,6 +45,8 @@ namespace DalnoFen.Models.Tasks
         private DateTimeOffset? serverTimeStamp;
         private Guid? lastPosition;
         private Guid? syncId;
+        private DateTimeOffset? startPersist;
+        private DateTimeOffset? endPersist;
         #endregion
 
         #region Properties
@@ -418,6 +420,18 @@ namespace DalnoFen.Models.Tasks
         /// </summary>
         [JsonProperty(ItemConverterType = typeof(JsonInterfaceConverter<IDataEntry, DataEntry>))]
         public IList<IDataEntry> Data { get; } = new ObservableCollection<IDataEntry>();
+
+        [JsonIgnore]
+        public object PellaNiaPortalService { get; set; }
+
+        /// <summary>
+        /// Period in which the task is kept on the device.
+        /// </summary>
+        [JsonProperty]
+        public DateTimeOffset? StartPersist { get => startPersist; set => SetProperty(ref startPersist, value); }
+
+        [JsonProperty]
+        public DateTimeOffset? EndPersist { get => endPersist; set => SetProperty(ref endPersist, value); }
 
         #endregion Properties
 

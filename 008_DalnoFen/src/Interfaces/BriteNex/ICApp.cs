@@ -107,5 +107,10 @@ namespace DalnoFen.Interfaces.BriteNex
         string InfoVersion { get; set; }
 
         void InitInputFields();
+
+        /// <summary>
+        /// The portal service that loaded this app; not serialized.
+        /// </summary>
+        object Service { get; set; }
     }
 }

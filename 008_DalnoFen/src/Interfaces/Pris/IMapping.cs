@@ -90,5 +90,10 @@ namespace DalnoFen.Interfaces.Pris
         [JsonProperty]
         [JsonConverter(typeof(StringEnumConverter))]
         CreationTypes CreationType { get; set; }
+
+        /// <summary>
+        /// The portal service that loaded this mapping; not serialized.
+        /// </summary>
+        object PellaNiaPortalService { get; set; }
     }
 }

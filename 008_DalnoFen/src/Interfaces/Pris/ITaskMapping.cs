@@ -87,5 +87,15 @@ namespace DalnoFen.Interfaces.Pris
             get;
             set;
         }
+
+        /// <summary>
+        /// Column that holds the task data of a task record.
+        /// </summary>
+        [JsonProperty]
+        string TaskDataField
+        {
+            get;
+            set;
+        }
     }
 }

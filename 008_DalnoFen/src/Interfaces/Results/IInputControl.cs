@@ -104,5 +104,8 @@ namespace DalnoFen.Interfaces.Results
 		/// </summary>
 		[JsonIgnore]
 		List<string> IsVisibilityInitializedForInputFieldName { get; set; }
+
+		[JsonProperty]
+		bool ExcludeFromResult { get; set; }
 	}
 }

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.ComponentModel;
 using DalnoFen.Interfaces.BriteNex;
 using DalnoFen.JsonConverter;
@@ -122,5 +123,26 @@ namespace DalnoFen.Interfaces.Results
 			get;
 			set;
 		}
+
+		/// <summary>
+		/// Sub-entries of a detail value, each with its item index.
+		/// </summary>
+		[JsonProperty]
+		IList<IInputControl> InputFields { get; }
+
+		[JsonProperty]
+		int ItemIndex { get; set; }
+
+		/// <summary>
+		/// True while the value is still the control's default, not an entry.
+		/// </summary>
+		[JsonProperty]
+		bool DefaultValue { get; set; }
+
+		/// <summary>
+		/// Value properties of the map items that receive a calculation's result.
+		/// </summary>
+		[JsonProperty]
+		string CalculationTarget { get; set; }
 	}
 }

@@ -207,5 +207,14 @@ namespace DalnoFen.Interfaces.Tasks
             get;
             set;
         }
+
+        /// <summary>
+        /// The portal service that loaded this task; not serialized.
+        /// </summary>
+        object PellaNiaPortalService
+        {
+            get;
+            set;
+        }
 	}
 }
