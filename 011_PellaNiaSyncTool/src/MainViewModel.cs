@@ -1,4 +1,3 @@
-using PellaNia.SyncTool.DataAccess;
 using PellaNia.SyncTool.Resources.Localization;
 using DalnoFen.Interfaces.Portal;
 using DalnoFen.Models.Portal;
@@ -56,8 +55,9 @@ namespace PellaNia.SyncTool
 		private DateTime _lastCheckTime;
 		private bool _encryptData;
 		private SecureString _encryptionPassword;
-		private Visibility _accountControlVisibility;
-		private Visibility _encryptionPasswordControlVisibility;
+		// Visibility is kept as its number, so this class loads where WPF is absent (tests).
+		private int _accountControlVisibility;
+		private int _encryptionPasswordControlVisibility;
 		private bool _workLocally;
 		private bool _deleteAfterProcessing;
 		private bool _isAuthenticated;
@@ -309,7 +309,7 @@ namespace PellaNia.SyncTool
 				{
 					try
 					{
-						Process.Start(LogsFolder);
+						Process.Start(new ProcessStartInfo(LogsFolder) { UseShellExecute = true });
 					}
 					catch (System.ComponentModel.Win32Exception ex)
 					{
@@ -322,7 +322,7 @@ namespace PellaNia.SyncTool
 				{
 					try
 					{
-						Process.Start(FailedFolder);
+						Process.Start(new ProcessStartInfo(FailedFolder) { UseShellExecute = true });
 					}
 					catch (System.ComponentModel.Win32Exception ex)
 					{
@@ -556,23 +556,23 @@ namespace PellaNia.SyncTool
 
 		public Visibility AccountControlVisibility
 		{
-			get => _accountControlVisibility;
+			get => (Visibility)_accountControlVisibility;
 			set
 			{
-				if (_accountControlVisibility == value)
+				if (_accountControlVisibility == (int)value)
 					return;
-				_accountControlVisibility = value;
+				_accountControlVisibility = (int)value;
 				OnPropertyChanged(nameof(AccountControlVisibility));
 			}
 		}
 		public Visibility EncryptionPasswordControlVisibility
 		{
-			get => _encryptionPasswordControlVisibility;
+			get => (Visibility)_encryptionPasswordControlVisibility;
 			set
 			{
-				if (_encryptionPasswordControlVisibility == value)
+				if (_encryptionPasswordControlVisibility == (int)value)
 					return;
-				_encryptionPasswordControlVisibility = value;
+				_encryptionPasswordControlVisibility = (int)value;
 				OnPropertyChanged(nameof(EncryptionPasswordControlVisibility));
 			}
 		}
@@ -636,7 +636,8 @@ namespace PellaNia.SyncTool
 		/// Messages are dropped entirely, from both the UI list and the file, while no log folder
 		/// or file name exists. Reading LogsFolder creates the Logs folder.
 		/// </summary>
-		public void AddLogInfo(string message, LogLevelEnum logLevel, bool newLineBefore = false, bool newLineAfter = false)
+		public void AddLogInfo(string message, LogLevelEnum logLevel = LogLevelEnum.Info, bool newLineBefore = false, bool newLineAfter = false,
+			bool showDateTime = true, bool showInTrayIcon = false, bool logIndent = false)
 		{
 			lock (Locker)
 			{
@@ -651,7 +652,9 @@ namespace PellaNia.SyncTool
 			if (ProcessingManager != null && logLevel == LogLevelEnum.Error && ProcessingManager.Summary != null)
 				ProcessingManager.Summary.ErrorsOccured = true;
 
-			string logEntry = $"{DateTime.Now} {logLevel}: {message}";
+			// logIndent sets the line off under the one before it; the tool has no tray icon, so
+			// showInTrayIcon entries go to the list and the file like any other.
+			string logEntry = (showDateTime ? $"{DateTime.Now} " : string.Empty) + $"{logLevel}: {(logIndent ? "\t" : string.Empty)}{message}";
 			if (newLineBefore & newLineAfter)
 				logEntry = $"{Environment.NewLine}{logEntry}{Environment.NewLine}";
 			else if (newLineBefore)

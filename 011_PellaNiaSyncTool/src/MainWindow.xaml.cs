@@ -61,6 +61,22 @@ namespace PellaNia.SyncTool
             }
         }
 
+        // A PasswordBox's SecurePassword cannot be bound, so each change is handed to the view model.
+        private void CcPassword_PasswordChanged(object sender, RoutedEventArgs e)
+        {
+            ((MainViewModel)DataContext).CCSecurePassword = ((PasswordBox)sender).SecurePassword;
+        }
+
+        private void NewEncryptionPassword1_PasswordChanged(object sender, RoutedEventArgs e)
+        {
+            ((MainViewModel)DataContext).NewEnctryptionPassword1 = ((PasswordBox)sender).SecurePassword;
+        }
+
+        private void NewEncryptionPassword2_PasswordChanged(object sender, RoutedEventArgs e)
+        {
+            ((MainViewModel)DataContext).NewEnctryptionPassword2 = ((PasswordBox)sender).SecurePassword;
+        }
+
         private void MainWindow_OnClosing(object sender, CancelEventArgs e)
         {
             // Settings are persisted only when the window closes.

@@ -12,7 +12,6 @@ using Newtonsoft.Json.Linq;
 using DalnoFen.Models;
 using DalnoFen.Models.Pris;
 using DalnoFen.Models.Result;
-using DalnoFen.Models.Tasks;
 using DalnoFen.Models.Designer;
 using DalnoFen.Portal;
 using DalnoFen.Types;
@@ -70,7 +69,7 @@ namespace PellaNia.SyncTool
                 _localMappings.Add(newMapping);
                 var newFilename = Path.Combine(_mainViewModel.MappingsFolder, GetSafeFilename(newMapping.AppName + "_" + newMapping.Name + ".json"));
                 File.WriteAllText(newFilename, newMapping.ToJson());
-                if (newMapping.MappingType == MappingTypes.DataListMapping)
+                if (newMapping.MappingType == MappingTypes.DataList)
                 {
                     _mainViewModel.AddLogInfo("New data list mapping '" + newMapping.Name + "' downloaded.");
                 }
@@ -83,9 +82,9 @@ namespace PellaNia.SyncTool
             if (newMappingCount > 0)
             {
                 _mainViewModel.AddLogInfo(string.Format("{0} new mapping(s) downloaded. Total in use:", newMappingCount), showDateTime: true);
-                _mainViewModel.AddLogInfo(string.Format("{0} result mapping(s),", _localMappings.Count(m => m.MappingType == MappingTypes.ResultMapping)));
-                _mainViewModel.AddLogInfo(string.Format("{0} task mapping(s).", _localMappings.Count(m => m.MappingType == MappingTypes.TaskMapping)));
-                _mainViewModel.AddLogInfo(string.Format("{0} data list mapping(s).", _localMappings.Count(m => m.MappingType == MappingTypes.DataListMapping)));
+                _mainViewModel.AddLogInfo(string.Format("{0} result mapping(s),", _localMappings.Count(m => m.MappingType == MappingTypes.Result)));
+                _mainViewModel.AddLogInfo(string.Format("{0} task mapping(s).", _localMappings.Count(m => m.MappingType == MappingTypes.Task)));
+                _mainViewModel.AddLogInfo(string.Format("{0} data list mapping(s).", _localMappings.Count(m => m.MappingType == MappingTypes.DataList)));
             }
 
             _mainViewModel.LastCheckTime = DateTime.Now;
@@ -146,7 +145,7 @@ namespace PellaNia.SyncTool
                     try
                     {
                         //download result
-                        var result = await RestService.Instance.GetResult<Result>(resultId, ResultFormat.IxtaTo);
+                        var result = await RestService.Instance.GetResult<Result>(resultId, ResultFormat.Original);
                         _mainViewModel.AddLogInfo("Result successfully downloaded.", LogLevelEnum.Debug);
 
                         // Results not yet sent are skipped and newSyncTime is not advanced. They
@@ -251,7 +250,7 @@ namespace PellaNia.SyncTool
 
         private async Task SaveDataListsToFiles()
         {
-            var mappingsList = _localMappings.Where(m => m.MappingType == MappingTypes.DataListMapping).ToList();
+            var mappingsList = _localMappings.Where(m => m.MappingType == MappingTypes.DataList).ToList();
             if (mappingsList.Count == 0)
                 return;
 
@@ -325,7 +324,7 @@ namespace PellaNia.SyncTool
                 _mainViewModel.AddLogInfo("Processing result files...");
                 foreach (var file in files)
                 {
-                    await ProceedResultFileAsync(file);
+                    await ProcessResultsInFileAsync(file);
                 }
                 _mainViewModel.AddLogInfo("Processing result files finished.", showDateTime: true);
             }
@@ -343,7 +342,7 @@ namespace PellaNia.SyncTool
             IResultReport resultReport = null;
             try
             {
-                resultReport = await RestService.Instance.GetResult<IResultReport>(resultId, ResultFormat.PdfReport);
+                resultReport = await RestService.Instance.GetResult<IResultReport>(resultId, ResultFormat.PDF);
             }
             catch (Exception ex)
             {
@@ -358,7 +357,7 @@ namespace PellaNia.SyncTool
             // A single Collection field is a repeated block. Each item is processed recursively as
             // its own result. The && becomes & so every item is processed even after one fails,
             // and true is returned only if all succeed.
-            if (inputFields.Count == 1 && inputFields[0].DataType == ResultDataTypeEnum.Collection)
+            if (inputFields.Count == 1 && inputFields[0].DataType == ResultDataTypeEnum.StringCollection)
             {
                 mainViewModel?.AddLogInfo("Processing result loop...", showDateTime: true);
                 var result = true;
@@ -428,7 +427,7 @@ namespace PellaNia.SyncTool
                                 try
                                 {
                                 //get the pdf report bytes
-                                    var bytes = await RestService.Instance.GetResult<byte[]>(resultId, ResultFormat.PdfReport);
+                                    var bytes = await RestService.Instance.GetResult<byte[]>(resultId, ResultFormat.PDF);
                                     if (bytes != null)
                                     {
                                         m.Value = Convert.ToBase64String(bytes);

@@ -31,7 +31,7 @@ namespace PellaNia.SyncTool {
 			{
 				foreach (var inputField in inputFields)
 				{
-					if (inputField.DataType == ResultDataTypeEnum.PrisObjectList)
+					if (inputField.DataType == ResultDataTypeEnum.Gps)
 					{
 						if (inputField.Values.Count == 0)
 							continue;
@@ -54,7 +54,7 @@ namespace PellaNia.SyncTool {
 							continue;
 						}
 
-						var gpsMappings = mappedItems.Where(x => x.Field == inputField.InputName).ToList();
+						var gpsMappings = mappedItems.Where(x => x.SourceName == inputField.InputName).ToList();
 						foreach (var item in gpsMappings)
 						{
 							var value = string.Empty;
@@ -110,7 +110,7 @@ namespace PellaNia.SyncTool {
 							continue;
 						}
 
-						var signatureMappings = mappedItems.Where(x => x.Field == inputField.InputName).ToList();
+						var signatureMappings = mappedItems.Where(x => x.SourceName == inputField.InputName).ToList();
 						foreach (var item in signatureMappings)
 						{
 							if (item.ValueProperty?.ToLower() == "signaturedata")
@@ -132,7 +132,7 @@ namespace PellaNia.SyncTool {
 							}
 						}
 					}
-					else if (inputField.DataType == ResultDataTypeEnum.Detail)
+					else if (inputField.DataType == ResultDataTypeEnum.RepeatList)
 					{
 						inputField.Values.ToList().ForEach(x => {
 							var subDetailResults = new List<MappedResult>();
@@ -165,7 +165,7 @@ namespace PellaNia.SyncTool {
 							}
 						});
 					}
-					else if (inputField.DataType == ResultDataTypeEnum.Repeat)
+					else if (inputField.DataType == ResultDataTypeEnum.StringCollection)
 					{
 						var offset = 1;
 						inputField.Values.Where(x => string.IsNullOrEmpty(x.Content) == false).ToList().ForEach(x => {
@@ -185,7 +185,7 @@ namespace PellaNia.SyncTool {
 							};
 
 							var subMapList = new List<IMapItem>() { map };
-							subMapList.AddRange(mappedItems.Where(x => x.Field == inputField.InputName).Select(x => new MapItem() {
+							subMapList.AddRange(mappedItems.Where(x => x.SourceName == inputField.InputName).Select(x => new MapItem() {
 								Field = x.Field,
 								SourceName = resultInput.InputName,
 								Table = x.Table,
@@ -217,12 +217,12 @@ namespace PellaNia.SyncTool {
 							detailsTables.AddRange(subLinkedResults.Select(x => x.Table).Distinct());
 						}
 					}
-					else if (inputField.DataType == ResultDataTypeEnum.Picture)
+					else if (inputField.DataType == ResultDataTypeEnum.Base64Binary)
 					{
 						// This yields one item per value and mapping pair. Most properties read
 						// the first value, so only the empty-ValueProperty case takes each value's
 						// own file format.
-						linkedResults.AddRange(inputField.Values.ToList().SelectMany(value => mappedItems.Where(x => x.Field == inputField.InputName), (value, mappedItem) => new MappedItem(mappedItem) {
+						linkedResults.AddRange(inputField.Values.ToList().SelectMany(value => mappedItems.Where(x => x.SourceName == inputField.InputName), (value, mappedItem) => new MappedItem(mappedItem) {
 							Value = string.IsNullOrEmpty(mappedItem.ValueProperty) ? value.FileFormat : mappedItem.ValueProperty.ToLower() switch {
 								"timestamp" => inputField.Values.FirstOrDefault()?.TimeStamp.ToString("s") ?? DateTime.MinValue.ToString("s"),
 								"guid" => inputField.Id.ToString(),
@@ -241,7 +241,7 @@ namespace PellaNia.SyncTool {
 					}
 					else
 					{
-						var controlTableMapping = mappedItems.Where(mappedItem => mappedItem.Field == inputField.InputName).ToList();
+						var controlTableMapping = mappedItems.Where(mappedItem => mappedItem.SourceName == inputField.InputName).ToList();
 						foreach (var item in controlTableMapping)
 						{
 							var fileForamt = string.Empty;

@@ -8,7 +8,7 @@ using DalnoFen.Models.Tasks;
 using DalnoFen.Portal;
 using DalnoFen.Types;
 using Newtonsoft.Json;
-using NPoco;
+using Database = PellaNia.SyncTool.NamedConnectionDatabase;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -45,7 +45,7 @@ namespace PellaNia.SyncTool
                     // as parameters, so how they appear in the query depends on the current
                     // culture's date format. Both passes build this same query, so each row in the
                     // date range is read by both of them.
-                    var sqlCommand = $"SELECT * FROM {table.TableName}" +
+                    var sqlCommand = $"SELECT * FROM {table.Name}" +
                         $" WHERE CAST({mapping.mappingCondition?.TimeStampField} AS DATE) BETWEEN {mapping.mappingCondition?.From.Date} AND {mapping.mappingCondition?.To.Date}";
 
                     // Get all entries from database
@@ -55,7 +55,7 @@ namespace PellaNia.SyncTool
                     {
                         db.CommandTimeout = 600;
 
-                        dataTable = await db.FetchAsync<DataTable>(db.SqlWithAvoidSingletons(sqlCommand));
+                        dataTable = await db.FetchDataTableAsync(sqlCommand);
                     }
 
                     // For each entry found create a task
@@ -94,7 +94,7 @@ namespace PellaNia.SyncTool
                                 // The row is marked as exported before its file is written. If the
                                 // write fails, the row stays flagged and no task file exists for
                                 // it.
-                                await db.ExecuteAsync($"Update {table.TableName}" +
+                                await db.ExecuteAsync($"Update {table.Name}" +
                                                       $" Set PrisExported = 1, TaskReferenceId = @0 where {table.PrimaryKeyField} = @1", task.ReferenceId.ToString(), externalTaskId);
                             }
 
@@ -120,7 +120,7 @@ namespace PellaNia.SyncTool
 
                 foreach (var table in mapping.Tables)
                 {
-                    var sqlCommand = $"SELECT * FROM {table.TableName}" +
+                    var sqlCommand = $"SELECT * FROM {table.Name}" +
                         $" WHERE CAST({mapping.mappingCondition?.TimeStampField} AS DATE) BETWEEN {mapping.mappingCondition?.From.Date} AND {mapping.mappingCondition?.To.Date}";
 
                     // Get all entries from database
@@ -130,7 +130,7 @@ namespace PellaNia.SyncTool
                     {
                         db.CommandTimeout = 600;
 
-                        dataTable = await db.FetchAsync<DataTable>(db.SqlWithAvoidSingletons(sqlCommand));
+                        dataTable = await db.FetchDataTableAsync(sqlCommand);
                     }
 
                     // For each entry found create a task
@@ -165,7 +165,7 @@ namespace PellaNia.SyncTool
 
                             // The row is flagged with the new reference id before the plain JSON
                             // file is written, so the database and the file share that id.
-                            await db.ExecuteAsync($"Update {table.TableName}" +
+                            await db.ExecuteAsync($"Update {table.Name}" +
                                                   $" Set PrisExported = 1, TaskReferenceId = @0 where {table.PrimaryKeyField} = @1", task.ReferenceId.ToString(), externalTaskId);
                         }
 
@@ -217,13 +217,13 @@ namespace PellaNia.SyncTool
                     CreatedAt = DateTimeOffset.Now,
                     ModifiedAt = DateTimeOffset.Now,
                     TimeStamp = DateTimeOffset.Now,
-                    Priority = Prio.Medium,
+                    Priority = Prio.Normal,
                     Version = "3"
                 };
 
                 // The primary key value is looked up only for the log line below. If it is
                 // missing, the log shows an empty key.
-                var primaryKeyField = mapping.Tables.FirstOrDefault(t => t.TableName == mapping.TaskMapping.Table)?.PrimaryKeyField;
+                var primaryKeyField = mapping.Tables.FirstOrDefault(t => t.Name == mapping.TaskMapping.Table)?.PrimaryKeyField;
                 var primaryKeyValue = taskData.TaskProperties.FirstOrDefault(x => x.Name == primaryKeyField)?.Value;
 
                 _mainViewModel?.AddLogInfo(
@@ -425,7 +425,7 @@ namespace PellaNia.SyncTool
                                 Value = image,
                                 FileFormat = imageFormat,
                                 CustomData = JsonConvert.SerializeObject(fileData),
-                                DataType = ResultDataTypeEnum.file,
+                                DataType = ResultDataTypeEnum.Base64Binary,
                                 ItemIndex = dataEntry.ItemIndex,
                                 ReferenceId = !string.IsNullOrWhiteSpace(dataEntry.ReferenceId) ? Guid.Parse(dataEntry.ReferenceId) : Guid.Empty,
                                 CanDelete = false
@@ -472,7 +472,7 @@ namespace PellaNia.SyncTool
                             Value = file,
                             FileFormat = fileFormat,
                             CustomData = JsonConvert.SerializeObject(fileData),
-                            DataType = ResultDataTypeEnum.file,
+                            DataType = ResultDataTypeEnum.Base64Binary,
                             ItemIndex = dataEntry.ItemIndex,
                             ReferenceId = !string.IsNullOrWhiteSpace(dataEntry.ReferenceId) ? Guid.Parse(dataEntry.ReferenceId) : Guid.Empty,
                             CanDelete = false
@@ -510,7 +510,7 @@ namespace PellaNia.SyncTool
                             Value = dataEntry.Value,
                             FileFormat = dataEntry.FileExtension,
                             CustomData = JsonConvert.SerializeObject(fileData),
-                            DataType = ResultDataTypeEnum.file,
+                            DataType = ResultDataTypeEnum.Base64Binary,
                             ItemIndex = dataEntry.ItemIndex,
                             ReferenceId = !string.IsNullOrWhiteSpace(dataEntry.ReferenceId) ? Guid.Parse(dataEntry.ReferenceId) : Guid.Empty,
                             CanDelete = false
@@ -525,7 +525,7 @@ namespace PellaNia.SyncTool
                                 Id = Guid.NewGuid(),
                                 FormControl = dataEntry.Name,
                                 Value = dataEntry.Value,
-                                DataType = ResultDataTypeEnum.entry,
+                                DataType = ResultDataTypeEnum.String,
                                 ItemIndex = dataEntry.ItemIndex,
                                 ReferenceId = !string.IsNullOrWhiteSpace(dataEntry.ReferenceId) ? Guid.Parse(dataEntry.ReferenceId) : Guid.Empty,
                                 CanDelete = false
@@ -559,7 +559,7 @@ namespace PellaNia.SyncTool
                                     FormControl = dataEntry.Name,
                                     CustomData = dataEntry.IndexName,
                                     Value = dataEntry.Value,
-                                    DataType = ResultDataTypeEnum.entry,
+                                    DataType = ResultDataTypeEnum.String,
                                     ItemIndex = dataEntry.ItemIndex,
                                     ReferenceId = !string.IsNullOrWhiteSpace(dataEntry.ReferenceId) ? Guid.Parse(dataEntry.ReferenceId) : Guid.Empty,
                                     CanDelete = false

@@ -12,9 +12,7 @@ using DalnoFen.Models;
 using DalnoFen.Models.Pris;
 using DalnoFen.Models.Result;
 using DalnoFen.Portal;
-using DalnoFen.Reader;
 using DalnoFen.Types;
-using Table = DalnoFen.Models.Pris.DataList.Table;
 using PellaNia.SyncTool.Properties;
 using DalnoFen.Models.Designer;
 using Task = System.Threading.Tasks.Task;
@@ -62,7 +60,7 @@ namespace PellaNia.SyncTool
 
                 // Tasks in any state other than Active are left unchanged and not counted in the
                 // summary.
-                if (state == DalnoFen.Types.State.Active)
+                if (state == DalnoFen.Types.State.InProgress)
                 {
                     try
                     {
@@ -304,7 +302,7 @@ namespace PellaNia.SyncTool
             return unprocessed;
         }
 
-        private async Task<List<Result>> GetUnprocessedResultsAsync()
+        private async System.Threading.Tasks.Task<List<Result>> GetUnprocessedResultsAsync()
         {
             var results = new List<Result>();
             try
@@ -325,7 +323,7 @@ namespace PellaNia.SyncTool
                             {
                                 // A result that cannot be fetched is only logged; its marker stays
                                 // and it is tried again on the next pass.
-                                var res = await RestService.Instance.GetResult<Result>(guid, ResultFormat.Readable);
+                                var res = await RestService.Instance.GetResult<Result>(guid, ResultFormat.Original);
                                 if (res != null)
                                     results.Add(res);
                             }

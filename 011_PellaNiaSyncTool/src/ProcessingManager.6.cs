@@ -14,7 +14,7 @@ using DalnoFen.Interfaces.Pris;
 using DalnoFen.Interfaces.Results;
 using DalnoFen.Models;
 using DalnoFen.Models.Pris;
-using DalnoFen.Models.Results;
+using DalnoFen.Portal;
 using DalnoFen.Models.Tasks;
 using DalnoFen.Types;
 using DalnoFen.Models.Result;
@@ -38,13 +38,13 @@ namespace PellaNia.SyncTool
 
             // Returns before any logging when there is no Tasks mapping, so the result is an empty
             // list and never null.
-            if (mappings.All(m => m.MappingType != MappingTypes.Tasks))
+            if (mappings.All(m => m.MappingType != MappingTypes.Task))
             {
                 return createdTasks;
             }
 
             _mainViewModel?.AddLogInfo($"Checking for new tasks in SQL-DB...", LogLevelEnum.Info, true);
-            foreach (var mapping in mappings.Where(m => m.MappingType == MappingTypes.Tasks))
+            foreach (var mapping in mappings.Where(m => m.MappingType == MappingTypes.Task))
             {
                 try
                 {
@@ -233,7 +233,7 @@ namespace PellaNia.SyncTool
                 // accepted. With an active filter, every expression must pass, because the number
                 // of passing expressions must equal the total count.
                 var filteredResultMappings = _localMappings.Where(m =>
-                    m.MappingType == MappingTypes.Results &&
+                    m.MappingType == MappingTypes.Result &&
                     string.Equals(m.AppName, result.AppName, StringComparison.CurrentCultureIgnoreCase) &&
                     (m.HistoricalResults || m.AppVersion == result.AppVersion) &&
                     (m.FilterActive == false || m.FilterExpressions == null ||
@@ -250,9 +250,9 @@ namespace PellaNia.SyncTool
 
                 foreach (var mapping in filteredResultMappings)
                 {
-                    // The mapping is looked up again by MappingId so that TaskIdField values from
-                    // the stored mapping can be copied onto the matched tables by table name.
-                    var tableMapping = _localMappings.FirstOrDefault(m => m.MappingId == mapping.MappingId);
+                    // The task mapping the result answers (its TaskMappingId) is looked up so that its
+                    // TaskIdField values can be copied onto the matched tables by table name.
+                    var tableMapping = _localMappings.FirstOrDefault(m => m.Id == result.TaskMappingId);
                     if (tableMapping != null)
                     {
                         // parse TaskIdField from not filtered mapping to get TaskIdTable, TaskIdField from original mapping

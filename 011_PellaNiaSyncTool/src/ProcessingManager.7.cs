@@ -7,13 +7,15 @@ using DalnoFen.Interfaces.Pris;
 using DalnoFen.Interfaces.Results;
 using DalnoFen.Models.Pris;
 using DalnoFen.Models.Result;
+using DalnoFen.Types;
 namespace PellaNia.SyncTool
 {
     public partial class ProcessingManager
     {
         /// <summary>
-        /// For each mapping, writes every result whose FormId matches its EformId, one transaction
-        /// per result. A result whose write succeeds is removed from notProceededResults.
+        /// For each result mapping, writes every result of its app (and app version, unless the
+        /// mapping takes historical results), one transaction per result. A result whose write
+        /// succeeds is removed from notProceededResults.
         /// </summary>
         public async Task ProcessResultsAsync(IList<Mapping> mappings,
             IList<DalnoFen.Models.Result.Result> results,
@@ -22,14 +24,14 @@ namespace PellaNia.SyncTool
         {
             foreach (var mapping in mappings)
             {
-                var resultsWhichCanBeSynchronized = results.Where(mResult => Guid.Equals(mResult.FormId, mapping.EformId));
+                var resultsWhichCanBeSynchronized = results.Where(mResult => mapping.MappingType == MappingTypes.Result && mResult.AppId == mapping.AppId && (mapping.HistoricalResults || mapping.AppVersion == mResult.AppVersion));
 
                 foreach (var mResult in resultsWhichCanBeSynchronized)
                 {
-                    // A lookup by GroupId across all mappings, not only the current one. If no
-                    // mapping matches, numberedMapping stays null and is still passed on to
-                    // ProcessResultAsync.
-                    var numberedMapping = mappings.FirstOrDefault(m => m.GroupId == mResult.GroupId);
+                    // The task mapping the result answers (its TaskMappingId), looked up across
+                    // all mappings. If no mapping matches, numberedMapping stays null and is still
+                    // passed on to ProcessResultAsync.
+                    var numberedMapping = mappings.FirstOrDefault(m => m.Id == mResult.TaskMappingId);
 
                     if (numberedMapping != null)
                     {

@@ -5,7 +5,7 @@ using DalnoFen.Models.Pris;
 using DalnoFen.Models.Result;
 using DalnoFen.Portal;
 using DalnoFen.Types;
-using PellaNia.SyncTool.DatabaseObjects;
+using Database = PellaNia.SyncTool.DatabaseObjects.Database;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -356,7 +356,7 @@ namespace PellaNia.SyncTool
                                 }
                                 try
                                 {
-                                    Result r = await RestService.Instance.GetResult<Result>(resultId, ResultFormat.Fields);
+                                    Result r = await RestService.Instance.GetResult<Result>(resultId, ResultFormat.Original);
                                     _mainViewModel.AddLogInfo("Result successfully downloaded.", LogLevelEnum.Debug);
                                     // Unsent results are skipped and do not move the sync time
                                     // forward.
@@ -441,7 +441,7 @@ namespace PellaNia.SyncTool
 
                 // Whatever is still in notProceededResults after this call is reported below as
                 // not processed.
-                await ProcessResultsAsync(mappings, results, notProceededResults, _mainViewModel);
+                await ProcessResultsAsync(mappings, results, _mainViewModel, notProceededResults);
 
                 if (notProceededResults.Count > 0)
                 {

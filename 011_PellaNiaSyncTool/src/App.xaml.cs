@@ -1,0 +1,8 @@
+using System.Windows;
+
+namespace PellaNia.SyncTool
+{
+	public partial class App : Application
+	{
+	}
+}
