@@ -8,14 +8,14 @@ Public Class AudioFormControl
         Type = DalnoFen.Types.FormControlType.Audio
         Header = "Audio-Aufnahme"
         Description = "Mit der Audioaufnahme kann der Benutzer Tonaufzeichnungen mit dem Mikrofon des Mobilgerätes vornehmen. Sie können die minimale und maximale Anzahl der Aufnahmen bestimmen."
-        Category = DalnoFen.Types.CategoryTypeEnum.Documentation
+        Category = DalnoFen.Types.CategoryTypeEnum.Input
         SetImage = "appbar_microphone_google"
         ShowMinMax = True
         ShowRequired = True
         UseInPlaceHolder = False
         Minimum = 0
         Maximum = 5
-        Mode = DalnoFen.Types.TimeMode.All
+        Mode = DalnoFen.Types.TimeMode.None
         ShowStyling = True
     End Sub
 

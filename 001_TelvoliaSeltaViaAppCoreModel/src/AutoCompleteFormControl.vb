@@ -5,13 +5,13 @@ Public Class AutoCompleteFormControl
         MyBase.New()
         Me.Type = FormControlType.AutoComplete
         Me.Header = "Autocomplete"
-        Me.Category = CategoryTypeEnum.Auswahl
+        Me.Category = CategoryTypeEnum.Selector
         Me.SetImage = "combobox"
         Me.Description = "Mit den Autocomplete-Baustein hat der Benutzer die Möglichkeit einen Eintrag aus einer vorgegebenen Werteliste auswählen durch Tippen auszuwählen. Die zu verwendenden Wertelisten können gespeichert und geladen werden."
         Me.ShowRequired = True
         ' ShowOptions exposes the value list that typed input is matched against; the description
         ' says these lists can be saved and loaded.
         Me.ShowOptions = True
-        Me.Mode = TimeMode.Standard
+        Me.Mode = TimeMode.None
     End Sub
 End Class

@@ -5,13 +5,13 @@ Public Class BarcodeFormControl
         MyBase.New()
         Me.Type = FormControlType.Barcode
         Me.Header = "Barcode / QR-Code"
-        Me.Category = CategoryTypeEnum.Multimedia
+        Me.Category = CategoryTypeEnum.Input
         Me.SetImage = "appbar_barcodescan"
         Me.Description = "Mit dem Barcode-Scanner kann der Benutzer Barcodes und QR-Codes mit der Kamera des Mobilgerätes scannen. Der gescannte Wert wird in die App übernommen." & vbCrLf &
                          "Der Baustein eignet sich besonders gut für die Identifikation von Inventar, Produkten und anderen gekennzeichneten Objekten."
         Me.ShowMinMax = True
         Me.ShowRequired = True
-        Me.Mode = TimeMode.Standard
+        Me.Mode = TimeMode.None
         ' CanDataSet is on here, as in the date/time block.
         Me.CanDataSet = True
         Me.ShowStyling = True
@@ -22,12 +22,12 @@ Public Class BarcodeFormControl
     ''' </summary>
     Public Property IsNumber As Boolean
         Get
-            Return Me.TextMode = TextboxMode.Number
+            Return Me.TextMode = TextboxMode.IsNumber
         End Get
         Set(value As Boolean)
             If value Then
-                If Not Me.TextMode = TextboxMode.Number Then
-                    Me.TextMode = TextboxMode.Number
+                If Not Me.TextMode = TextboxMode.IsNumber Then
+                    Me.TextMode = TextboxMode.IsNumber
                     ' The notification raised here names "IsMultiline", not "IsNumber";
                     ' IsMultiline and IsCapsOnly raise "IsNumber" in turn.
                     Me.Changed("IsMultiline")
@@ -40,8 +40,8 @@ Public Class BarcodeFormControl
             Else
                 ' Clearing IsNumber forces Singleline whenever TextMode is anything else, so it
                 ' also ends multiline or caps-only mode even if number mode was not active.
-                If Not Me.TextMode = TextboxMode.Singleline Then
-                    Me.TextMode = TextboxMode.Singleline
+                If Not Me.TextMode = TextboxMode.IsSingleLine Then
+                    Me.TextMode = TextboxMode.IsSingleLine
                     Me.Changed("IsMultiline")
                 End If
             End If
@@ -49,17 +49,17 @@ Public Class BarcodeFormControl
     End Property
     Public Property IsMultiline As Boolean
         Get
-            Return Me.TextMode = TextboxMode.Multiline
+            Return Me.TextMode = TextboxMode.IsMultiLine
         End Get
         Set(value As Boolean)
             If value Then
-                If Not Me.TextMode = TextboxMode.Multiline Then
-                    Me.TextMode = TextboxMode.Multiline
+                If Not Me.TextMode = TextboxMode.IsMultiLine Then
+                    Me.TextMode = TextboxMode.IsMultiLine
                     Me.Changed("IsNumber")
                 End If
             Else
-                If Not Me.TextMode = TextboxMode.Singleline Then
-                    Me.TextMode = TextboxMode.Singleline
+                If Not Me.TextMode = TextboxMode.IsSingleLine Then
+                    Me.TextMode = TextboxMode.IsSingleLine
                     Me.Changed("IsNumber")
                 End If
             End If
@@ -67,17 +67,17 @@ Public Class BarcodeFormControl
     End Property
     Public Property IsCapsOnly As Boolean
         Get
-            Return Me.TextMode = TextboxMode.CapsOnly
+            Return Me.TextMode = TextboxMode.IsCapsOnly
         End Get
         Set(value As Boolean)
             If value Then
-                If Not Me.TextMode = TextboxMode.CapsOnly Then
-                    Me.TextMode = TextboxMode.CapsOnly
+                If Not Me.TextMode = TextboxMode.IsCapsOnly Then
+                    Me.TextMode = TextboxMode.IsCapsOnly
                     Me.Changed("IsNumber")
                 End If
             Else
-                If Not Me.TextMode = TextboxMode.Singleline Then
-                    Me.TextMode = TextboxMode.Singleline
+                If Not Me.TextMode = TextboxMode.IsSingleLine Then
+                    Me.TextMode = TextboxMode.IsSingleLine
                     Me.Changed("IsNumber")
                 End If
             End If

@@ -6,15 +6,15 @@ Public Class BarcodeGeneratorFormControl
     ''' CanDataSet is set to False.
     ''' </summary>
     Sub New()
-        Type = DalnoFen.Types.FormControlType.BarcodeGenerate
+        Type = DalnoFen.Types.FormControlType.BarcodeGenerator
         Header = "Barcode Generator"
-        Category = DalnoFen.Types.CategoryTypeEnum.Documentation
+        Category = DalnoFen.Types.CategoryTypeEnum.Input
         SetImage = "appbar_barcode"
         Description = "Mit dem Barcode-Generator kann der Benutzer Barcodes und QR/Datamatrix-Codes erstellen."
         ShowMinMax = False
         ShowRequired = False
         ShowTimeStamp = False
-        Mode = DalnoFen.Types.TimeMode.All
+        Mode = DalnoFen.Types.TimeMode.None
         CanDataSet = False
         ShowReadOnly = False
     End Sub

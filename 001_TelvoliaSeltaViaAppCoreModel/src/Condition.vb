@@ -10,7 +10,7 @@ Imports Newtonsoft.Json
 Public Class Condition
     Implements ICondition
 
-    Public Property Source As String Implements IConditionSource.Source
+    Public Property Source As String Implements ICondition.Source
         Get
             Return _source
         End Get
@@ -53,10 +53,10 @@ Public Class Condition
         End Set
     End Property
 
-    Private _operator As DalnoFen.Types.OperatorTypeEnum = DalnoFen.Types.OperatorTypeEnum.None
+    Private _operator As DalnoFen.Types.OperatorTypeEnum = DalnoFen.Types.OperatorTypeEnum.EQUALS
 
     <JsonIgnore>
-    Public Property Operators As IEnumerable(Of OperatorItem) Implements ICondition.Operators
+    Public Property Operators As IEnumerable(Of OperatorItem)
         Get
             Return _operators
         End Get
@@ -70,7 +70,7 @@ Public Class Condition
     Private _operators As New List(Of OperatorItem)
 
     <JsonIgnore>
-    Public Property FormControls As IEnumerable(Of FormControlDesigner) Implements IConditionSource.FormControls
+    Public Property FormControls As IEnumerable(Of FormControlDesigner)
         Get
             Return _form_controls
         End Get
@@ -84,7 +84,7 @@ Public Class Condition
     Private _form_controls As New List(Of FormControlDesigner)
 
     <JsonIgnore>
-    Public Property Values As Dictionary(Of String, String) Implements IConditionSource.Values
+    Public Property Values As Dictionary(Of String, String)
         Get
             Return _values
         End Get
@@ -97,7 +97,7 @@ Public Class Condition
 
     Private _values As New Dictionary(Of String, String)
 
-    Public Property VisibilityValues As Dictionary(Of String, String) Implements IConditionOperator.VisibilityValues
+    Public Property VisibilityValues As Dictionary(Of String, String)
         Get
             Return _visibility_values
         End Get
@@ -112,10 +112,10 @@ Public Class Condition
     ''' Maps display labels to operator names, e.g. "Ja" maps to "IsTrue" and "Nein" maps to
     ''' "IsFalse".
     ''' </summary>
-    Private _visibility_values As Dictionary(Of String, String) = New Dictionary(Of String, String) From {{"Ja", DalnoFen.Types.OperatorTypeEnum.IsTrue.ToString}, {"Nein", DalnoFen.Types.OperatorTypeEnum.IsFalse.ToString}}
+    Private _visibility_values As Dictionary(Of String, String) = New Dictionary(Of String, String) From {{"Ja", DalnoFen.Types.OperatorTypeEnum.TRUE.ToString}, {"Nein", DalnoFen.Types.OperatorTypeEnum.FALSE.ToString}}
 
     <JsonIgnore>
-    Public Property SourceType As ConditionSourceTypeEnum Implements IConditionSource.SourceType
+    Public Property SourceType As ConditionSourceTypeEnum
         Get
             Return _source_type
         End Get
@@ -129,10 +129,10 @@ Public Class Condition
         End Set
     End Property
 
-    Private _source_type As ConditionSourceTypeEnum = ConditionSourceTypeEnum.None
+    Private _source_type As ConditionSourceTypeEnum = ConditionSourceTypeEnum.Default
 
     <JsonIgnore>
-    Public Property CustomValues As Dictionary(Of String, String) Implements IConditionSource.CustomValues
+    Public Property CustomValues As Dictionary(Of String, String)
         Get
             Return _custom_values
         End Get
@@ -187,7 +187,7 @@ Public Class Condition
     Public Property ModifiedAt As DateTimeOffset Implements ICondition.ModifiedAt
     Public Property ReferenceId As Guid Implements ICondition.ReferenceId
 
-    Public Property CaseSensitive As Boolean Implements IConditionSource.CaseSensitive
+    Public Property CaseSensitive As Boolean Implements ICondition.CaseSensitive
         Get
             Return _case_sensitive
         End Get
@@ -201,7 +201,7 @@ Public Class Condition
     End Property
     Private _case_sensitive As Boolean = False
 
-    Public Property CustomData As String Implements IConditionSource.CustomData
+    Public Property CustomData As String Implements ICondition.CustomData
         Get
             Return _custom_data
         End Get

@@ -33,7 +33,7 @@ Public Class DataBindingJson
         End Set
     End Property
 
-    Private _target As DalnoFen.Types.DataBindingTargetEnum = DalnoFen.Types.DataBindingTargetEnum.Table
+    Private _target As DalnoFen.Types.DataBindingTargetEnum = DalnoFen.Types.DataBindingTargetEnum.DataList
 
 
     Public Property CreatedAt As DateTimeOffset Implements IDataBinding.CreatedAt

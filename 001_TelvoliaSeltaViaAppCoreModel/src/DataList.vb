@@ -37,7 +37,7 @@ Public Class DataList
         End Set
     End Property
 
-    Public Property Id As Guid? Implements IIdentifiable(Of Guid?).Id
+    Public Property Id As Guid? Implements IDataList.Id
 
     ''' <summary>
     ''' WithEvents keeps _items_CollectionChanged attached to whichever collection _items holds,

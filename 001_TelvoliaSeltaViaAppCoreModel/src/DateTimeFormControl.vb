@@ -11,7 +11,7 @@ Public Class DateTimeFormControl
         MyBase.New()
         Me.Type = FormControlType.DateTime
         Me.Header = "Datum- und Zeit-Erfassung"
-        Me.Category = CategoryTypeEnum.Zeit
+        Me.Category = CategoryTypeEnum.DateTime
         Me.SetImage = "appbar_calendar"
         Me.Description = "Mit dem Datum- und Zeit-Baustein kann der Benutzer eine Datums- und/oder eine Uhrzeitangabe auswählen. Sie können bestimmen, ob nur ein Datum, nur eine Uhrzeit oder beides erfasst werden kann. Sie können eine Vorbelegung auf eine bestimmte Anzahl der Tage, Monate oder Jahre in der Zukunft oder Vergangenheit bestimmen. Die Vorbelegung bezieht sich auf den Zeitpunkt der Ausführung der App."
         Me.ShowContent = True
@@ -22,7 +22,7 @@ Public Class DateTimeFormControl
         ' otherwise CustomData keeps its base value.
         If Not use_today Then
             Dim customdata As New Dictionary(Of CustomDataEnum, String)
-            customdata.Add(CustomDataEnum.Today, CStr(False))
+            customdata.Add(CustomDataEnum.DefaultDateToday, CStr(False))
 
             Me.CustomData = JsonConvert.SerializeObject(customdata)
         End If
@@ -38,7 +38,7 @@ Public Class DateTimeFormControl
         End Get
         Set(value As TimeMode)
             MyBase.Mode = value
-            If value = TimeMode.Present Then
+            If value = TimeMode.TimeStamp Then
                 Me.ShowContent = False
             Else
                 Me.ShowContent = True

@@ -5,11 +5,11 @@ Public Class DocumentFormControl
         MyBase.New()
         Me.Type = FormControlType.Document
         Me.Header = "Dokument"
-        Me.Category = CategoryTypeEnum.Design
+        Me.Category = CategoryTypeEnum.Display
         Me.SetImage = "appbar_page"
         Me.Description = "Mit dem Dokumentenbaustein können Sie dem Benutzer ein Dokument anzeigen, um z.B. Hinweise zu den aufzunehmenden Daten zu geben."
         Me.ShowRequired = False
-        Me.Mode = TimeMode.Standard
+        Me.Mode = TimeMode.None
         Me.ShowTimeStamp = False
         ' Display-only block, so the required, timestamp, report and read-only options are all
         ' switched off.

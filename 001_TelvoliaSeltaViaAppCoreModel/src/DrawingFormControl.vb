@@ -3,14 +3,14 @@ Public Class DrawingFormControl
     Inherits FormControlDesigner
     Public Sub New()
         MyBase.New()
-        Me.Type = FormControlType.DrawingPad
+        Me.Type = FormControlType.Drawing
         Me.Header = "Zeichnung"
-        Me.Category = CategoryTypeEnum.Multimedia
+        Me.Category = CategoryTypeEnum.Input
         Me.SetImage = "appbar_draw_brush"
         Me.Description = "Mit dem Zeichnungsbaustein kann der Benutzer mit dem Finger oder einem Stift direkt auf dem Bildschirm des Mobilgeräts zeichnen. Die Zeichnung wird als Bilddatei gespeichert."
         Me.ShowRequired = True
         Me.UseInPlaceHolder = False
-        Me.Mode = TimeMode.Standard
+        Me.Mode = TimeMode.None
         Me.ShowMinMax = True
         ' Defaults to between 0 and 1 drawing; with a minimum of 0, the drawing can be left out.
         Me.Minimum = 0

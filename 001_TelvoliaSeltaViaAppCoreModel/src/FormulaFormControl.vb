@@ -30,27 +30,27 @@ Public Class FormulaFormControl
     
     Private Sub HandleMode()
         Me.ShowContentStyling = True
-        Me.Mode = TimeMode.Standard
+        Me.Mode = TimeMode.None
         ' A mode not listed here leaves type, header, icon, category and description as they were;
         ' only the settings outside this Select are reset.
         Select Case MyBase.FormulaMode
-            Case FormulaModeEnum.Number
+            Case FormulaModeEnum.Numbers
                 Me.Type = FormControlType.Formula
                 Me.Header = "Rechenergebnis"
                 Me.SetImage = "1plus"
-                Me.Category = CategoryTypeEnum.Spezial
+                Me.Category = CategoryTypeEnum.Formula
                 Me.Description = "Zeigt das Ergebnis einer Rechenoperation an. Wird im Ergebnis und im Report angezeigt."
-            Case FormulaModeEnum.Text
+            Case FormulaModeEnum.String
                 Me.Type = FormControlType.Formula
                 Me.Header = "Textergebnis"
                 Me.SetImage = "aplus"
-                Me.Category = CategoryTypeEnum.Spezial
+                Me.Category = CategoryTypeEnum.Formula
                 Me.Description = "Zeigt das Ergebnis einer Textformel an. Wird im Ergebnis und im Report angezeigt."
             Case FormulaModeEnum.DateTime
                 Me.Type = FormControlType.Formula
                 Me.Header = "Zeitraumergebnis"
                 Me.SetImage = "calplus"
-                Me.Category = CategoryTypeEnum.Spezial
+                Me.Category = CategoryTypeEnum.Formula
                 Me.Description = "Zeigt das Ergebnis einer Datums-/Zeitoperation an. Wird im Ergebnis und im Report angezeigt."
         End Select
         Me.ShowContent = True

@@ -9,9 +9,9 @@ Public Class LocationFormControl
         Me.Type = FormControlType.Location
         Me.Header = "Location"
         Me.Description = "Mit dem Location-Baustein kann der Benutzer einen Wegpunkt von einer Karte wählen."
-        Me.Category = CategoryTypeEnum.Ortung
+        Me.Category = CategoryTypeEnum.DateTime
         Me.SetImage = "appbar_map_gps"
         Me.ShowRequired = True
-        Me.Mode = TimeMode.Standard
+        Me.Mode = TimeMode.None
     End Sub
 End Class

@@ -246,7 +246,7 @@ Public Class DalnoFenFormControlConverter
             ' TextWriter both in the JSON and in typex, so the control loads as a text box with a
             ' matching type field. A numeric string parses even when no member has that value, and
             ' then falls to Case Else.
-            If System.Enum.TryParse(CType(t, String), typex) = False Then jObject("type") = CType(FormControlType.TextWriter, FormControlType).ToString() : typex = FormControlType.TextWriter
+            If System.Enum.TryParse(CType(t, String), typex) = False Then jObject("type") = CType(FormControlType.Textbox, FormControlType).ToString() : typex = FormControlType.Textbox
             Dim t2 As JToken = jObject("textMode")
             Dim typex2 As TextboxMode
             ' Runs for every control type, not only text boxes: a missing, null or unknown
@@ -268,17 +268,17 @@ Public Class DalnoFenFormControlConverter
                     Return New DataSetFormControl
                 Case FormControlType.BarCode
                     Return New BarcodeFormControl
-                Case FormControlType.Photo
+                Case FormControlType.Camera
                     Return New CameraFormControl
                 Case FormControlType.DateTime
                     Return New DateTimeFormControl
-                Case FormControlType.TextWriter
+                Case FormControlType.Textbox
                     Return New TextBoxFormControl
                 Case FormControlType.Group
                     Return New GroupFormControl
                 Case FormControlType.Repeat
                     Return New RepeatFormControl
-                Case FormControlType.TextBlock
+                Case FormControlType.Text
                     Return New TextFormControl
                 Case FormControlType.CheckBox
                     Return New CheckboxFormControl()
@@ -350,6 +350,6 @@ End Class
 Public Class DalnoFenLayoutConverter
     Inherits Newtonsoft.Json.Converters.CustomCreationConverter(Of ILayout)
     Public Overrides Function Create(objectType As Type) As ILayout
-        Return New LayoutJson()
+        Return New Layout()
     End Function
 End Class

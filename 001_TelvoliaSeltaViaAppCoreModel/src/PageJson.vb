@@ -12,7 +12,8 @@ Public Class PageJson
     ''' Starts as an ObservableCollection so a new page's control list reports adds and removes.
     ''' </summary>
     Private WithEvents _content As New ObservableCollection(Of IFormControl)
-    Public Property Content As IList(Of IFormControl) Implements IComposite.Content
+    <Newtonsoft.Json.JsonProperty>
+    Public Property Content As IList(Of IFormControl) Implements IPage.Content
         Get
             Return _content
         End Get
@@ -21,22 +22,22 @@ Public Class PageJson
         End Set
     End Property
 
-    Public Property Title As String Implements IComponent.Title
+    Public Property Title As String Implements IPage.Title
 
     ''' <summary>
     ''' Date of initial page Instance Creation
     ''' </summary>
-    Public Property CreatedAt As DateTimeOffset Implements IComponent.CreatedAt
+    Public Property CreatedAt As DateTimeOffset Implements IPage.CreatedAt
 
     ''' <summary>
     ''' Date of Page Instance deletion. When not deleted, <see cref="DeletedAt"/> is null.
     ''' </summary>
-    Public Property DeletedAt As DateTimeOffset? Implements IComponent.DeletedAt
+    Public Property DeletedAt As DateTimeOffset? Implements IPage.DeletedAt
 
     ''' <summary>
     ''' Date of last Page Instance modification. <see cref="ModifiedAt"/> defaults to <see cref="CreatedAt"/> on instance creation.
     ''' </summary>
-    Public Property ModifiedAt As DateTimeOffset Implements IComponent.ModifiedAt
+    Public Property ModifiedAt As DateTimeOffset Implements IPage.ModifiedAt
     ' Default Constructor
     Public Sub New()
         ' Date.Now becomes a DateTimeOffset with the local offset; ModifiedAt copies it so a
@@ -49,7 +50,7 @@ Public Class PageJson
     ''' Each instance gets its own id at construction.
     ''' </summary>
     Private _id As New Guid?(Guid.NewGuid)
-    Public Property Id As Guid? Implements IComponent.Id
+    Public Property Id As Guid? Implements IPage.Id
         Get
             Return _id
         End Get
@@ -63,7 +64,7 @@ Public Class PageJson
         End Set
     End Property
 
-    Public Property ReferenceId As Guid Implements IComponent.ReferenceId
+    Public Property ReferenceId As Guid Implements IPage.ReferenceId
 
 #End Region
 

@@ -9,7 +9,7 @@ Public Class RadioButtonFormControl
             ' Set after MyBase.New so these values override the base defaults.
             Type = 11
             Header = "Optionsfelder"
-            Category = CategoryTypeEnum.DataEntry
+            Category = CategoryTypeEnum.Input
             SetImage = "radio"
             Description = "Mit den Optionsfeldern kann der Benutzer zwischen mehreren Optionen (Möglichkeiten) auswählen. Sie können jede einzelne Option mit einem Zielbaustein verknüpfen. Nach der Auswahl dieser Option durch den Benutzer wird der Zielbaustein direkt angesprungen. "
             ShowOptions = True

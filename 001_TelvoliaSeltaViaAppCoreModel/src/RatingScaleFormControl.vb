@@ -10,7 +10,7 @@ Public Class RatingScaleFormControl
         ' Set after MyBase.New so these values override the base defaults.
         Type = 12
         Header = "Punkteskala"
-        Category = CategoryTypeEnum.DataEntry
+        Category = CategoryTypeEnum.Input
         SetImage = "appbar_thumbs_up"
         Description = "Mit der Punkteskala kann der Benutzer eine Bewertung mittels einer Skala abgeben. Sie können die Zeilen- und die Spaltenüberschriften vorgeben."
         ShowTimeStamp = True

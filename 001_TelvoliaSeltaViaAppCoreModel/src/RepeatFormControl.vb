@@ -10,7 +10,7 @@ Public Class RepeatFormControl
             Type = 13
             Header = "Wiederholung"
             SetImage = "appbar_repeat"
-            Category = CategoryTypeEnum.Structures
+            Category = CategoryTypeEnum.Structur
             Description = "Mit Hilfe der Wiederholung können Bausteine mehrfach hintereinander zur Datenerfassung durchlaufen werden. Dies ist für Erfassungsprozesse von Einheiten mit gleichen Eigenschaften nützlich, z.B. Erfassung von Teilnehmern, Geräteabnahmen, Inventarisierung u.v.m. Sie können die Minimal- und Maximalanzahl der Wiederholungen bestimmen."
         ' Minimum and Maximum bound the number of passes; the default 0 to 10 lets a repeat be
         ' skipped entirely.

@@ -14,8 +14,8 @@ Public Class Report
     ''' </summary>
     Public Sub New()
         Enabled = False
-        ActionType = ReportActionTypeEnum.Feed
-        ActionFormat = ResultFormat.XML
+        ActionType = ReportActionTypeEnum.HttpPost
+        ActionFormat = ResultFormat.Original
         Me.IsDefault = False
     End Sub
     ''' <summary>

@@ -19,14 +19,14 @@ Public Class ResourceJson
 
     Public Event PropertyChanged As System.ComponentModel.PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
 
-    Public Property CreatedAt As DateTimeOffset Implements IComponent.CreatedAt
+    Public Property CreatedAt As DateTimeOffset Implements IResource.CreatedAt
 
-    Public Property DeletedAt As DateTimeOffset? Implements IComponent.DeletedAt
+    Public Property DeletedAt As DateTimeOffset? Implements IResource.DeletedAt
 
-    Public Property ModifiedAt As DateTimeOffset Implements IComponent.ModifiedAt
+    Public Property ModifiedAt As DateTimeOffset Implements IResource.ModifiedAt
     Private _id As New Guid?(Guid.NewGuid)
 
-    Public Property Id As Guid? Implements IComponent.Id
+    Public Property Id As Guid? Implements IResource.Id
         Get
             Return _id
         End Get
@@ -39,5 +39,5 @@ Public Class ResourceJson
         End Set
     End Property
 
-    Public Property ReferenceId As Guid Implements IComponent.ReferenceId
+    Public Property ReferenceId As Guid Implements IResource.ReferenceId
 End Class

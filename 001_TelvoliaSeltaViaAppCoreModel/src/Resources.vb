@@ -2,7 +2,7 @@ Imports System.Drawing.Drawing2D
 Imports System.Drawing.Text
 Imports System.IO
 Imports System.Xml.Serialization
-Imports Telvolia.App.Core.Model
+Imports Telvolia.SeltaVia.App.Core.Model
 
 <XmlType([Namespace]:="https://devops-portal.example/MetaApp")>
 Public Class Resources

@@ -1,4 +1,4 @@
-Imports Telvolia.App.Core.Model
+Imports Telvolia.SeltaVia.App.Core.Model
 
 ''' <summary>
 ''' Outcome of a server operation. It starts as a success with empty error text and empty lists,

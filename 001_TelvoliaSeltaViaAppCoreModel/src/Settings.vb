@@ -1,5 +1,5 @@
 Imports System.Windows.Media.TextFormatting
-Imports Telvolia.App.Core.Model
+Imports Telvolia.SeltaVia.App.Core.Model
 Imports DalnoFen.Interfaces
 Imports Telvolia.SeltaVia.App.Core.Definitions
 

@@ -8,14 +8,14 @@ Public Class TextFormControl
         Type = DalnoFen.Types.FormControlType.Text
         Header = "Beschreibungstext"
         SetImage = "abc"
-        Category = DalnoFen.Types.CategoryTypeEnum.none
+        Category = DalnoFen.Types.CategoryTypeEnum.Display
         Description = "Mit der Beschriftung können Sie einen Text verfassen, der dem Benutzer anzeigt wird. Dieser Baustein eignet sich gut für erklärende Texte: beim Start der App, vor längeren Abschnitten oder zum Schluss, um dem Benutzer zu erklären, was mit seinen Eingaben passieren wird."
         ShowRequired = True
         ShowTimeStamp = False
         UseInPlaceHolder = False
         IsInputField = False
         ShowInReport = True
-        Mode = DalnoFen.Types.TimeMode.always
+        Mode = DalnoFen.Types.TimeMode.None
         ShowReadOnly = False
         CanDataSet = True
         ShowStyling = True

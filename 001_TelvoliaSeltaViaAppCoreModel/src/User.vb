@@ -52,11 +52,11 @@ Public Class User
     End Property
 
 
-    Public Property Address As IAddress
-    Public Property Agb As Boolean
-    Public Property Company As String
-    Public Property Domain As String
-    Public Property Email As String
+    Public Property Address As IAddress Implements IDomainUser.Address
+    Public Property Agb As Boolean Implements IDomainUser.Agb
+    Public Property Company As String Implements IDomainUser.Company
+    Public Property Domain As String Implements IDomainUser.Domain
+    Public Property Email As String Implements IDomainUser.Email
 
     Public ReadOnly Property FullName As String
         Get
@@ -73,15 +73,15 @@ Public Class User
         End Get
     End Property
 
-    Public Property Firstname As String
-    Public Property IpAddress As String
-    Public Property Name As String
-    Public ReadOnly Property Password As String
-    Public Property Phone As String
-    Public Property UserId As String
+    Public Property Firstname As String Implements IDomainUser.Firstname
+    Public Property IpAddress As String Implements IDomainUser.IpAddress
+    Public Property Name As String Implements IDomainUser.Name
+    Public ReadOnly Property Password As String Implements IDomainUser.Password
+    Public Property Phone As String Implements IDomainUser.Phone
+    Public Property UserId As String Implements IDomainUser.UserId
 
     Public ReadOnly Property Username As String Implements IDomainUser.Username
-    Public ReadOnly Property UsernameLabel As String
+    Public ReadOnly Property UsernameLabel As String Implements IDomainUser.UsernameLabel
         Get
             Return Me.Firstname & " " & Me.Name
         End Get
@@ -89,14 +89,22 @@ Public Class User
 
     Public Property UstId As String Implements IDomainUser.UstId
 
-    Public Property CreatedAt As DateTimeOffset Implements IUserEntity.CreatedAt
-    Public Property DeletedAt As DateTimeOffset? Implements IUserEntity.DeletedAt
-    Public Property Id As Guid? Implements IUserEntity.Id
-    Public Property ModifiedAt As DateTimeOffset Implements IUserEntity.ModifiedAt
-    Public Property ReferenceId As Guid Implements IUserEntity.ReferenceId
+    Public Property CreatedAt As DateTimeOffset Implements IDomainUser.CreatedAt
+    Public Property DeletedAt As DateTimeOffset? Implements IDomainUser.DeletedAt
+    Public Property Id As Guid? Implements IDomainUser.Id
+    Public Property ModifiedAt As DateTimeOffset Implements IDomainUser.ModifiedAt
+    Public Property ReferenceId As Guid Implements IDomainUser.ReferenceId
 
-    Public Property BriteNex As IList(Of Guid)
-    Public Property CustomInformation As String
+    Public Property BriteNex As IList(Of Guid) Implements IDomainUser.BriteNex
+    Public Property CustomInformation As String Implements IDomainUser.CustomInformation
+
+    ''' <summary>
+    ''' Stores the login name and password of this user; nothing is checked or sent.
+    ''' </summary>
+    Public Sub SaveCredentials(userName As String, password As String) Implements IDomainUser.SaveCredentials
+        _Username = userName
+        _Password = password
+    End Sub
 
     Public Function Clone() As User
         ' Shallow copy: BriteNex and Address stay shared with the original, so adding to the

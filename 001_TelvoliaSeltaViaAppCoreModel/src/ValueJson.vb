@@ -10,7 +10,7 @@ Public Class ValueJson
     ''' Nothing after deserialization until it is set again.
     ''' </summary>
     <JsonIgnore>
-    Public Property Parent As IFormControl Implements IEntityInterface.Parent
+    Public Property Parent As IFormControl
 
     Private _content As String = ""
     Public Property Content As String Implements DalnoFen.Interfaces.BriteNex.IValue.Content
@@ -79,11 +79,11 @@ Public Class ValueJson
         End Set
     End Property
 
-    Public Property CreatedAt As DateTimeOffset Implements IEntityInterface.CreatedAt
-    Public Property DeletedAt As Nullable(Of DateTimeOffset) Implements IEntityInterface.DeletedAt
+    Public Property CreatedAt As DateTimeOffset Implements IValue.CreatedAt
+    Public Property DeletedAt As Nullable(Of DateTimeOffset) Implements IValue.DeletedAt
 
     Private _id As Guid? = Guid.NewGuid()
-    Public Property Id As Guid? Implements IEntityInterface.Id
+    Public Property Id As Guid? Implements IValue.Id
         Get
             Return _id
         End Get
@@ -97,8 +97,8 @@ Public Class ValueJson
         End Set
     End Property
 
-    Public Property ModifiedAt As DateTimeOffset Implements IEntityInterface.ModifiedAt
-    Public Property ReferenceId As Guid Implements IEntityInterface.ReferenceId
+    Public Property ModifiedAt As DateTimeOffset Implements IValue.ModifiedAt
+    Public Property ReferenceId As Guid Implements IValue.ReferenceId
 
     ''' <summary>
     ''' No initializer, so CustomData starts as Nothing while the other strings start empty.
@@ -147,7 +147,7 @@ Public Class ValueJson
     ''' surface as a LabelStyle change.
     ''' </summary>
     Private WithEvents _label_style As TextStyle
-    Public Property LabelStyle As ITextStyle Implements IStyleable.LabelStyle
+    Public Property LabelStyle As ITextStyle Implements IValue.LabelStyle
         Get
             Return Me._label_style
         End Get

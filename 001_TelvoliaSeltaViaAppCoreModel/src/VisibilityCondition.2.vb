@@ -43,7 +43,7 @@ Partial Public Class VisibilityCondition
             Return _is_uionly
         End Get
     End Property
-    Public Event PropertyChanged(obj As Object, e As PropertyChangedEventArgs) Implements IVisibilityCondition.PropertyChanged, INotifyPropertyChanged.PropertyChanged
+    Public Event PropertyChanged(obj As Object, e As PropertyChangedEventArgs) Implements IVisibilityCondition.PropertyChanged
 
     ''' <summary>
     ''' Each instance gets a fresh Id. ModifiedAt copies CreatedAt, so a new instance starts with

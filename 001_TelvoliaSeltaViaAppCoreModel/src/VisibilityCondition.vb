@@ -35,6 +35,7 @@ Partial Public Class VisibilityCondition
             RaiseEvent ControlChanged(False)
         End Set
     End Property
+    <Newtonsoft.Json.JsonProperty>
     Public Property Conditions() As IList(Of DalnoFen.Interfaces.BriteNex.ICondition) Implements DalnoFen.Interfaces.BriteNex.IVisibilityCondition.Conditions
         Get
             Return _conditions

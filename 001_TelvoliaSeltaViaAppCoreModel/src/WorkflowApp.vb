@@ -60,6 +60,7 @@ Public Class WorkflowApp
 
     Public Property Icon As Byte() Implements ICApp.Icon
 
+    <Newtonsoft.Json.JsonProperty>
     Public Property Layout As ILayout Implements ICApp.Layout
 
     Public Function GetFormControl(formControlId As Guid) As IFormControl Implements ICApp.GetFormControl
@@ -102,6 +103,7 @@ Public Class WorkflowApp
         RaiseEvent PropertyChanged(sender, e)
     End Sub
 
+    <Newtonsoft.Json.JsonProperty>
     Public Property Pages As IList(Of IPage) Implements ICApp.Pages
         Get
             Return _pages
@@ -115,6 +117,7 @@ Public Class WorkflowApp
         End Set
     End Property
 
+    <Newtonsoft.Json.JsonProperty>
     Public Property Resources As IList(Of IResource) Implements ICApp.Resources
         Get
             Return _resources
@@ -222,6 +225,8 @@ Public Class WorkflowApp
 
     Public Property ReferenceId() As Guid Implements ICApp.ReferenceId
 
+    Public Property Service As Object Implements ICApp.Service
+
     Public Property AllowTaskReAssign As Boolean Implements ICApp.AllowTaskReAssign
         Get
             Return _allow_task_reassign
@@ -323,7 +328,7 @@ Public Class WorkflowApp
         ' False. Going through the setters would flag a fresh app as modified.
         _allow_send_with_invalid_data = False
         CreatedAt = DateTimeOffset.Now
-        Layout = New LayoutJson()
+        Layout = New DalnoFen.Models.BriteNex.Layout()
         _log_timestamp = True
         _pages = New ObservableCollection(Of IPage)()
         _resources = New ObservableCollection(Of IResource)()

@@ -102,9 +102,9 @@ Public Class WorkflowAppDesigner
             Select Case Layout.PredefinedDesign
                 Case Design.standard
                     Return "Standardsicht"
-                Case Design.group
+                Case Design.Grouped
                     Return "Gruppensicht"
-                Case Design.professional
+                Case Design.Profi
                     Return "Profisicht"
                 Case Else
                     Return Layout.PredefinedDesign.ToString
@@ -200,7 +200,7 @@ Public Class WorkflowAppDesigner
 
         ' Layout is replaced after the resources are added, so every instance starts with a
         ' fresh LayoutJson.
-        Layout = New LayoutJson
+        Layout = New DalnoFen.Models.BriteNex.Layout
 
         RaiseEvent PagesChanged()
     End Sub
@@ -255,7 +255,7 @@ Public Class WorkflowAppDesigner
                     ' against it exactly and case-sensitively, unlike the duplicate check.
                     If Not list.Contains(fc.InputFieldName) Then list.Add(fc.InputFieldName)
 
-                    If fc.Type = FormControlType.Table Then
+                    If fc.Type = FormControlType.Repeat Then
                         ' Table child controls share the same key space as page controls, so a
                         ' child can collide with a control on any page.
                         For Each f2 As FormControlDesigner In fc.FormControls

@@ -161,7 +161,7 @@ namespace DalnoFen.Models.BriteNex
         public bool IsInputField
         {
             get => _isInputField;
-            private set
+            protected set
             {
                 if (_isInputField == value)
                     return;
@@ -205,7 +205,7 @@ namespace DalnoFen.Models.BriteNex
                 Enum.TryParse(_typeProperty, out FormControlType type);
                 return type;
             }
-            private set
+            protected set
             {
                 // Compares against the parsed Type, not the raw string. Setting the enum's zero
                 // value on a fresh control is therefore a no-op, and Requirements, Category and
@@ -453,7 +453,7 @@ namespace DalnoFen.Models.BriteNex
             }
         }
 
-        public TimeMode Mode
+        public virtual TimeMode Mode
         {
             get => _mode;
             set
@@ -834,7 +834,7 @@ namespace DalnoFen.Models.BriteNex
             }
         }
 
-        public FormulaModeEnum FormulaMode
+        public virtual FormulaModeEnum FormulaMode
 		{
 			get => _formulaMode;
 			set
@@ -1001,7 +1001,7 @@ namespace DalnoFen.Models.BriteNex
         }
 
         [JsonIgnore]
-        public string Description => "not yet implemented.";
+        public string Description { get; protected set; } = "not yet implemented.";
 
         /// <summary>
         /// ModifiedAt is copied from CreatedAt so both start equal. ProofIsChanged is attached only

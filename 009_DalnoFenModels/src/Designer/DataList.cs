@@ -103,6 +103,15 @@ namespace DalnoFen.Models.Designer
         [JsonProperty(ItemConverterType = typeof(JsonInterfaceConverter<IValue, Value>))]
         public IList<IValue> Items { get; } = new ObservableCollection<IValue>();
 
+        [JsonIgnore]
+        public bool IsDemoList { get; set; }
+
+        [JsonIgnore]
+        public bool IsTemplateList { get; set; }
+
+        [JsonIgnore]
+        public bool IsChanged { get; set; }
+
         public DataList()
         {
             // Assigned before the handler is attached, so construction does not bump ModifiedAt,

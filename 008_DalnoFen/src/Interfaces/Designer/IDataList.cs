@@ -21,5 +21,14 @@ namespace DalnoFen.Interfaces.Designer
         /// </summary>
         [JsonProperty]
         string HashValue { get; set; }
+
+        /// <summary>
+        /// Designer state, not serialized: a demo or industry-template list, and unsaved edits.
+        /// </summary>
+        bool IsDemoList { get; set; }
+
+        bool IsTemplateList { get; set; }
+
+        bool IsChanged { get; set; }
     }
 }

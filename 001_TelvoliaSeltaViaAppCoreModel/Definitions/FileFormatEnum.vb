@@ -1,0 +1,7 @@
+''' <summary>
+''' Format name written into ResourceJson.FileFormat.
+''' </summary>
+Public Enum FileFormatEnum
+    BINARY
+    png
+End Enum
