@@ -50,7 +50,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.Commands
                     navigationControllerViewModel.MainViewModel.CommonHelper.WriteToAppCreatorDebugWindow($"Erweitere App \"{navigationControllerViewModel.MainViewModel.IxtaToModel.Name}\"...");
                     navigationControllerViewModel.MainViewModel.TransformerViewModel.TransformerFactoryItem.WriteMappingToTarget(navigationControllerViewModel.MainViewModel.TransformerViewModel.TransformerMapping);
                     navigationControllerViewModel.MainViewModel.CommonHelper.WriteToAppCreatorDebugWindow($"App mit {navigationControllerViewModel.MainViewModel.TransformerViewModel.TransformerMapping.TransformerItems.Where(x => x.IsItemSelected).Count()} Bausteinen erweitert.");
-                    (navigationControllerViewModel.MainViewModel.AppTransformer_UserControlView as TransformerControl).OnIxtaToCreated();
+                    (navigationControllerViewModel.MainViewModel.AppTransformer_UserControlView as Control).OnIxtaToCreated();
                 }
                 else if (navigationControllerViewModel.MainViewModel.TransformSelectorViewModel.SelectedTransformDataModeEnumType == TransformDataModeTypes.IxtaTo_To_SqlTable && navigationControllerViewModel.MainViewModel.CreatorViewModel.IsCreateSqlTableChkBoxChecked)
                 {
@@ -63,7 +63,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.Commands
                     navigationControllerViewModel.MainViewModel.CommonHelper.WriteToAppCreatorDebugWindow($"Erweitere App \"{navigationControllerViewModel.MainViewModel.IxtaToModel.Name}\"...");
                     navigationControllerViewModel.MainViewModel.TransformerViewModel.TransformerFactoryItem.WriteMappingToTarget(navigationControllerViewModel.MainViewModel.TransformerViewModel.TransformerMapping);
                     navigationControllerViewModel.MainViewModel.CommonHelper.WriteToAppCreatorDebugWindow($"App mit {navigationControllerViewModel.MainViewModel.TransformerViewModel.TransformerMapping.TransformerItems.Where(x => x.IsItemSelected).Count()} Bausteinen erweitert.");
-                    (navigationControllerViewModel.MainViewModel.AppTransformer_UserControlView as TransformerControl).OnIxtaToCreated();
+                    (navigationControllerViewModel.MainViewModel.AppTransformer_UserControlView as Control).OnIxtaToCreated();
                 }
 
                 // Result and task mappings can both be created in the same run from the same
@@ -73,14 +73,14 @@ namespace DalnoFen.AppTransformer.Usercontrol.Commands
                     navigationControllerViewModel.MainViewModel.CommonHelper.WriteToAppCreatorDebugWindow("Erstelle Ergebnis-PRIS-Mapping ...");
                     navigationControllerViewModel.MainViewModel.TransformerViewModel.TransformerFactoryItem.CreateFinalPrisMapping(navigationControllerViewModel.MainViewModel.TransformerViewModel.TransformerMapping, navigationControllerViewModel.MainViewModel.IxtaToModel, navigationControllerViewModel.MainViewModel.PRIS_Mapping, DalnoFen.Types.MappingTypes.Result);
                     navigationControllerViewModel.MainViewModel.CommonHelper.WriteToAppCreatorDebugWindow($"Ergebnis-PRIS-Mapping \"{navigationControllerViewModel.MainViewModel.PRIS_Mapping.Name}\" erstellt.");
-                    (navigationControllerViewModel.MainViewModel.AppTransformer_UserControlView as TransformerControl).OnPrisMappingCreated();
+                    (navigationControllerViewModel.MainViewModel.AppTransformer_UserControlView as Control).OnPrisMappingCreated();
                 }
                 if (navigationControllerViewModel.MainViewModel.CreatorViewModel.IsCreateTaskPrisMappingChkBoxChecked)
                 {
                     navigationControllerViewModel.MainViewModel.CommonHelper.WriteToAppCreatorDebugWindow("Erstelle Aufgaben-PRIS-Mapping ...");
                     navigationControllerViewModel.MainViewModel.TransformerViewModel.TransformerFactoryItem.CreateFinalPrisMapping(navigationControllerViewModel.MainViewModel.TransformerViewModel.TransformerMapping, navigationControllerViewModel.MainViewModel.IxtaToModel, navigationControllerViewModel.MainViewModel.PRIS_Mapping, DalnoFen.Types.MappingTypes.Task);
                     navigationControllerViewModel.MainViewModel.CommonHelper.WriteToAppCreatorDebugWindow($"Aufgaben-PRIS-Mapping \"{navigationControllerViewModel.MainViewModel.PRIS_Mapping.Name}\" erstellt.");
-                    (navigationControllerViewModel.MainViewModel.AppTransformer_UserControlView as TransformerControl).OnPrisMappingCreated();
+                    (navigationControllerViewModel.MainViewModel.AppTransformer_UserControlView as Control).OnPrisMappingCreated();
                 }
 
                 // Cleared only after every step succeeds; on an exception the button stays enabled

@@ -196,7 +196,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
             try
             {
                 string machineName = Environment.MachineName;
-                DataTable sqlServerInstances = SqlDataSourceEnumerator.Instance.GetDataSources();
+                DataTable sqlServerInstances = Microsoft.Data.Sql.SqlDataSourceEnumerator.Instance.GetDataSources();
                 for (int i = 0; i < sqlServerInstances.Rows.Count; i++)
                 {
                     if (machineName == sqlServerInstances.Rows[i]["ServerName"].ToString())
@@ -297,7 +297,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
             if (isValid)
             {
                 mainViewModel.DatabaseViewModel.ConnectionStringIsValid = true;
-                _ = mainViewModel.CommonHelper.IsDatabaseOrganice();
+                mainViewModel.CommonHelper.IsDatabaseOrganice();
             }
             else
             {

@@ -81,37 +81,36 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
                         {
                             // The message is queued on the UI thread, and this method does not
                             // wait for it to close.
-                            Application.Current.Dispatcher.BeginInvoke(new Action(() =>
-                            {
-                                MessageBox.Show(Window.GetWindow(mainViewModel.AppTransformer_UserControl), "Die URL beinhaltet keine Eingabeelemente, die verarbeitet werden können.\nBitte geben Sie eine andere URL ein.", "Auto-Creator", MessageBoxButton.OK, MessageBoxImage.Error);
-                            }));
+                            ShowError("Die URL beinhaltet keine Eingabeelemente, die verarbeitet werden können.\nBitte geben Sie eine andere URL ein.");
                         }
                     }
                     else
                     {
-                        Application.Current.Dispatcher.BeginInvoke(new Action(() =>
-                        {
-                            MessageBox.Show(Window.GetWindow(mainViewModel.AppTransformer_UserControl), "Erstellung des HTML Dokumentes nicht möglich.", "Auto-Creator", MessageBoxButton.OK, MessageBoxImage.Error);
-                        }));
+                        ShowError("Erstellung des HTML Dokumentes nicht möglich.");
                     }
                 }
                 else
                 {
-                    Application.Current.Dispatcher.BeginInvoke(new Action(() =>
-                    {
-                        MessageBox.Show(Window.GetWindow(mainViewModel.AppTransformer_UserControl), "Die URL ist ungültig.\nBitte geben Sie eine andere URL ein.", "Auto-Creator", MessageBoxButton.OK, MessageBoxImage.Error);
-                    }));
+                    ShowError("Die URL ist ungültig.\nBitte geben Sie eine andere URL ein.");
                 }
             }
             catch (Exception ex)
             {
                 // Any load or parse failure shows the exception text and is not propagated.
-                Application.Current.Dispatcher.BeginInvoke(new Action(() =>
-                {
-                    MessageBox.Show(Window.GetWindow(mainViewModel.AppTransformer_UserControl), ex.Message, "Auto-Creator",
-                                    MessageBoxButton.OK, MessageBoxImage.Error);
-                }));
+                ShowError(ex.Message);
             }
+        }
+
+        /// <summary>
+        /// The message is queued on the UI thread, owned by the window of the control, and the
+        /// caller does not wait for it to close.
+        /// </summary>
+        private void ShowError(string message)
+        {
+            Application.Current.Dispatcher.BeginInvoke(new Action(() =>
+            {
+                MessageBox.Show(Window.GetWindow(mainViewModel.AppTransformer_UserControl), message, "Auto-Creator", MessageBoxButton.OK, MessageBoxImage.Error);
+            }));
         }
 
         /// <summary>

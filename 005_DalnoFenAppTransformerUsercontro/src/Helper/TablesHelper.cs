@@ -40,9 +40,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
             foreach (var formControlDeep in formControlsDeep)
             {
                 if (
-                    formControlDeep.Type == FormControlType.ReadOnlyListComboBox
-                    || formControlDeep.Type == FormControlType.StaticListComboBox
-                    || formControlDeep.Type == FormControlType.CheckBox)
+                    formControlDeep.Type == FormControlType.DataSet
+                    || formControlDeep.Type == FormControlType.Options
+                    || formControlDeep.Type == FormControlType.Checkbox)
                 {
                     pRISMapping.Tables.Add(new Table
                     {
@@ -53,7 +53,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
 
                 // Not an else branch, but the control types are exclusive, so each control adds at
                 // most one table here.
-                if (formControlDeep.Type == FormControlType.TableControl)
+                if (formControlDeep.Type == FormControlType.Repeat)
                 {
                     pRISMapping.Tables.Add(new Table
                     {
@@ -66,9 +66,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
                     foreach (IFormControl inRepeatFormControl in formControlDeep.FormControls)
                     {
                         if (
-                            inRepeatFormControl.Type == FormControlType.ReadOnlyListComboBox
-                            || inRepeatFormControl.Type == FormControlType.StaticListComboBox
-                            || inRepeatFormControl.Type == FormControlType.CheckBox)
+                            inRepeatFormControl.Type == FormControlType.DataSet
+                            || inRepeatFormControl.Type == FormControlType.Options
+                            || inRepeatFormControl.Type == FormControlType.Checkbox)
                         {
                             pRISMapping.Tables.Add(new Table
                             {

@@ -66,9 +66,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
                 // List fields can hold several values, so each gets its own child table keyed back
                 // to the main table instead of a column in it.
                 if (
-                    formControlDeep.Type == FormControlType.ReadOnlyListComboBox
-                    || formControlDeep.Type == FormControlType.StaticListComboBox
-                    || formControlDeep.Type == FormControlType.CheckBox)
+                    formControlDeep.Type == FormControlType.DataSet
+                    || formControlDeep.Type == FormControlType.Options
+                    || formControlDeep.Type == FormControlType.Checkbox)
                 {
                     var multiInputControlTableName =
                         $"{ixtaToName_MainTableName}_{mainViewModel.TransformerHelper.SanitizeSqlFieldName(formControlDeep.InputFieldName)}";
@@ -95,7 +95,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
                         DetailTable = multiInputControlTableName
                     });
                 }
-                else if (formControlDeep.Type == FormControlType.TableControl)
+                else if (formControlDeep.Type == FormControlType.Repeat)
                 {
                     // A repeating section gets its own table but no map item of its own; only its
                     // inner controls are mapped.
@@ -118,9 +118,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
                     foreach (FormControl inRepeatFormControl in formControlDeep.FormControls)
                     {
                         if (
-                            inRepeatFormControl.Type == FormControlType.ReadOnlyListComboBox
-                            || inRepeatFormControl.Type == FormControlType.StaticListComboBox
-                            || inRepeatFormControl.Type == FormControlType.CheckBox)
+                            inRepeatFormControl.Type == FormControlType.DataSet
+                            || inRepeatFormControl.Type == FormControlType.Options
+                            || inRepeatFormControl.Type == FormControlType.Checkbox)
                         {
                             // Nested list tables join the app, section and field names, e.g.
                             // "Orders_Lines_Tags", and reference the section table rather than the
@@ -235,9 +235,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
             foreach (var formControlDeep in formControlsDeep)
             {
                 if (
-                    formControlDeep.Type == FormControlType.ReadOnlyListComboBox
-                    || formControlDeep.Type == FormControlType.StaticListComboBox
-                    || formControlDeep.Type == FormControlType.CheckBox)
+                    formControlDeep.Type == FormControlType.DataSet
+                    || formControlDeep.Type == FormControlType.Options
+                    || formControlDeep.Type == FormControlType.Checkbox)
                 {
                     var multiInputControlTableName =
                         $"{ixtaToName_MainTableName}_{mainViewModel.TransformerHelper.SanitizeSqlFieldName(formControlDeep.InputFieldName)}";
@@ -272,7 +272,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
                             MasterTable = ixtaToName_MainTableName, DetailTable = multiInputControlTableName
                         });
                 }
-                else if (formControlDeep.Type == FormControlType.TableControl)
+                else if (formControlDeep.Type == FormControlType.Repeat)
                 {
                     var repeatControlTableName =
                         $"{ixtaToName_MainTableName}_{mainViewModel.TransformerHelper.SanitizeSqlFieldName(formControlDeep.InputFieldName)}";
@@ -303,9 +303,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
                             (FormControl)inRepeatingFormControlItem;
 
                         if (
-                            inRepeatingFormControl.Type == FormControlType.ReadOnlyListComboBox
-                            || inRepeatingFormControl.Type == FormControlType.StaticListComboBox
-                            || inRepeatingFormControl.Type == FormControlType.CheckBox)
+                            inRepeatingFormControl.Type == FormControlType.DataSet
+                            || inRepeatingFormControl.Type == FormControlType.Options
+                            || inRepeatingFormControl.Type == FormControlType.Checkbox)
                         {
                             var multiInputControlInRepeatControlTableName =
                                 $"{ixtaToName_MainTableName}_{mainViewModel.TransformerHelper.SanitizeSqlFieldName(formControlDeep.InputFieldName)}_{mainViewModel.TransformerHelper.SanitizeSqlFieldName(inRepeatingFormControl.InputFieldName)}";
@@ -431,9 +431,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
             foreach (var formControlDeep in ixtaToFormControlsDeep)
             {
                 if (
-                    formControlDeep.Type == FormControlType.ReadOnlyListComboBox
-                    || formControlDeep.Type == FormControlType.StaticListComboBox
-                    || formControlDeep.Type == FormControlType.CheckBox)
+                    formControlDeep.Type == FormControlType.DataSet
+                    || formControlDeep.Type == FormControlType.Options
+                    || formControlDeep.Type == FormControlType.Checkbox)
                 {
                     if (pRISMapping_MapItems.Any(m =>
                         m.SourceName == mainViewModel.TransformerHelper
@@ -478,7 +478,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
                         }
                     }
                 }
-                else if (formControlDeep.Type == FormControlType.TableControl)
+                else if (formControlDeep.Type == FormControlType.Repeat)
                 {
                     var repeatControlTableName =
                         $"{ixtaToName_MainTableName}_{mainViewModel.TransformerHelper.SanitizeSqlFieldName(formControlDeep.InputFieldName)}";
@@ -488,9 +488,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
                         var inRepeatFormControl = (FormControl)inRepeatFormControlItem;
 
                         if (
-                            inRepeatFormControl.Type == FormControlType.ReadOnlyListComboBox
-                            || inRepeatFormControl.Type == FormControlType.StaticListComboBox
-                            || inRepeatFormControl.Type == FormControlType.CheckBox)
+                            inRepeatFormControl.Type == FormControlType.DataSet
+                            || inRepeatFormControl.Type == FormControlType.Options
+                            || inRepeatFormControl.Type == FormControlType.Checkbox)
                         {
                             // check if map item (col) exists in table; if map item exists
                             if (pRISMapping_MapItems.Any(m =>

@@ -1,7 +1,7 @@
 using DalnoFen.AppTransformer.Usercontrol.Helper;
 using DalnoFen.AppTransformer.Usercontrol.TransformHelper;
 using DalnoFen.AppTransformer.Usercontrol.Commands;
-using DalnoFen.Interfaces.Interfaces;
+using DalnoFen.Interfaces;
 using DalnoFen.Models.BriteNex;
 using DalnoFen.Models.Pris;
 using System;

@@ -235,7 +235,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
             {
                 // Only horizontal repetitions with children are handled; child items are found by
                 // matching FormControlName to the child's InputFieldName.
-                if (formControl.Type == DalnoFen.Types.FormControlType.RepetitionHorizontal && formControl.FormControls != null) // If form controls is a repeat form control and has subform controls ...
+                if (formControl.Type == DalnoFen.Types.FormControlType.Repeat && formControl.FormControls != null) // If form controls is a repeat form control and has subform controls ...
                 {
                     foreach (var repetitionFormControl in formControl.FormControls) // For each child control in the parent repeat form control ...
                     {
@@ -972,8 +972,8 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
 
             switch (mappingType)
             {
-                case DalnoFen.Types.MappingTypes.Standard:
-                    pRISMapping.MappingType = DalnoFen.Types.MappingTypes.Standard;
+                case DalnoFen.Types.MappingTypes.Result:
+                    pRISMapping.MappingType = DalnoFen.Types.MappingTypes.Result;
                     pRISMapping.IsTaskMapping = false;
                     pRISMapping.TaskMapping = new TaskMapping();
                     // The timestamp format ddMMyyyy-HHmmss makes generated names unique per
@@ -989,7 +989,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                 default:
                     // Other types leave the name, the task flag and TaskMapping untouched, so the
                     // task block below is skipped.
-                    pRISMapping.MappingType = DalnoFen.Types.MappingTypes.Standard;
+                    pRISMapping.MappingType = DalnoFen.Types.MappingTypes.Result;
                     break;
             }
             #endregion
@@ -1218,21 +1218,21 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                 pRISMapping.TaskMapping.TaskProperties.Add(new TaskProperty
                 {
                     Field = "TaskSubject",
-                    Name = TaskPropertiesEnum.Subject
+                    Name = TaskPropertiesEnum.Name
                 });
            
             
                 pRISMapping.TaskMapping.TaskProperties.Add(new TaskProperty
                 {
                     Field = "TaskDeadline ",
-                    Name = TaskPropertiesEnum.Deadline
+                    Name = TaskPropertiesEnum.DeadLine
                 });
          
       
                 pRISMapping.TaskMapping.TaskProperties.Add(new TaskProperty
                 {
                     Field = "TaskUser ",
-                    Name = TaskPropertiesEnum.LoginName
+                    Name = TaskPropertiesEnum.User
                 });
           
 

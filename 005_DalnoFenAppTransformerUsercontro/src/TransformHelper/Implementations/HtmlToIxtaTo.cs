@@ -114,9 +114,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                         switch (transformerItem.FormControlType)
                         {
                             case Enumerations.Enumerations.FormControlTypesExtended.Zahlenfeld_ganzzahlig:
-                                newFormControl = new FormControl(FormControlType.TextBox);
+                                newFormControl = new FormControl(FormControlType.Textbox);
                                 newFormControl.LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp;
-                                newFormControl.TextMode = TextboxMode.Number;
+                                newFormControl.TextMode = TextboxMode.IsNumeric;
                                 newFormControl.InputFieldName = transformerItem.FormControlName;
                                 newFormControl.Label = transformerItem.FormControlLabel;
                                 newFormControl.Title = transformerItem.FormControlLabel;
@@ -140,9 +140,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 break;
 
                             case Enumerations.Enumerations.FormControlTypesExtended.Zahlenfeld_dezimal:
-                                newFormControl = new FormControl(FormControlType.TextBox);
+                                newFormControl = new FormControl(FormControlType.Textbox);
                                 newFormControl.LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp;
-                                newFormControl.TextMode = TextboxMode.DecimalNumber;
+                                newFormControl.TextMode = TextboxMode.IsDouble;
                                 newFormControl.InputFieldName = transformerItem.FormControlName;
                                 newFormControl.Label = transformerItem.FormControlLabel;
                                 newFormControl.Title = transformerItem.FormControlLabel;
@@ -164,7 +164,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                             case Enumerations.Enumerations.FormControlTypesExtended.Datumserfassung:
                                 newFormControl = new FormControl(FormControlType.DateTime);
                                 newFormControl.LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp;
-                                newFormControl.Mode = TimeMode.DateOnly;
+                                newFormControl.Mode = TimeMode.Date;
                                 newFormControl.InputFieldName = transformerItem.FormControlName;
                                 newFormControl.Label = transformerItem.FormControlLabel;
                                 newFormControl.Title = transformerItem.FormControlLabel;
@@ -174,7 +174,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                             case Enumerations.Enumerations.FormControlTypesExtended.Zeiterfassung:
                                 newFormControl = new FormControl(FormControlType.DateTime);
                                 newFormControl.LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp;
-                                newFormControl.Mode = TimeMode.TimeOnly;
+                                newFormControl.Mode = TimeMode.Time;
                                 newFormControl.InputFieldName = transformerItem.FormControlName;
                                 newFormControl.Label = transformerItem.FormControlLabel;
                                 newFormControl.Title = transformerItem.FormControlLabel;
@@ -192,9 +192,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 break;
 
                             case Enumerations.Enumerations.FormControlTypesExtended.Textfeld_einzeilig:
-                                newFormControl = new FormControl(FormControlType.TextBox);
+                                newFormControl = new FormControl(FormControlType.Textbox);
                                 newFormControl.LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp;
-                                newFormControl.TextMode = TextboxMode.SingleLine;
+                                newFormControl.TextMode = TextboxMode.IsSingleLine;
                                 newFormControl.InputFieldName = transformerItem.FormControlName;
                                 newFormControl.Label = transformerItem.FormControlLabel;
                                 newFormControl.Title = transformerItem.FormControlLabel;
@@ -203,9 +203,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 break;
 
                             case Enumerations.Enumerations.FormControlTypesExtended.Textfeld_mehrzeilig:
-                                newFormControl = new FormControl(FormControlType.TextBox);
+                                newFormControl = new FormControl(FormControlType.Textbox);
                                 newFormControl.LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp;
-                                newFormControl.TextMode = TextboxMode.MultipleLines;
+                                newFormControl.TextMode = TextboxMode.IsMultiLine;
                                 newFormControl.InputFieldName = transformerItem.FormControlName;
                                 newFormControl.Label = transformerItem.FormControlLabel;
                                 newFormControl.Title = transformerItem.FormControlLabel;
@@ -214,9 +214,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 break;
 
                             case Enumerations.Enumerations.FormControlTypesExtended.Telefonnummernfeld:
-                                newFormControl = new FormControl(FormControlType.TextBox);
+                                newFormControl = new FormControl(FormControlType.Textbox);
                                 newFormControl.LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp;
-                                newFormControl.TextMode = TextboxMode.Phone;
+                                newFormControl.TextMode = TextboxMode.IsPhoneNumber;
                                 newFormControl.InputFieldName = transformerItem.FormControlName;
                                 newFormControl.Label = transformerItem.FormControlLabel;
                                 newFormControl.Title = transformerItem.FormControlLabel;
@@ -225,9 +225,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 break;
 
                             case Enumerations.Enumerations.FormControlTypesExtended.EMailfeld:
-                                newFormControl = new FormControl(FormControlType.TextBox);
+                                newFormControl = new FormControl(FormControlType.Textbox);
                                 newFormControl.LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp;
-                                newFormControl.TextMode = TextboxMode.Email;
+                                newFormControl.TextMode = TextboxMode.IsMailInput;
                                 newFormControl.InputFieldName = transformerItem.FormControlName;
                                 newFormControl.Label = transformerItem.FormControlLabel;
                                 newFormControl.Title = transformerItem.FormControlLabel;
@@ -236,7 +236,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 break;
 
                             case Enumerations.Enumerations.FormControlTypesExtended.Kontrollkästchen:
-                                newFormControl = new FormControl(FormControlType.CheckboxList);
+                                newFormControl = new FormControl(FormControlType.Checkbox);
                                 newFormControl.LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp;
                                 newFormControl.InputFieldName = transformerItem.FormControlName;
                                 newFormControl.Label = transformerItem.FormControlLabel;
@@ -251,7 +251,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 break;
 
                             case Enumerations.Enumerations.FormControlTypesExtended.Auswahlliste:
-                                newFormControl = new FormControl(FormControlType.Dropdown);
+                                newFormControl = new FormControl(FormControlType.Options);
                                 newFormControl.LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp;
                                 newFormControl.InputFieldName = transformerItem.FormControlName;
                                 newFormControl.Label = transformerItem.FormControlLabel;
@@ -265,7 +265,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 break;
 
                             case Enumerations.Enumerations.FormControlTypesExtended.Optionsfelder:
-                                newFormControl = new FormControl(FormControlType.RadioButtonList);
+                                newFormControl = new FormControl(FormControlType.RadioButton);
                                 newFormControl.LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp;
                                 newFormControl.InputFieldName = transformerItem.FormControlName;
                                 newFormControl.Label = transformerItem.FormControlLabel;
@@ -299,7 +299,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
 
                         switch (this.mainViewModel.IxtaToModel.Layout.PredefinedDesign)
                         {
-                            case Design.Free:
+                            case Design.Grouped:
                                 // A control with an empty InputFieldName is not placed, in either
                                 // design.
                                 if (newFormControl != null && !string.IsNullOrEmpty(newFormControl.InputFieldName))
@@ -314,14 +314,14 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                     // In the free design each field gets its own page. The page's
                                     // only content is a horizontal line, and the field is nested
                                     // inside that line.
-                                    formControls.Content.Add(new FormControl(FormControlType.HorizontalLine));
+                                    formControls.Content.Add(new FormControl(FormControlType.Separator));
                                     formControls.Content.First().FormControls.Add(newFormControl);
 
                                     this.mainViewModel.IxtaToModel.Pages.Add(formControls);
                                 }
                                 break;
 
-                            case Design.Predefined:
+                            case Design.Standard:
                                 if (newFormControl != null && !string.IsNullOrEmpty(newFormControl.InputFieldName))
                                 {
                                     if (this.mainViewModel.IxtaToModel.Pages.Count == 0)
@@ -340,7 +340,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                     // repeated runs reuse it while it stays last.
                                     if (this.mainViewModel.IxtaToModel.Pages.First().Content.Count == 0 || this.mainViewModel.IxtaToModel.Pages.First().Content.Last().Title != "App-Creator")
                                     {
-                                        this.mainViewModel.IxtaToModel.Pages.First().Content.Add(new FormControl(FormControlType.HorizontalLine)
+                                        this.mainViewModel.IxtaToModel.Pages.First().Content.Add(new FormControl(FormControlType.Separator)
                                         {
                                             Title = "App-Creator",
                                             Id = Guid.NewGuid(),
@@ -351,7 +351,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                     // If the first page starts with an untitled, empty horizontal
                                     // line, it is marked deleted by setting DeletedAt rather than
                                     // being removed, so the page keeps no empty leading section.
-                                    if (this.mainViewModel.IxtaToModel.Pages.First().Content.First().Title != "App-Creator" && this.mainViewModel.IxtaToModel.Pages.First().Content.First().Type == FormControlType.HorizontalLine && this.mainViewModel.IxtaToModel.Pages.First().Content.First().FormControls.Count == 0)
+                                    if (this.mainViewModel.IxtaToModel.Pages.First().Content.First().Title != "App-Creator" && this.mainViewModel.IxtaToModel.Pages.First().Content.First().Type == FormControlType.Separator && this.mainViewModel.IxtaToModel.Pages.First().Content.First().FormControls.Count == 0)
                                     {
                                         this.mainViewModel.IxtaToModel.Pages.First().Content.First().DeletedAt = DateTimeOffset.Now;
                                     }

@@ -41,16 +41,16 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
 
             switch (mappingType)
             {
-                case MappingTypes.ResultMapping:
-                    pRISMapping.MappingType = MappingTypes.ResultMapping;
+                case MappingTypes.Result:
+                    pRISMapping.MappingType = MappingTypes.Result;
                     pRISMapping.IsTaskMapping = false;
                     // The timestamp gives a name that is unique to the second, for example
                     // "Ergebnis-Mapping_Auto-Creator_05032024-142501". Two mappings created within
                     // the same second would share a name.
                     pRISMapping.Name = string.Format("Ergebnis-Mapping_Auto-Creator_{0}", DateTime.Now.ToString("ddMMyyyy-HHmmss"));
                     break;
-                case MappingTypes.TaskMapping:
-                    pRISMapping.MappingType = MappingTypes.TaskMapping;
+                case MappingTypes.Task:
+                    pRISMapping.MappingType = MappingTypes.Task;
                     pRISMapping.IsTaskMapping = true;
                     // Only task mappings get a TaskMapping object, and IsTaskMapping follows the
                     // mapping type.
@@ -60,7 +60,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                 // Any other mapping type is stored as a result mapping. Name, IsTaskMapping and
                 // TaskMapping are left as they were.
                 default:
-                    pRISMapping.MappingType = MappingTypes.ResultMapping;
+                    pRISMapping.MappingType = MappingTypes.Result;
                     break;
             }
 
@@ -319,10 +319,10 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                         switch (transformerItem.FormControlType)
                         {
                             case FormControlTypesExtended.Zahlenfeld_ganzzahlig:
-                                formControl = new FormControl(FormControlType.NumberField)
+                                formControl = new FormControl(FormControlType.Textbox)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
-                                    TextMode = TextboxMode.Integer,
+                                    TextMode = TextboxMode.IsNumeric,
                                     InputFieldName = transformerItem.FormControlName,
                                     Label = transformerItem.FormControlName,
                                     Title = transformerItem.FormControlName,
@@ -350,10 +350,10 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 }
                                 break;
                             case FormControlTypesExtended.Zahlenfeld_dezimal:
-                                formControl = new FormControl(FormControlType.NumberField)
+                                formControl = new FormControl(FormControlType.Textbox)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
-                                    TextMode = TextboxMode.Decimal,
+                                    TextMode = TextboxMode.IsDouble,
                                     InputFieldName = transformerItem.FormControlName,
                                     Label = transformerItem.FormControlName,
                                     Title = transformerItem.FormControlName,
@@ -385,7 +385,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 }
                                 break;
                             case FormControlTypesExtended.Datumserfassung:
-                                formControl = new FormControl(FormControlType.DateTimeField)
+                                formControl = new FormControl(FormControlType.DateTime)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
                                     Mode = TimeMode.Date,
@@ -396,7 +396,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 };
                                 break;
                             case FormControlTypesExtended.Datums_Zeiterfassung:
-                                formControl = new FormControl(FormControlType.DateTimeField)
+                                formControl = new FormControl(FormControlType.DateTime)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
                                     Mode = TimeMode.DateTime,
@@ -407,7 +407,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 };
                                 break;
                             case FormControlTypesExtended.Zeiterfassung:
-                                formControl = new FormControl(FormControlType.DateTimeField)
+                                formControl = new FormControl(FormControlType.DateTime)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
                                     Mode = TimeMode.Time,
@@ -418,10 +418,10 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 };
                                 break;
                             case FormControlTypesExtended.Textfeld_einzeilig:
-                                formControl = new FormControl(FormControlType.NumberField)
+                                formControl = new FormControl(FormControlType.Textbox)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
-                                    TextMode = TextboxMode.Default,
+                                    TextMode = TextboxMode.IsSingleLine,
                                     InputFieldName = transformerItem.FormControlName,
                                     Label = transformerItem.FormControlName,
                                     Title = transformerItem.FormControlName,
@@ -430,10 +430,10 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 };
                                 break;
                             case FormControlTypesExtended.Textfeld_mehrzeilig:
-                                formControl = new FormControl(FormControlType.NumberField)
+                                formControl = new FormControl(FormControlType.Textbox)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
-                                    TextMode = TextboxMode.Multiline,
+                                    TextMode = TextboxMode.IsMultiLine,
                                     InputFieldName = transformerItem.FormControlName,
                                     Label = transformerItem.FormControlName,
                                     Title = transformerItem.FormControlName,
@@ -442,10 +442,10 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 };
                                 break;
                             case FormControlTypesExtended.Textfeld_nurZiffern:
-                                formControl = new FormControl(FormControlType.NumberField)
+                                formControl = new FormControl(FormControlType.Textbox)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
-                                    TextMode = TextboxMode.Digits,
+                                    TextMode = TextboxMode.IsNumber,
                                     InputFieldName = transformerItem.FormControlName,
                                     Label = transformerItem.FormControlName,
                                     Title = transformerItem.FormControlName,
@@ -454,10 +454,10 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 };
                                 break;
                             case FormControlTypesExtended.Textfeld_nurGrossbuchstaben:
-                                formControl = new FormControl(FormControlType.NumberField)
+                                formControl = new FormControl(FormControlType.Textbox)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
-                                    TextMode = TextboxMode.Capitalize,
+                                    TextMode = TextboxMode.IsCapsOnly,
                                     InputFieldName = transformerItem.FormControlName,
                                     Label = transformerItem.FormControlName,
                                     Title = transformerItem.FormControlName,
@@ -466,10 +466,10 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 };
                                 break;
                             case FormControlTypesExtended.Telefonnummernfeld:
-                                formControl = new FormControl(FormControlType.NumberField)
+                                formControl = new FormControl(FormControlType.Textbox)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
-                                    TextMode = TextboxMode.Phone,
+                                    TextMode = TextboxMode.IsPhoneNumber,
                                     InputFieldName = transformerItem.FormControlName,
                                     Label = transformerItem.FormControlName,
                                     Title = transformerItem.FormControlName,
@@ -478,10 +478,10 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 };
                                 break;
                             case FormControlTypesExtended.EMailfeld:
-                                formControl = new FormControl(FormControlType.NumberField)
+                                formControl = new FormControl(FormControlType.Textbox)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
-                                    TextMode = TextboxMode.Email,
+                                    TextMode = TextboxMode.IsMailInput,
                                     InputFieldName = transformerItem.FormControlName,
                                     Label = transformerItem.FormControlName,
                                     Title = transformerItem.FormControlName,
@@ -490,7 +490,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 };
                                 break;
                             case FormControlTypesExtended.Dokument:
-                                formControl = new FormControl(FormControlType.ImageField)
+                                formControl = new FormControl(FormControlType.Document)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
                                     InputFieldName = transformerItem.FormControlName,
@@ -500,7 +500,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 };
                                 break;
                             case FormControlTypesExtended.Kontrollkästchen:
-                                formControl = new FormControl(FormControlType.CheckboxField)
+                                formControl = new FormControl(FormControlType.Checkbox)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
                                     InputFieldName = transformerItem.FormControlName,
@@ -514,7 +514,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 formControl.Values.Add(new Value { Text = transformerItem.FormControlName, Content = transformerItem.FormControlName });
                                 break;
                             case FormControlTypesExtended.Optionsfelder:
-                                formControl = new FormControl(FormControlType.RadiobuttonField)
+                                formControl = new FormControl(FormControlType.RadioButton)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
                                     InputFieldName = transformerItem.FormControlName,
@@ -524,7 +524,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 };
                                 break;
                             case FormControlTypesExtended.Auswahlliste:
-                                formControl = new FormControl(FormControlType.Dropdown)
+                                formControl = new FormControl(FormControlType.Options)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
                                     InputFieldName = transformerItem.FormControlName,
@@ -534,7 +534,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 };
                                 break;
                             case FormControlTypesExtended.Barcode_QRCode:
-                                formControl = new FormControl(FormControlType.BarcodeField)
+                                formControl = new FormControl(FormControlType.Barcode)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
                                     InputFieldName = transformerItem.FormControlName,
@@ -564,7 +564,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 };
                                 break;
                             case FormControlTypesExtended.Foto:
-                                formControl = new FormControl(FormControlType.Photo)
+                                formControl = new FormControl(FormControlType.Camera)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
                                     InputFieldName = transformerItem.FormControlName,
@@ -574,7 +574,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 };
                                 break;
                             case FormControlTypesExtended.Unterschrift:
-                                formControl = new FormControl(FormControlType.SignatureCapture)
+                                formControl = new FormControl(FormControlType.Signature)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
                                     InputFieldName = transformerItem.FormControlName,
@@ -594,7 +594,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 };
                                 break;
                             case FormControlTypesExtended.GPS_Koordinaten:
-                                formControl = new FormControl(FormControlType.GPSCoordinates)
+                                formControl = new FormControl(FormControlType.Gps)
                                 {
                                     LogTimestamp = mainViewModel.IxtaToModel.LogTimestamp,
                                     InputFieldName = transformerItem.FormControlName,
@@ -613,7 +613,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                         {
                             // With no predefined design, each field gets its own page, titled
                             // after the field and holding one section with that single control.
-                            case Design.Unset:
+                            case Design.None:
                                 // The control is only placed on a page when it has an input field
                                 // name. A type the switch does not handle leaves the previous
                                 // item's control in formControl.
@@ -623,7 +623,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                     page.Id = Guid.NewGuid();
                                     page.ReferenceId = Guid.Parse("99999999-9999-9999-9999-999999999999");
                                     page.Title = transformerItem.FormControlName;
-                                    var section = new FormControl(FormControlType.Section);
+                                    var section = new FormControl(FormControlType.Separator);
                                     section.Id = Guid.NewGuid();
                                     section.ReferenceId = Guid.Parse("99999999-9999-9999-9999-999999999999");
                                     page.Content.Add(section);
@@ -632,8 +632,8 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                     mainViewModel.IxtaToModel.Pages.Add(page);
                                 }
                                 break;
-                            case Design.OnePage:
-                            case Design.MenuSearch:
+                            case Design.Standard:
+                            case Design.Profi:
                                 if (formControl != null && !string.IsNullOrEmpty(formControl.InputFieldName))
                                 {
                                     // OnePage and MenuSearch put every field on a single first
@@ -650,7 +650,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                     // than creating one section per field.
                                     if (mainViewModel.IxtaToModel.Pages.First().Content.Count == 0 || mainViewModel.IxtaToModel.Pages.First().Content.Last().Title != "App-Creator")
                                     {
-                                        mainViewModel.IxtaToModel.Pages.First().Content.Add(new FormControl(FormControlType.Section)
+                                        mainViewModel.IxtaToModel.Pages.First().Content.Add(new FormControl(FormControlType.Separator)
                                         {
                                             Title = "App-Creator",
                                             Id = Guid.NewGuid(),
@@ -662,7 +662,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                     // marked deleted through ISyncable.DeletedAt rather than
                                     // removed from the list. It is skipped when that first section
                                     // is the "App-Creator" section itself.
-                                    if (mainViewModel.IxtaToModel.Pages.First().Content.First().Title != "App-Creator" && (mainViewModel.IxtaToModel.Pages.First().Content.First().Type == FormControlType.Section && mainViewModel.IxtaToModel.Pages.First().Content.First().FormControls.Count == 0))
+                                    if (mainViewModel.IxtaToModel.Pages.First().Content.First().Title != "App-Creator" && (mainViewModel.IxtaToModel.Pages.First().Content.First().Type == FormControlType.Separator && mainViewModel.IxtaToModel.Pages.First().Content.First().FormControls.Count == 0))
                                     {
                                         ((ISyncable)mainViewModel.IxtaToModel.Pages.First().Content.First()).DeletedAt = DateTimeOffset.Now;
                                     }

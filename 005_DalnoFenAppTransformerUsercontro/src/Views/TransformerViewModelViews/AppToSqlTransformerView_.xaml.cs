@@ -24,5 +24,25 @@ namespace DalnoFen.AppTransformer.Usercontrol.Views.TransformerViewModelViews
             (this.DataContext as TransformerViewModel).MainViewModel.CommonHelper.SetCmbBoxToEditMode(sender, e);
 
         }
+    
+
+        /// <summary>
+        /// Hands the selected row to the view model, which loads the choice lists for it.
+        /// </summary>
+        private void TransformerDataGrid_SelectionChanged(object sender, SelectionChangedEventArgs e)
+        {
+            if (e.OriginalSource == TransformerDataGrid)
+            {
+                (this.DataContext as TransformerViewModel).TransformDataGridSelectionChangedCommand.Execute(TransformerDataGrid.SelectedItem);
+            }
+        }
+
+        /// <summary>
+        /// A row's table changed: its multi-field controls get their columns for that table.
+        /// </summary>
+        private void TableNameCmbBox_SelectionChanged(object sender, SelectionChangedEventArgs e)
+        {
+            (this.DataContext as TransformerViewModel).TransformDataGridTableNameSelectionChangedCommand.Execute((sender as FrameworkElement).DataContext);
+        }
     }
 }

@@ -1,0 +1,40 @@
+using DalnoFen.AppTransformer.Usercontrol.ViewModels;
+using System.Windows;
+using System.Windows.Controls;
+using System.Windows.Input;
+
+namespace DalnoFen.AppTransformer.Usercontrol.Views.TransformerViewModelViews
+{
+    /// <summary>
+    /// Transformer grid of the HTML-to-app mode: the form fields of the page and the controls they become.
+    /// </summary>
+    public partial class HtmlToAppTransformerView : UserControl
+    {
+        public HtmlToAppTransformerView()
+        {
+            InitializeComponent();
+        }
+
+        /// <summary>
+        /// Handles double-clicks on every grid cell through the cell style. DataContext must be a
+        /// TransformerViewModel whose MainViewModel is already set.
+        /// </summary>
+        private void DataGridCell_PreviewMouseDoubleClick(object sender, MouseButtonEventArgs e)
+        {
+            (this.DataContext as TransformerViewModel).MainViewModel.CommonHelper.SetCmbBoxToEditMode(sender, e);
+
+        }
+    
+
+        /// <summary>
+        /// Hands the selected row to the view model, which loads the choice lists for it.
+        /// </summary>
+        private void TransformerDataGrid_SelectionChanged(object sender, SelectionChangedEventArgs e)
+        {
+            if (e.OriginalSource == TransformerDataGrid)
+            {
+                (this.DataContext as TransformerViewModel).TransformDataGridSelectionChangedCommand.Execute(TransformerDataGrid.SelectedItem);
+            }
+        }
+    }
+}
