@@ -377,6 +377,50 @@ Public Class WorkflowAppDesigner
         End If
     End Sub
 
+    ''' <summary>
+    ''' Key of the app handed on with SetAppJson. The portal contract has no such field, so it is
+    ''' not part of the JSON.
+    ''' </summary>
+    Public Property PublicKey As String
+
+    ''' <summary>
+    ''' The app as JSON, as SetAppJson reads it back.
+    ''' </summary>
+    Public Function GetAppJson() As String
+        Return Newtonsoft.Json.JsonConvert.SerializeObject(Me, AppJsonSettings())
+    End Function
+
+    ''' <summary>
+    ''' Replaces the pages, resources and settings of this app with those of the JSON in place, so
+    ''' views bound to this object show the other copy. The given timestamps and key win over the
+    ''' JSON's.
+    ''' </summary>
+    Public Sub SetAppJson(json As String, reset_changes As Boolean, modified_at As DateTimeOffset, public_key As String, created_at As DateTimeOffset)
+        Pages.Clear()
+        Resources.Clear()
+        Newtonsoft.Json.JsonConvert.PopulateObject(json, Me, AppJsonSettings())
+        ModifiedAt = modified_at
+        CreatedAt = created_at
+        PublicKey = public_key
+        If reset_changes Then ResetUnsavedChanges()
+    End Sub
+
+    Private Shared Function AppJsonSettings() As Newtonsoft.Json.JsonSerializerSettings
+        Dim settings As New Newtonsoft.Json.JsonSerializerSettings With {.NullValueHandling = Newtonsoft.Json.NullValueHandling.Ignore, .ReferenceLoopHandling = Newtonsoft.Json.ReferenceLoopHandling.Ignore}
+        For Each converter As Newtonsoft.Json.JsonConverter In {New DalnoFenPageConverter(), New DalnoFenFormControlConverter(), New DalnoFenValueConverter(), New DalnoFenResourceConverter(),
+                                                               New DalnoFenLayoutConverter(), New DalnoFenTextStyleConverter(), New DalnoFenVisibilityConditionConverter(), New DalnoFenConditionConverter(), New DalnoFenDataBindingConverter()}
+            settings.Converters.Add(converter)
+        Next
+        Return settings
+    End Function
+
+    ''' <summary>
+    ''' Recomputes the designer's checks of all controls (duplicate field names, condition sources).
+    ''' </summary>
+    Public Sub Compile()
+        ControlInputFieldNameChanged(Nothing)
+    End Sub
+
     Public Sub OnAppSelected()
 
     End Sub

@@ -77,7 +77,7 @@ Public Class AppService
                         names.Add(fc.InputFieldName)
                     End If
 
-                    If fc.Type = FormControlType.Repeater Then
+                    If fc.Type = FormControlType.Repeat Then
                         For Each r_fc In fc.FormControls
                             names.Add(r_fc.InputFieldName)
                         Next
@@ -145,7 +145,7 @@ Public Class AppService
                     For Each fc In c.FormControls
                         ' A repeater's own name is not checked, only its children's names. The
                         ' first duplicate throws ApplicationException.
-                        If fc.Type = FormControlType.Repeater Then
+                        If fc.Type = FormControlType.Repeat Then
                             For Each r_fc In fc.FormControls
                                 HandleNames(app, r_fc, names)
                             Next
@@ -200,7 +200,7 @@ Public Class AppService
                             Return True
                         End If
 
-                        If element.Type = FormControlType.Repeater Then
+                        If element.Type = FormControlType.Repeat Then
                             For Each r_element In element.FormControls
                                 If Not String.IsNullOrWhiteSpace(CType(r_element, FormControlDesigner).MissingOptionsWarning) Then
                                     Return True
@@ -259,8 +259,8 @@ Public Class AppService
         Dim l_ids As New List(Of Guid)
 
         Select Case app.Layout.PredefinedDesign
-            Case Design.One_Page
-                ' One_Page keeps a single page in the designer. The first content of every later
+            Case Design.Standard
+                ' Standard keeps a single page in the designer. The first content of every later
                 ' page is appended to the first page and that page is removed; any further
                 ' contents of those pages are not carried over. Looping over a list copy lets
                 ' pages be removed during the loop.
@@ -288,7 +288,7 @@ Public Class AppService
                         Next
                     Next
                 Next
-            Case Design.Tabs_Top
+            Case Design.Grouped
                 For Each p In app.Pages
                     For Each c In p.Content
                         If Not l_ids.Contains(c.Id.Value) Then
@@ -300,7 +300,7 @@ Public Class AppService
                     Next
 
                     Try
-                        ' Tabs_Top treats each page as one element: only the first control of the
+                        ' Grouped treats each page as one element: only the first control of the
                         ' first content is handled. A page title that differs from the control's
                         ' Header is copied into its Title. A page without content makes the line
                         ' after the Catch throw.
@@ -313,7 +313,7 @@ Public Class AppService
                     Dim el As FormControlDesigner = CType(p.Content.FirstOrDefault().FormControls.FirstOrDefault(), FormControlDesigner)
                     LoadHandleFormControl(el)
                 Next
-            Case Design.Number_Icons
+            Case Design.Profi
                 For Each p In app.Pages
                     For Each c In p.Content
                         If Not l_ids.Contains(c.Id.Value) Then
@@ -340,13 +340,13 @@ Public Class AppService
             ' parse; in that case Content keeps its previous value. TryParse uses the current
             ' culture. Repeaters recurse; group children are not visited.
             If IsElementWithContent(el) AndAlso el.Values.Any() Then
-                If el.Type = FormControlType.DateTimeField Then
+                If el.Type = FormControlType.DateTime Then
                     Dim dt As DateTime
                     If DateTime.TryParse(el.Values.First().Content, dt) Then
                         Select Case el.Mode
-                            Case TimeMode.TimeOnly
+                            Case TimeMode.Time
                                 el.Content = dt.ToString("HH:mm:ss")
-                            Case TimeMode.DateOnly
+                            Case TimeMode.Date
                                 el.Content = dt.ToString("yyyy-MM-dd")
                             Case Else
                                 el.Content = dt.ToString("s")
@@ -359,7 +359,7 @@ Public Class AppService
                 el.Values.Clear()
             End If
 
-            If el.Type = FormControlType.Repeater Then
+            If el.Type = FormControlType.Repeat Then
                 For Each r_fi In el.FormControls
                     LoadHandleFormControl(r_fi)
                 Next
@@ -377,21 +377,21 @@ Public Class AppService
         If element Is Nothing Then
             Return False
         Else
-            Return element.Type = FormControlType.Label OrElse element.Type = FormControlType.DateTimeField OrElse
-                element.Type = FormControlType.Stepper OrElse element.Type = FormControlType.UserText OrElse
-                element.Type = FormControlType.TextArea OrElse element.Type = FormControlType.Number_Icon
+            Return element.Type = FormControlType.Text OrElse element.Type = FormControlType.DateTime OrElse
+                element.Type = FormControlType.Slider OrElse element.Type = FormControlType.Textbox OrElse
+                element.Type = FormControlType.StarRating
         End If
     End Function
 
     Public Shared Sub HandleElementWithContent(ByRef element As FormControlDesigner)
-        If element.Type = FormControlType.DateTimeField Then
+        If element.Type = FormControlType.DateTime Then
             Dim dt As DateTime
             ' Values must not be empty, or First() throws InvalidOperationException.
             If DateTime.TryParse(element.Values.First().Content, dt) Then
                 Select Case element.Mode
-                    Case TimeMode.TimeOnly
+                    Case TimeMode.Time
                         element.Content = dt.ToString("HH:mm:ss")
-                    Case TimeMode.DateOnly
+                    Case TimeMode.Date
                         element.Content = dt.ToString("yyyy-MM-dd")
                     Case Else
                         element.Content = dt.ToString("s")
@@ -416,7 +416,7 @@ Public Class AppService
         Dim copy = GetFormControlCopy(el)
         HandleFormControlToJson(el, copy)
 
-        If el.Type = FormControlType.Repeater Then
+        If el.Type = FormControlType.Repeat Then
             For Each r_fi As FormControlDesigner In el.FormControls
                 Dim r_fic = GetFormControlCopy(r_fi)
                 HandleFormControlToJson(r_fi, r_fic)
@@ -438,7 +438,7 @@ Public Class AppService
             For Each g_fi As FormControlDesigner In el.FormControls
                 Dim g_fic = GetFormControlCopy(g_fi)
                 HandleFormControlToJson(g_fi, g_fic)
-                If g_fi.Type = FormControlType.Repeater Then
+                If g_fi.Type = FormControlType.Repeat Then
                     For Each r_fi As FormControlDesigner In g_fi.FormControls
                         Dim r_fic = GetFormControlCopy(r_fi)
                         HandleFormControlToJson(r_fi, r_fic)
@@ -473,7 +473,7 @@ Public Class AppService
         If IsElementWithContent(el) AndAlso Not String.IsNullOrEmpty(el.Content) Then
             copy.Values.Clear()
 
-            If el.Type = FormControlType.DateTimeField Then
+            If el.Type = FormControlType.DateTime Then
                 copy.Values.Add(New ValueJson() With {.IsDefault = True, .Content = Date.Parse(el.Content).ToString("s")})
             Else
                 copy.Values.Add(New ValueJson() With {.IsDefault = True, .Content = el.Content})
@@ -536,14 +536,14 @@ Public Class AppService
         app.HasUnsavedChanges = hasChanges
 
         ' app_copy is the same object as app, so the ID fixes and the Values rewriting below also
-        ' change the caller's app. Only the One_Page branch switches to a separately deserialized
+        ' change the caller's app. Only the Standard branch switches to a separately deserialized
         ' copy, before splitting pages.
         Dim app_copy = app
         Dim hasUnsavedChanges = app_copy.HasUnsavedChanges
         FixDuplicateId(app_copy)
 
         Select Case app_copy.Layout.PredefinedDesign
-            Case Design.One_Page
+            Case Design.Standard
                 For Each p In app_copy.Pages
                     For Each c In p.Content
                         For Each el In c.FormControls
@@ -585,7 +585,7 @@ Public Class AppService
                     Next
                 Next
                 Return JsonService.Serialize(CType(app_copy, ICApp))
-            Case Design.Tabs_Top
+            Case Design.Grouped
                 For Each p In app_copy.Pages
                     Try
                         ' This is the save-side counterpart of the tab load: the page title is
@@ -597,7 +597,7 @@ Public Class AppService
                     Dim el As FormControlDesigner = CType(p.Content.FirstOrDefault().FormControls.FirstOrDefault(), FormControlDesigner)
                     SaveHandleFormControl(el)
                 Next
-            Case Design.Number_Icons
+            Case Design.Profi
                 For Each p In app_copy.Pages
                     For Each c In p.Content
                         For Each el In c.FormControls
@@ -630,7 +630,7 @@ Public Class AppService
             ' cannot be parsed throws FormatException.
             If IsElementWithContent(el) AndAlso Not String.IsNullOrEmpty(el.Content) Then
                 el.Values.Clear()
-                If el.Type = FormControlType.DateTimeField Then
+                If el.Type = FormControlType.DateTime Then
                     el.Values.Add(New ValueJson() With {.IsDefault = True, .Content = Date.Parse(el.Content).ToString("s")})
                 Else
                     el.Values.Add(New ValueJson() With {.IsDefault = True, .Content = el.Content})
@@ -639,11 +639,11 @@ Public Class AppService
                 el.Values.Clear()
             End If
 
-            If el.Type = FormControlType.Repeater Then
+            If el.Type = FormControlType.Repeat Then
                 For Each r_fi As FormControlDesigner In el.FormControls
                     If IsElementWithContent(r_fi) AndAlso Not String.IsNullOrEmpty(r_fi.Content) Then
                         r_fi.Values.Clear()
-                        If r_fi.Type = FormControlType.DateTimeField Then
+                        If r_fi.Type = FormControlType.DateTime Then
                             r_fi.Values.Add(New ValueJson() With {.IsDefault = True, .Content = Date.Parse(r_fi.Content).ToString("s")})
                         Else
                             r_fi.Values.Add(New ValueJson() With {.IsDefault = True, .Content = r_fi.Content})

@@ -189,12 +189,12 @@ Public Class MappingService
         Dim json = ToJson(mapping)
         ' A null or empty Id means the mapping is new and is added; any other Id is updated.
         If mapping.Id IsNot Nothing AndAlso mapping.Id <> Guid.Empty Then
-            _cc_service.Value.CreateWebApiPostRequestAsync("/v1/mappings/update", account.Domain, "1000", account.Password, HttpMethodEnum.POST, json)
+            _cc_service.Value.CreateWebApiPostRequestAsync("/v1/mappings/update", account.Domain, "1000", account.Password, HttpMethodEnum.PostMethod, json)
             ' ModifiedAt is set from the local clock, so a later race check compares the
             ' server stamp against this save time.
             mapping.ModifiedAt = DateTime.Now
         Else
-            Dim mapping_id As String = _cc_service.Value.CreateWebApiPostRequestAsync("/v1/mappings/add", account.Domain, "1000", account.Password, HttpMethodEnum.POST, json)
+            Dim mapping_id As String = _cc_service.Value.CreateWebApiPostRequestAsync("/v1/mappings/add", account.Domain, "1000", account.Password, HttpMethodEnum.PostMethod, json)
             ' The add endpoint returns the new id as text. New Guid throws if that text is not
             ' in GUID format.
             mapping.Id = New Guid(mapping_id)
@@ -225,7 +225,7 @@ Public Class MappingService
             Dim response As String
             response = _cc_service.Value.CreateWebApiGetRequestSync(Of String)(
               "/v1/mappings/delete/" & mapping_id,
-               account.Domain, "1000", account.Password, HttpMethodEnum.DELETE)
+               account.Domain, "1000", account.Password, HttpMethodEnum.DeleteMethod)
         Catch ex As Exception
             Return ServiceHelper.CreateErrorResult(ex)
         End Try

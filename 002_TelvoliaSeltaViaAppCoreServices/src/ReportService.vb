@@ -74,10 +74,10 @@ Public Class ReportService
         Dim json = ToJson(report)
 
         If report.Id IsNot Nothing AndAlso report.Id <> Guid.Empty Then
-            _cc_service.Value.CreateWebApiPostRequestAsync("/v1/britenex/reports/update", account.Domain, "1000", account.Password, HttpMethodEnum.POST, json)
+            _cc_service.Value.CreateWebApiPostRequestAsync("/v1/britenex/reports/update", account.Domain, "1000", account.Password, HttpMethodEnum.PostMethod, json)
             report.ModifiedAt = DateTime.Now
         Else
-            Dim report_id As String = _cc_service.Value.CreateWebApiPostRequestAsync("/v1/britenex/reports/add", account.Domain, "1000", account.Password, HttpMethodEnum.POST, json)
+            Dim report_id As String = _cc_service.Value.CreateWebApiPostRequestAsync("/v1/britenex/reports/add", account.Domain, "1000", account.Password, HttpMethodEnum.PostMethod, json)
             report.Id = New Guid(report_id)
             report.CreatedAt = DateTime.Now
             report.ModifiedAt = report.CreatedAt
@@ -105,7 +105,7 @@ Public Class ReportService
                 .Enabled = app.DefaultReportEnabled,
                 .Name = "Default (.PDF)",
                 .ActionFormat = ResultFormat.PDF,
-                .ActionType = ReportActionTypeEnum.Attachment}
+                .ActionType = ReportActionTypeEnum.SendEMail}
             ' Saved before being added, so the report placed in app.Reports already carries
             ' its new Id.
             SaveReport(account, default_report)

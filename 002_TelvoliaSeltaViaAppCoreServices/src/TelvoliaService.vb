@@ -31,7 +31,10 @@ Public Class TelvoliaService
     Private _app_service As New Lazy(Of AppService)
     Private _json_service As New Lazy(Of JsonService)
     Private _db_service As New Lazy(Of DatabaseService)
-    Private Const BASEADDRESSWEBAPI = "https://api.portal.example/v2"
+    ''' <summary>
+    ''' The portal address, read once from the environment variable TELVOLIA_PORTAL_BASE_URI when it is set.
+    ''' </summary>
+    Private Shared ReadOnly BASEADDRESSWEBAPI As String = If(Environment.GetEnvironmentVariable("TELVOLIA_PORTAL_BASE_URI"), "https://api.portal.example/v2")
     Private _client As HttpClient
     Private _color_scheme_list As New List(Of ColorScheme)
 
@@ -263,7 +266,7 @@ Public Class TelvoliaService
 
         Select Case types
 
-            Case SpecialPackagesTypeEnum.BriteNex
+            Case SpecialPackagesTypeEnum.App
 
                 Try
 
@@ -534,7 +537,7 @@ Public Class TelvoliaService
 
             Dim web_result = CreateWebApiGetRequestSync(Of BriteNexListJson)("/v1/britenex/getall", account.Domain, 1000, account.Password, Core.Definitions.HttpMethodEnum.GetMethod)
 
-            For Each app In web_result
+            For Each app As DalnoFen.Interfaces.BriteNex.ICApp In web_result
 
                 Dim item = CType(app, WorkflowAppDesigner)
 
@@ -1359,9 +1362,9 @@ Public Class TelvoliaService
     End Function
 
     ''' <summary>
-    ''' Blocks on Result. Only Get and Delete are accepted.
+    ''' Blocks on Result. Only Get (the default) and Delete are accepted.
     ''' </summary>
-    Public Function CreateWebApiGetRequestSync(Of T)(path As String, domain As String, user As String, password As String, method As Core.Definitions.HttpMethodEnum) As T
+    Public Function CreateWebApiGetRequestSync(Of T)(path As String, domain As String, user As String, password As String, Optional method As Core.Definitions.HttpMethodEnum = Core.Definitions.HttpMethodEnum.GetMethod) As T
 
         'path: {controller}/{method}/{p1}/{p2}
 

@@ -12,6 +12,10 @@ Public Class UpdateService
     Private Shared _logger As ILog = LogManager.GetLogger(GetType(UpdateService))
     Private _dlFile As String = String.Empty
     Private _execute As Boolean = False
+    ''' <summary>
+    ''' The update server's folder, read once from the environment variable TELVOLIA_UPDATE_BASE_URI when it is set.
+    ''' </summary>
+    Private Shared ReadOnly UpdateAddress As String = If(Environment.GetEnvironmentVariable("TELVOLIA_UPDATE_BASE_URI"), "https://portal.example/Update/")
 
     Public Function IsUpdateAvailable(current_version As String, app As String) As Update
         _logger.Debug("Checking for update")
@@ -20,14 +24,14 @@ Public Class UpdateService
         Dim updateFile As String = "DalnoFenUpdate2.xml"
 
         Try
-            If My.Computer.Network.Ping("portal.example", 1000) Then
+            If My.Computer.Network.Ping(New Uri(UpdateAddress).Host, 1000) Then
 
                 Dim destinationDirectory As String = IO.Path.Combine(IO.Path.GetTempPath(), updateFile)
                 If IO.File.Exists(destinationDirectory) Then
                     IO.File.Delete(destinationDirectory)
                 End If
 
-                My.Computer.Network.DownloadFile("https://portal.example/Update/" & updateFile,
+                My.Computer.Network.DownloadFile(UpdateAddress & updateFile,
                                                  destinationDirectory)
 
                 Dim appVersion As String = My.Application.Info.Version.ToString()
@@ -59,7 +63,7 @@ Public Class UpdateService
                         _update.Current = appVersion
                         _update.Size = 0
 
-                        _update.Download = "https://portal.example/Update/DalnoFenSetup2.exe"
+                        _update.Download = UpdateAddress & "DalnoFenSetup2.exe"
                     End If
                 End If
             End If

@@ -4,7 +4,7 @@ using System.Linq;
 using System.Threading.Tasks;
 using System.Windows;
 using System.Windows.Input;
-using MapGUI_UserControl.MappingGUI_UserControl;
+using MappingGUI_UserControl;
 
 namespace MapGUI_UserControl.Commands
 {
@@ -54,7 +54,7 @@ namespace MapGUI_UserControl.Commands
                 {
                     switch (formControl.Type)
                     {
-                        case DalnoFen.Types.FormControlType.SINGLECHECKBOX:
+                        case DalnoFen.Types.FormControlType.Checkbox:
                             {
                                 // Maximum 0 means no indexed values, so the index picker is
                                 // cleared and disabled; a negative Maximum changes neither the
@@ -84,7 +84,7 @@ namespace MapGUI_UserControl.Commands
 
                         // Same index rule as the single checkbox: Maximum 0 disables the picker, a
                         // positive Maximum numbers it.
-                        case DalnoFen.Types.FormControlType.COMBOBOX:
+                        case DalnoFen.Types.FormControlType.Options:
                             {
                                 if (formControl.Maximum == 0)
                                 {
@@ -106,7 +106,6 @@ namespace MapGUI_UserControl.Commands
                             }
 
                         // Same index rule as the checkbox and combo box cases.
-                        case DalnoFen.Types.FormControlType.CHECKLISTBOX:
                             {
                                 if (formControl.Maximum == 0)
                                 {
@@ -127,7 +126,7 @@ namespace MapGUI_UserControl.Commands
 
                                 break;
                             }
-                        case DalnoFen.Types.FormControlType.RADIOBOX:
+                        case DalnoFen.Types.FormControlType.RadioButton:
                             {
                                 viewModel.FieldIndexNameNames.Clear();
                                 // Radio choices are indexed by each option's visible content
@@ -143,7 +142,7 @@ namespace MapGUI_UserControl.Commands
                             }
                         // Signature, document, image and GPS controls have no index, so the picker
                         // is cleared and disabled.
-                        case DalnoFen.Types.FormControlType.SIGNATURE:
+                        case DalnoFen.Types.FormControlType.Signature:
                             {
                                 viewModel.FieldIndexNameNames.Clear();
                                 viewModel.IsFieldIndexComboBoxEnabled = false;
@@ -151,7 +150,7 @@ namespace MapGUI_UserControl.Commands
 
                                 break;
                             }
-                        case DalnoFen.Types.FormControlType.DOCUMENT:
+                        case DalnoFen.Types.FormControlType.Document:
                             {
                                 viewModel.FieldIndexNameNames.Clear();
                                 viewModel.IsFieldIndexComboBoxEnabled = false;
@@ -159,7 +158,7 @@ namespace MapGUI_UserControl.Commands
 
                                 break;
                             }
-                        case DalnoFen.Types.FormControlType.IMAGE:
+                        case DalnoFen.Types.FormControlType.Image:
                             {
                                 viewModel.FieldIndexNameNames.Clear();
                                 viewModel.IsFieldIndexComboBoxEnabled = false;
@@ -167,7 +166,7 @@ namespace MapGUI_UserControl.Commands
 
                                 break;
                             }
-                        case DalnoFen.Types.FormControlType.GPS:
+                        case DalnoFen.Types.FormControlType.Gps:
                             {
                                 viewModel.FieldIndexNameNames.Clear();
                                 viewModel.IsFieldIndexComboBoxEnabled = false;
@@ -175,7 +174,7 @@ namespace MapGUI_UserControl.Commands
 
                                 break;
                             }
-                        case DalnoFen.Types.FormControlType.TABLE:
+                        case DalnoFen.Types.FormControlType.RatingScale:
                             {
                                 viewModel.FieldIndexNameNames.Clear();
                                 foreach (var value in formControl.Values)

@@ -2,7 +2,7 @@ using System;
 using System.Threading.Tasks;
 using System.Windows;
 using System.Windows.Input;
-using MapGUI_UserControl.MappingGUI_UserControl;
+using MappingGUI_UserControl;
 
 namespace MapGUI_UserControl.Commands
 {

@@ -1,9 +1,8 @@
-using DalnoFen.Types.BriteNex;
 using System;
 using System.Threading.Tasks;
 using System.Windows;
 using System.Windows.Input;
-using MapGUI_UserControl.MappingGUI_UserControl;
+using MappingGUI_UserControl;
 
 namespace MapGUI_UserControl.Commands
 {

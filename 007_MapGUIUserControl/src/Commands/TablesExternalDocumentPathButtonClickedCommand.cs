@@ -2,7 +2,7 @@ using DalnoFen.Models.Pris;
 using Microsoft.WindowsAPICodePack.Dialogs;
 using System;
 using System.Windows.Input;
-using MapGUI_UserControl.MappingGUI_UserControl;
+using MappingGUI_UserControl;
 
 namespace MapGUI_UserControl.Commands
 {

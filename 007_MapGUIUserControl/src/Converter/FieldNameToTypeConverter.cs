@@ -40,7 +40,7 @@ namespace MapGUI_UserControl.Converter
                                                 // Controls in a camera/drawing/audio list are
                                                 // searched one level deeper, and a nested match wins
                                                 // over the list itself.
-                                                if (control.Type == FormControlType.CameraDrawingAudioList)
+                                                if (control.Type == FormControlType.Repeat)
                                                 {
                                                     foreach (DalnoFen.Interfaces.BriteNex.IFormControl camera in control.FormControls)
                                                     {

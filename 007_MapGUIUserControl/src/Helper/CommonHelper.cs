@@ -170,7 +170,7 @@ namespace MapGUI_UserControl.Helper
         {
             switch (this.viewModel.PRIS_Mapping.MappingType)
             {
-                case MappingTypes.PRIS_Mapping:
+                case MappingTypes.Result:
                     {
                         if (this.viewModel.SelectedTabItemIndex > 3)
                         {
@@ -178,7 +178,7 @@ namespace MapGUI_UserControl.Helper
                         }
                         break;
                     }
-                case MappingTypes.FORMULAR_Mapping:
+                case MappingTypes.Task:
                     {
                         if (this.viewModel.SelectedTabItemIndex > 6)
                         {
@@ -186,7 +186,7 @@ namespace MapGUI_UserControl.Helper
                         }
                         break;
                     }
-                case MappingTypes.DATALISTPRINT_Mapping:
+                case MappingTypes.DataList:
                     {
                         if (this.viewModel.SelectedTabItemIndex != 7 && this.viewModel.SelectedTabItemIndex != 0)
                         {
@@ -265,8 +265,8 @@ namespace MapGUI_UserControl.Helper
                     currentMappingRefId = null;
                 }
 
-                if (this.viewModel.PRIS_Mapping?.MappingType == MappingTypes.PRIS_Mapping ||
-                    this.viewModel.PRIS_Mapping?.MappingType == MappingTypes.FORMULAR_Mapping)
+                if (this.viewModel.PRIS_Mapping?.MappingType == MappingTypes.Result ||
+                    this.viewModel.PRIS_Mapping?.MappingType == MappingTypes.Task)
                 {
                     if (this.viewModel.ConnectionStringIsValid)
                     {
@@ -299,7 +299,7 @@ namespace MapGUI_UserControl.Helper
                     }
                 }
 
-                if (this.viewModel.PRIS_Mapping?.MappingType == MappingTypes.FORMULAR_Mapping)
+                if (this.viewModel.PRIS_Mapping?.MappingType == MappingTypes.Task)
                 {
                     // A FORMULAR mapping without an app name takes the name of the loaded custom
                     // app.
@@ -316,7 +316,7 @@ namespace MapGUI_UserControl.Helper
                     this.viewModel.UserHelper.SortUserMapItemEntries();
                 }
 
-                if (this.viewModel.PRIS_Mapping?.MappingType == MappingTypes.DATALISTPRINT_Mapping)
+                if (this.viewModel.PRIS_Mapping?.MappingType == MappingTypes.DataList)
                 {
                     if (this.viewModel.ConnectionStringIsValid)
                     {
@@ -384,7 +384,7 @@ namespace MapGUI_UserControl.Helper
         {
             switch (this.viewModel.PRIS_Mapping.MappingType)
             {
-                case MappingTypes.PRIS_Mapping:
+                case MappingTypes.Result:
                     {
                         this.viewModel.IsDatabaseTabItemVisible = true;
                         this.viewModel.IsTableTabItemVisible = true;
@@ -408,7 +408,7 @@ namespace MapGUI_UserControl.Helper
 
                         break;
                     }
-                case MappingTypes.FORMULAR_Mapping:
+                case MappingTypes.Task:
                     {
                         this.viewModel.IsDatabaseTabItemVisible = true;
                         this.viewModel.IsTableTabItemVisible = true;
@@ -432,7 +432,7 @@ namespace MapGUI_UserControl.Helper
                         break;
                     }
 
-                case MappingTypes.DATALISTPRINT_Mapping:
+                case MappingTypes.DataList:
                     {
                         this.viewModel.IsDatabaseTabItemVisible = true;
                         this.viewModel.IsTableTabItemVisible = false;

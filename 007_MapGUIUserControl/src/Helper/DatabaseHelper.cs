@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Data;
 using System.Data.Sql;
+using SqlDataSourceEnumerator = Microsoft.Data.Sql.SqlDataSourceEnumerator;
 using System.Data.SqlClient;
 using System.Linq;
 using System.Windows;

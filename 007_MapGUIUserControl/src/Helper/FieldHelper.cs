@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using DalnoFen;
+using Types = DalnoFen.Types;
 using MapGUI_UserControl.Enumerations;
 
 namespace MapGUI_UserControl.Helper
@@ -72,17 +73,17 @@ namespace MapGUI_UserControl.Helper
 									// for fields that are not an input field
 
 									if (formControl.IsInputField ||
-										(this.viewModel.PRIS_Mapping.MappingType == Types.MappingTypes.Report &&
+										(this.viewModel.PRIS_Mapping.MappingType == Types.MappingTypes.WorkflowAndCaseExport &&
 										formControl.Type != Types.FormControlType.Image))
 									{
 										// MN-239 FCT: Agreed solution for accordions
 										// handle accordion form controls by setting the used input field names
-										if (formControl.Type == Types.FormControlType.Accordion)
+										if (formControl.Type == Types.FormControlType.Repeat)
 										{
 											foreach (var accordionFormControl in formControl.FormControls)
 											{
 												if (accordionFormControl.IsInputField ||
-												(this.viewModel.PRIS_Mapping.MappingType == Types.MappingTypes.Report &&
+												(this.viewModel.PRIS_Mapping.MappingType == Types.MappingTypes.WorkflowAndCaseExport &&
 												accordionFormControl.Type != Types.FormControlType.Image))
 												{
 													result.Add(accordionFormControl.InputFieldName);
@@ -133,7 +134,7 @@ namespace MapGUI_UserControl.Helper
 									{
 										// Accordion children are checked before the accordion's
 										// own name. A child sharing that name wins.
-										if (formControl.Type == Types.FormControlType.Accordion)
+										if (formControl.Type == Types.FormControlType.Repeat)
 										{
 											foreach (var accordionFormcontrol in formControl.FormControls)
 											{

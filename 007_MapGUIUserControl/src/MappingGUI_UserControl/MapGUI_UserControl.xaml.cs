@@ -112,6 +112,8 @@ namespace MappingGUI_UserControl
             InitializeComponent();
 
             DataContext = new MapGUI_UserControl_ViewModel(this);
+            // The field type converter finds the app through this control.
+            ((System.Windows.Data.Binding)FieldsTypeColumn.Binding).ConverterParameter = this;
 
             Loaded += MapGUI_UserControl_Loaded;
         }
@@ -211,9 +213,10 @@ namespace MappingGUI_UserControl
         {
             MapGUI_UserControl_ViewModel MapGUI_UserControl_ViewModel_Instance = (MapGUI_UserControl_ViewModel)DataContext;
 
-            MapGUI_UserControl_ViewModel_Instance.PRIS_Mapping = (Mapping)pRIS_Mapping;
             // Unlike the CCAccountUserNames property setter, this path does not sort the list.
+            // The users are set first, because loading the mapping matches its user entries to them.
             MapGUI_UserControl_ViewModel_Instance.CCAccountUserNames = cCAccountUserNames;
+            MapGUI_UserControl_ViewModel_Instance.PRIS_Mapping = (Mapping)pRIS_Mapping;
         }
 
         /// <summary>

@@ -17,6 +17,7 @@ namespace DalnoFen.Types
 		FileSize,
 		Custom,
 		SourceIndex,
-		PersistedIndex
+		PersistedIndex,
+		Readonly
 	}
 }

@@ -38,6 +38,7 @@ namespace DalnoFen.Types
 		AutoComplete,
 		Slider,
 		File,
-		BarcodeGenerator
+		BarcodeGenerator,
+		VisualResponse
     }
 }

@@ -10,6 +10,6 @@ namespace DalnoFen.Types
     [JsonConverter(typeof(StringEnumConverter))]
     public enum TextboxMode
     {
-        IsSingleLine, IsMultiLine, IsMailInput, IsNumber, IsNumeric, IsDouble, IsPhoneNumber, IsUrl, IsCapsOnly, IsCurrency, IsMasked
+        IsSingleLine, IsMultiLine, IsMailInput, IsNumber, IsNumeric, IsDouble, IsPhoneNumber, IsUrl, IsCapsOnly, IsCurrency, IsMasked, IsPassword
     }
 }

@@ -401,6 +401,42 @@ namespace DalnoFen.Models.Pris
         public object PellaNiaPortalService { get; set; }
 
         /// <summary>
+        /// The mapping's definition as JSON, without the database connection, which travels in
+        /// MappingSettingsBase64. Setting it replaces the definition of this instance.
+        /// </summary>
+        [JsonIgnore]
+        public string MappingJson
+        {
+            get
+            {
+                var json = Newtonsoft.Json.Linq.JObject.FromObject(this);
+                json.Remove("database");
+                return json.ToString(Formatting.None);
+            }
+            set
+            {
+                var database = Database;
+                MapItems.Clear();
+                Relations.Clear();
+                StateMappings.Clear();
+                Tables.Clear();
+                UserMappings.Clear();
+                JsonConvert.PopulateObject(value, this);
+                Database = database;
+            }
+        }
+
+        /// <summary>
+        /// The database connection settings as Base64 of their JSON.
+        /// </summary>
+        [JsonIgnore]
+        public string MappingSettingsBase64
+        {
+            get => Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(JsonConvert.SerializeObject(Database)));
+            set => Database = JsonConvert.DeserializeObject<Database>(System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(value)));
+        }
+
+        /// <summary>
         /// Results of every app version are taken, not only of AppVersion.
         /// </summary>
         [JsonProperty]

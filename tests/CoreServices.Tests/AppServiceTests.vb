@@ -1,0 +1,107 @@
+Imports DalnoFen.Types
+Imports Telvolia.SeltaVia.App.Core.Model
+Imports Telvolia.SeltaVia.App.Core.Services
+
+Public Class AppServiceTests
+
+    Private Shared Function NewGroup(title As String, ParamArray controls As FormControlDesigner()) As GroupFormControl
+        Dim group As New GroupFormControl() With {.Id = Guid.NewGuid(), .Title = title}
+        For Each c In controls
+            group.FormControls.Add(c)
+        Next
+        Return group
+    End Function
+
+    Private Shared Function NewApp(design As Design, ParamArray groups As GroupFormControl()) As WorkflowAppDesigner
+        Dim app As New WorkflowAppDesigner() With {.Name = "Prüfung"}
+        app.Layout.PredefinedDesign = design
+        Dim page As New PageDesigner() With {.Id = Guid.NewGuid(), .Title = groups(0).Title}
+        For Each g In groups
+            page.Content.Add(g)
+        Next
+        app.Pages.Add(page)
+        Return app
+    End Function
+
+    <Fact>
+    Public Sub AppSavedAsJsonLoadsBackWithPagesControlsAndConditions()
+        Dim name As New TextBoxFormControl() With {.Id = Guid.NewGuid(), .InputFieldName = "name", .Content = "Max"}
+        Dim choice As New CheckboxFormControl() With {.Id = Guid.NewGuid(), .InputFieldName = "wahl"}
+        Dim condition As New VisibilityCondition()
+        condition.Conditions.Add(New Condition() With {.Source = "name", .[Operator] = OperatorTypeEnum.EQUALS, .Value = "x"})
+        choice.VisibilityCondition = condition
+        Dim app = NewApp(Design.Standard, NewGroup("Person", name), NewGroup("Auswahl", choice))
+        Dim service As New AppService()
+
+        Dim json = service.ToJson(app)
+        Dim back = service.LoadAppFromJson(json)
+
+        ' Saved, each content of the single designer page is a page of its own; loaded, they are
+        ' one page again.
+        Assert.Equal(2, service.JsonService.Deserialize(Of DalnoFen.Interfaces.BriteNex.ICApp)(json).Pages.Count)
+        Assert.Equal("Prüfung", back.Name)
+        Dim contents = Assert.Single(back.Pages).Content
+        Assert.Equal({"Person", "Auswahl"}, contents.Select(Function(c) c.Title))
+        Dim backName = Assert.IsAssignableFrom(Of FormControlDesigner)(Assert.Single(contents(0).FormControls))
+        Assert.Equal(FormControlType.Textbox, backName.Type)
+        Assert.Equal("Max", backName.Content)
+        Dim backChoice = Assert.Single(contents(1).FormControls)
+        Assert.Equal("wahl", backChoice.InputFieldName)
+        Dim backCondition = Assert.Single(backChoice.VisibilityCondition.Conditions)
+        Assert.Equal("name", backCondition.Source)
+        Assert.Equal(OperatorTypeEnum.EQUALS, backCondition.[Operator])
+        Assert.Equal("x", backCondition.Value)
+        Assert.False(back.HasUnsavedChanges)
+    End Sub
+
+    <Fact>
+    Public Sub ValidateAppRejectsDuplicateFieldNames()
+        Dim app = NewApp(Design.Profi, NewGroup("Eins", New TextBoxFormControl() With {.Id = Guid.NewGuid(), .InputFieldName = "name"}),
+                         NewGroup("Zwei", New TextBoxFormControl() With {.Id = Guid.NewGuid(), .InputFieldName = "name"}))
+
+        Dim ex = Assert.Throws(Of ApplicationException)(Sub() AppService.ValidateApp(app))
+        Assert.Contains("name", ex.Message)
+    End Sub
+
+    <Fact>
+    Public Sub ValidateAppNamesUnnamedControlsAfterTheirLabelAndNumbersATakenOne()
+        Dim unnamed As New TextBoxFormControl() With {.Id = Guid.NewGuid(), .Label = "Ihr Name"}
+        Dim app = NewApp(Design.Profi, NewGroup("Eins", unnamed, New TextBoxFormControl() With {.Id = Guid.NewGuid(), .InputFieldName = "Ihr_Name"}))
+
+        AppService.ValidateApp(app)
+
+        Assert.Equal("Ihr_Name_1", unnamed.InputFieldName)
+    End Sub
+
+    <Fact>
+    Public Sub SetUniqueInputFieldNameNumbersATakenName()
+        Dim app = NewApp(Design.Profi, NewGroup("Eins", New TextBoxFormControl() With {.Id = Guid.NewGuid(), .InputFieldName = "name"},
+                                                New TextBoxFormControl() With {.Id = Guid.NewGuid(), .InputFieldName = "name_1"}))
+        Dim element As FormControlDesigner = New TextBoxFormControl() With {.Id = Guid.NewGuid(), .InputFieldName = "name_7"}
+        Dim unnamed As FormControlDesigner = New TextBoxFormControl() With {.Id = Guid.NewGuid(), .Label = "Straße Nr."}
+
+        Assert.True(AppService.IsUniqueFieldName(app, element))
+        element.InputFieldName = "name"
+        Assert.False(AppService.IsUniqueFieldName(app, element))
+        AppService.SetUniqueInputFieldName(app, element)
+        AppService.SetUniqueInputFieldName(app, unnamed)
+
+        Assert.Equal("name_2", element.InputFieldName)
+        Assert.Equal("Straße_Nr", unnamed.InputFieldName)
+        AppService.ValidateApp(app)
+    End Sub
+
+    <Fact>
+    Public Sub CustomDataIsReadIntoADictionaryAndBrokenDataGivesAnEmptyOne()
+        Dim element As New TextBoxFormControl() With {.CustomData = "{""DefaultDateToday"":""true"",""FileName"":""a.pdf""}"}
+
+        Dim data = CustomDataService.GetCustomDataDictionary(element)
+
+        Assert.Equal("true", data(CustomDataEnum.DefaultDateToday))
+        Assert.Equal("a.pdf", data(CustomDataEnum.FileName))
+        element.CustomData = "kein json"
+        Assert.Empty(CustomDataService.GetCustomDataDictionary(element))
+        Assert.Empty(CustomDataService.GetCustomDataDictionary(Nothing))
+    End Sub
+
+End Class
