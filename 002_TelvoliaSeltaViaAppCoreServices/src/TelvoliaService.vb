@@ -1267,7 +1267,9 @@ Public Class TelvoliaService
         _client.DefaultRequestHeaders.Add("pellania_user", user)
         _client.DefaultRequestHeaders.Add("pellania_domain", user_domain.Domain)
         _client.DefaultRequestHeaders.Add("pellania_password", password)
-        _client.DefaultRequestHeaders.Add("pellania_client", My.Application.Info.ProductName & " - " & My.Application.Info.Version.ToString)
+        ' The program's product name and version, read without My.Application (not on every platform).
+        Dim entry = If(Reflection.Assembly.GetEntryAssembly(), GetType(TelvoliaService).Assembly)
+        _client.DefaultRequestHeaders.Add("pellania_client", entry.GetName().Name & " - " & entry.GetName().Version.ToString())
 
     End Sub
 
