@@ -22,7 +22,7 @@ Public Class FormControlDesigner
     Private Shared ReadOnly StateProperties As New HashSet(Of String) From {
         NameOf(HasDuplicateInputFieldName), NameOf(HasInvalidVisibilityCondition), NameOf(HasInvalidReportVisibilityCondition),
         NameOf(HasInvalidReportItemVisibilityCondition), NameOf(IsMapped), NameOf(MissingOptionsWarning), NameOf(Targets),
-        NameOf(IsVisible), NameOf(ResultValue), NameOf(ModifiedAt)}
+        NameOf(IsVisible), NameOf(ResultValue), NameOf(ModifiedAt), NameOf(IsEnabled)}
 
     Public Sub New()
         MyBase.New()
@@ -47,6 +47,24 @@ Public Class FormControlDesigner
     Public Property ShowReport As Boolean = True
     Public Property UseInPlaceHolder As Boolean = True
     Public Property CanDataSet As Boolean
+    ''' <summary>
+    ''' Set while the control's name box in the designer has the focus; the name is checked for
+    ''' uniqueness when it loses it.
+    ''' </summary>
+    Public Property Focus As Boolean
+
+    Private _is_enabled As Boolean = True
+    ''' <summary>
+    ''' Whether the palette entry can be added to the app in its current design.
+    ''' </summary>
+    Public Property IsEnabled As Boolean
+        Get
+            Return _is_enabled
+        End Get
+        Set(value As Boolean)
+            SetProperty(_is_enabled, value)
+        End Set
+    End Property
 
     Private _show_content As Boolean
     Public Property ShowContent As Boolean

@@ -9,19 +9,19 @@ Public NotInheritable Class CategoryTextConverter
         ' Enum members are compared as their integer codes. A value that cannot convert to
         ' Integer, such as non-numeric text, throws here.
         Select Case CInt(value)
-            Case CategoryTypeEnum.Edit
+            Case CategoryTypeEnum.Input
                 Return "Erfassen"
-            Case CategoryTypeEnum.Show
+            Case CategoryTypeEnum.Display
                 Return "Anzeigen"
-            Case CategoryTypeEnum.Report
+            Case CategoryTypeEnum.Formula
                 Return "Ergebnisse"
-            Case CategoryTypeEnum.Selection
+            Case CategoryTypeEnum.Selector
                 Return "Auswahl"
-            Case CategoryTypeEnum.Shift
+            Case CategoryTypeEnum.DateTime
                 Return "Position-, Datum-, Zeit"
             Case CategoryTypeEnum.Upcoming
                 Return "Demnächst"
-            Case CategoryTypeEnum.[Structure]
+            Case CategoryTypeEnum.Structur
                 Return "Struktur"
         End Select
         ' Codes without a label show up as their number's text rather than failing the

@@ -8,11 +8,11 @@ Public Class CommonConstants
     Public Shared ReadOnly Property TextSizes As Dictionary(Of TextSizeEnum, String)
         Get
             Return New Dictionary(Of TextSizeEnum, String) From {
-        {TextSizeEnum.Kleiner, "Kleiner"},
-        {TextSizeEnum.Klein, "Klein"},
+        {TextSizeEnum.Smaller, "Kleiner"},
+        {TextSizeEnum.Small, "Klein"},
         {TextSizeEnum.Normal, "Normal"},
-        {TextSizeEnum.Groß, "Groß"},
-        {TextSizeEnum.Größer, "Größer"}
+        {TextSizeEnum.Large, "Groß"},
+        {TextSizeEnum.Larger, "Größer"}
     }
         End Get
     End Property

@@ -272,7 +272,7 @@ Partial Public Class DataSetWindow
                     tmpl3.Binding = New Binding(tmpl3.Header.Id.ToString)
 
                     'New: Including DisplayIndex given by user through mouse drag'n drop
-                    Dim cellIndex As String = value.GetCustomData(CustomDataEnum.ColumnPersistedIndex)
+                    Dim cellIndex As String = value.GetCustomData(CustomDataEnum.PersistedIndex)
                     ' A saved display position is applied only when it parses as an integer.
                     ' Otherwise the column keeps its insertion position.
                     If Not String.IsNullOrWhiteSpace(cellIndex) Then
@@ -710,7 +710,7 @@ Partial Public Class DataSetWindow
                 For Each col As DataGridColumn In dgDataSet.Columns.Where(Function(f) TypeOf (f.Header) Is ValueJson)
                     Dim vj = CType(col.Header, ValueJson)
 
-                    Dim cd = vj.GetCustomData(CustomDataEnum.ColumnIndex)
+                    Dim cd = vj.GetCustomData(CustomDataEnum.SourceIndex)
                     If Not String.IsNullOrWhiteSpace(cd) Then
                         If src_col.Index = CDbl(cd) Then
                             exists = True
@@ -730,11 +730,11 @@ Partial Public Class DataSetWindow
                     tmpl3.HeaderTemplate = th2
 
                     Dim vj = New ValueJson() With {.Text = IIf(hasHeaders, src_col.Column, "Spalte " & src_col.Index), .Content = src_col.Target, .IsPreview = False, .IsSearch = False}
-                    vj.SetCustomData(CustomDataEnum.ColumnIndex, src_col.Index)
+                    vj.SetCustomData(CustomDataEnum.SourceIndex, src_col.Index)
 
                     ' With 3 existing data columns and no user column, the first new column gets 3
                     ' + 1 = 4 and the next one 5.
-                    vj.SetCustomData(CustomDataEnum.ColumnPersistedIndex, users_cnt + index)
+                    vj.SetCustomData(CustomDataEnum.PersistedIndex, users_cnt + index)
 
                     tmpl3.Header = vj
                     tmpl3.Binding = New Binding(colName)
@@ -753,8 +753,8 @@ Partial Public Class DataSetWindow
             For Each col As DataGridColumn In dgDataSet.Columns.Where(Function(f) TypeOf (f.Header) Is ValueJson)
                 Dim vj = CType(col.Header, ValueJson)
 
-                Dim cdSrc = vj.GetCustomData(CustomDataEnum.ColumnIndex)
-                Dim cdPers = vj.GetCustomData(CustomDataEnum.ColumnPersistedIndex)
+                Dim cdSrc = vj.GetCustomData(CustomDataEnum.SourceIndex)
+                Dim cdPers = vj.GetCustomData(CustomDataEnum.PersistedIndex)
                 Dim disp = col.DisplayIndex
                 idxList.Add(New IndexList() With {.DisplayIndex = disp, .PersistedIndex = cdPers, .SourceIndex = cdSrc})
 
@@ -938,7 +938,7 @@ Partial Public Class DataSetWindow
         ' LoadFromElement applies the next time the grid is built.
         For Each col As DataGridColumn In dgDataSet.Columns
             If TypeOf (col.Header) Is ValueJson Then
-                CType(col.Header, ValueJson).SetCustomData(CustomDataEnum.ColumnPersistedIndex, col.DisplayIndex)
+                CType(col.Header, ValueJson).SetCustomData(CustomDataEnum.PersistedIndex, col.DisplayIndex)
             End If
         Next
     End Sub

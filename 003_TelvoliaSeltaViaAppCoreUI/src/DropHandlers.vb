@@ -102,8 +102,8 @@ Public Class MyDefaultDragHandler
         ' DataContext makes this cast throw. With no app, no data is set.
         Dim app As Model.WorkflowAppDesigner = CType(CType(dragInfo.VisualSource, ListView).DataContext, PageElementsListViewControl).App
         If Not app Is Nothing Then
-            If app.Layout.PredefinedDesign = Design.Designer Then
-                ' In the Designer layout a dropped control arrives wrapped in a new page holding
+            If app.Layout.PredefinedDesign = Design.Profi Then
+                ' In the Profi layout a dropped control arrives wrapped in a new page holding
                 ' one group. Groups and separators leave here without data or Copy effect.
                 If Not TypeOf dragInfo.SourceItem Is Model.GroupFormControl AndAlso Not TypeOf dragInfo.SourceItem Is Model.SeparatorFormControl Then
 
@@ -115,14 +115,14 @@ Public Class MyDefaultDragHandler
                     s.LogTimestamp = app.LogTimestamp
                     Services.AppService.SetUniqueInputFieldName(app, s, Nothing, Nothing)
                     ' Choice lists start with one default value, so they are never empty.
-                    If s.Type = FormControlType.Dropdown Or s.Type = FormControlType.Radiobuttonlist Or s.Type = FormControlType.CheckBoxList Then
+                    If s.Type = FormControlType.Options Or s.Type = FormControlType.RadioButton Or s.Type = FormControlType.Checkbox Then
                         s.Values.Add(New Model.ValueJson() With {.IsDefault = True})
                     End If
 
                     If s.Type = FormControlType.Barcode Then
-                        s.BarcodeType = BarcodeTypesEnum.Code128C
-                        s.Color = Drawing.Color.White
-                        s.BackColor = Drawing.Color.Black
+                        s.BarcodeType = BarcodeTypesEnum.Code128
+                        s.Color = System.Drawing.Color.White
+                        s.BackColor = System.Drawing.Color.Black
                         s.PureBarcode = True
                     End If
 
@@ -135,16 +135,16 @@ Public Class MyDefaultDragHandler
             Else
                 Dim s As Model.FormControlDesigner = dragInfo.SourceItem.Clone
                 s.LogTimestamp = app.LogTimestamp
-                If s.Type = FormControlType.Dropdown Or s.Type = FormControlType.Radiobuttonlist Or s.Type = FormControlType.CheckBoxList Then
+                If s.Type = FormControlType.Options Or s.Type = FormControlType.RadioButton Or s.Type = FormControlType.Checkbox Then
                     s.Values.Add(New Model.ValueJson() With {.IsDefault = True})
                 End If
-                If s.Type = FormControlType.HeaderText Then
+                If s.Type = FormControlType.Text Then
                     s.Color = app.Layout.SchemaFontColor2
                 End If
                 If s.Type = FormControlType.Barcode Then
-                    s.BarcodeType = BarcodeTypesEnum.Code128C
-                    s.Color = Drawing.Color.White
-                    s.BackColor = Drawing.Color.Black
+                    s.BarcodeType = BarcodeTypesEnum.Code128
+                    s.Color = System.Drawing.Color.White
+                    s.BackColor = System.Drawing.Color.Black
                     s.PureBarcode = True
                 End If
 
@@ -164,8 +164,8 @@ Public Class MyDefaultDragHandler
         Dim canMove As Boolean = True
 
         Dim fcae As Model.FormControlDesigner = TryCast(dragInfo.SourceItem, Model.FormControlDesigner)
-        ' ContentElements items cannot be dragged.
-        If fcae IsNot Nothing AndAlso fcae.Category = CategoryTypeEnum.ContentElements Then
+        ' System items cannot be dragged.
+        If fcae IsNot Nothing AndAlso fcae.Category = CategoryTypeEnum.System Then
             canMove = False
         End If
 

@@ -11,17 +11,17 @@ Public NotInheritable Class FormulaToPreviewTextConverter
         Try
             If values.Length = 2 Then
                 ' If parsing fails, TryParse overwrites this with the enum's zero value, not with
-                ' Symbol.
-                Dim _type As FormulaModeEnum = FormulaModeEnum.Symbol
+                ' String.
+                Dim _type As FormulaModeEnum = FormulaModeEnum.String
                 'Wert Konvertieren
                 [Enum].TryParse(CStr(values(0)), _type)
 
                 Dim _value As String = CStr(values(1))
                 Select Case _type
-                    Case FormulaModeEnum.date
+                    Case FormulaModeEnum.DateTime
                         Return "0d,00:00"
 
-                    Case FormulaModeEnum.Number
+                    Case FormulaModeEnum.Numbers
                         If Not String.IsNullOrWhiteSpace(_value) Then
                             ' Swaps "." and "," via placeholder tokens so the second replacement
                             ' cannot undo the first. For example "#.##0,00" becomes "#,##0.00".
@@ -36,7 +36,7 @@ Public NotInheritable Class FormulaToPreviewTextConverter
                             Return "0"
                         End If
 
-                    Case FormulaModeEnum.Symbol
+                    Case FormulaModeEnum.String
                         Return "Platzhalter"
                 End Select
             End If

@@ -170,7 +170,7 @@ Public Class GroupBoxWithListViewProfi
             Next
 
             If parent_form_control IsNot Nothing Then
-                CType(parent_form_control, FormControlJson).FormControls.Remove(element)
+                CType(parent_form_control, FormControlDesigner).FormControls.Remove(element)
             End If
 
         End SyncLock

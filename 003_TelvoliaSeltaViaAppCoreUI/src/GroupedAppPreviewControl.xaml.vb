@@ -240,12 +240,12 @@ Public Class GroupedAppPreviewControl
     Private Sub CreateControls(controls As IList(Of IFormControl))
         For Each control In controls
             Select Case control.Type
-                Case FormControlType.Section
+                Case FormControlType.Group
                     CreateControls(control.FormControls)
-                Case FormControlType.Text
+                Case FormControlType.Textbox
                     Dim ctl As New TextBox
                     pnlControls.Children.Add(ctl)
-                Case FormControlType.Date
+                Case FormControlType.DateTime
                     Dim ctl As New DatePicker
                     pnlControls.Children.Add(ctl)
                 Case Else

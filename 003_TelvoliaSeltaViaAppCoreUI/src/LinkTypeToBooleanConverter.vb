@@ -16,12 +16,12 @@ Public NotInheritable Class LinkTypeToBooleanConverter
         If CType(value, Boolean) Then
             Return [Enum].Parse(GetType(LinkTypeEnum), parameter)
         Else
-            ' Unchecking returns the opposite link type. A parameter of Connection gives Relation,
-            ' and every other parameter gives Connection.
-            If [Enum].Parse(GetType(LinkTypeEnum), parameter) = LinkTypeEnum.Connection Then
-                Return LinkTypeEnum.Relation
+            ' Unchecking returns the opposite link type. A parameter of AND gives OR,
+            ' and every other parameter gives AND.
+            If [Enum].Parse(GetType(LinkTypeEnum), parameter) = LinkTypeEnum.AND Then
+                Return LinkTypeEnum.OR
             Else
-                Return LinkTypeEnum.Connection
+                Return LinkTypeEnum.AND
             End If
         End If
     End Function

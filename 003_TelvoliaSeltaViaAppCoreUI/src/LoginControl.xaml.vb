@@ -67,11 +67,11 @@ Partial Public Class LoginControl
         Me.txtDomain.Focus()
     End Sub
 
-    Private Sub Hyperlink_Click(sender As Object, e As Windows.RoutedEventArgs)
+    Private Sub Hyperlink_Click(sender As Object, e As System.Windows.RoutedEventArgs)
         System.Diagnostics.Process.Start("explorer.exe", "https://www.vendor.example")
     End Sub
 
-    Private Sub Button_Click(sender As Object, e As Windows.RoutedEventArgs)
+    Private Sub Button_Click(sender As Object, e As System.Windows.RoutedEventArgs)
         System.Diagnostics.Process.Start("explorer.exe", "https://portal.vendor.example/Account/ForgotPassword")
     End Sub
 
@@ -108,7 +108,7 @@ Partial Public Class LoginControl
         If Not Me.Account.DomainLogin.StartsWith("1000") Then
             Throw New Exception($"Der Benutzer {Account.DomainLogin} verfügt über keine Administrationsberechtigungen. Bitte melden Sie sich mit dem Administrator-Benutzer 1000@{domName} an.")
         End If
-        bw_e.Result = _cc_service.Login(Account)
+        bw_e.Result = _cc_service.Login(Account, False)
     End Sub
 
     Private Sub bw_Completed(bw_sender As Object, bw_e As ComponentModel.RunWorkerCompletedEventArgs)

@@ -60,7 +60,7 @@ Partial Public Class MappingSettingsControl
     ''' This handler only raises CloseConfigWindow, so closing the window is left to its handler and
     ''' nothing is stored here.
     ''' </summary>
-    Private Sub Button_Click(sender As Object, e As Windows.RoutedEventArgs)
+    Private Sub Button_Click(sender As Object, e As System.Windows.RoutedEventArgs)
         RaiseEvent CloseConfigWindow()
     End Sub
 End Class

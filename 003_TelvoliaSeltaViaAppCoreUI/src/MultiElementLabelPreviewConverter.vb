@@ -29,7 +29,7 @@ Public NotInheritable Class MultiElementLabelPreviewConverter
         'Status Button Bezeichnung wird im SelectionTreeView überschrieben
         Select Case _controlType
             ' These types show the raw label without required, read-only or formula markers.
-            Case FormControlType.Button, FormControlType.StatusButton, FormControlType.FormularName
+            Case FormControlType.Button, FormControlType.Button, FormControlType.Text
                 Return _label
         End Select
 

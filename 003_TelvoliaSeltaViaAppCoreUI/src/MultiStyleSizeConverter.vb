@@ -9,7 +9,7 @@ Public NotInheritable Class MultiStyleSizeConverter
     Implements IMultiValueConverter
 
     ''' <summary>
-    ''' Sizes are in device-independent units: XLarge 16, Large 14, Small 10, XSmall 8. Any other
+    ''' Sizes are in device-independent units: Larger 16, Large 14, Small 10, Smaller 8. Any other
     ''' member in values(1) falls through to values(0), then to the parameter, then to 12. Needs at
     ''' least two values.
     ''' </summary>
@@ -19,13 +19,13 @@ Public NotInheritable Class MultiStyleSizeConverter
             Dim size As TextSizeEnum = values(1)
 
             Select Case size
-                Case TextSizeEnum.XLarge
+                Case TextSizeEnum.Larger
                     Return Double.Parse(16)
                 Case TextSizeEnum.Large
                     Return Double.Parse(14)
                 Case TextSizeEnum.Small
                     Return Double.Parse(10)
-                Case TextSizeEnum.XSmall
+                Case TextSizeEnum.Smaller
                     Return Double.Parse(8)
             End Select
         End If
@@ -34,13 +34,13 @@ Public NotInheritable Class MultiStyleSizeConverter
             Dim size As TextSizeEnum = values(0)
 
             Select Case size
-                Case TextSizeEnum.XLarge
+                Case TextSizeEnum.Larger
                     Return Double.Parse(16)
                 Case TextSizeEnum.Large
                     Return Double.Parse(14)
                 Case TextSizeEnum.Small
                     Return Double.Parse(10)
-                Case TextSizeEnum.XSmall
+                Case TextSizeEnum.Smaller
                     Return Double.Parse(8)
             End Select
         End If

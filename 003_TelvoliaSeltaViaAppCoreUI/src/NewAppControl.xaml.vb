@@ -39,7 +39,7 @@ Partial Public Class NewAppControl
     Public Sub Init(apps As List(Of WorkflowAppDesigner), ByRef account As Account)
         Me.Account = account
         App = New WorkflowAppDesigner(True)
-        App.Layout.PredefinedDesign = Design.Std
+        App.Layout.PredefinedDesign = Design.Standard
 
         AppTypes.Clear()
         AppTemplates.Clear()
@@ -54,12 +54,12 @@ Partial Public Class NewAppControl
         For Each type As Design In System.Enum.GetValues(GetType(Design))
             msg = type.ToString()
 
-            If type = Design.Std Then
-                msg = Resources.Strings.ModeStdSelect
-            ElseIf type = Design.Grp Then
-                msg = Resources.Strings.ModeGrpSelect
+            If type = Design.Standard Then
+                msg = Core.Resources.Strings.ModeStdSelect
+            ElseIf type = Design.Grouped Then
+                msg = Core.Resources.Strings.ModeGrpSelect
             ElseIf type = Design.Profi Then
-                msg = Resources.Strings.ModeProfiSelect
+                msg = Core.Resources.Strings.ModeProfiSelect
             Else
                 Continue For
             End If
@@ -250,7 +250,7 @@ Partial Public Class NewAppControl
         RaiseEvent CheckName(App.Name, ok)
 
         If Not ok Then
-            MsgBox(Resources.Strings.AppNameExists, vbCritical + vbOKOnly, Resources.Strings.AppDesigner_Title & " / " & Resources.Strings.NewApp_Popup_Caption)
+            MsgBox(Core.Resources.Strings.AppNameExists, vbCritical + vbOKOnly, Core.Resources.Strings.AppDesigner_Title & " / " & Core.Resources.Strings.NewApp_Popup_Caption)
             e.Handled = True
 
             Exit Sub

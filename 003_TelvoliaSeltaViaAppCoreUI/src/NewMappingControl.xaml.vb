@@ -160,7 +160,7 @@ Partial Public Class NewMappingControl
 
         'Neues Datenlisten-Mapping
         'Es ist nur ein Mapping für die Datenliste zulässig. Der Name muss unbedingt übereinstimmen
-        If mapping_type = DalnoFen.Types.MappingTypes.DataListMapping Then
+        If mapping_type = DalnoFen.Types.MappingTypes.DataList Then
             Me.MappingTypeCheckbox.Visibility = Visibility.Collapsed
             Me.Mapping.Name = datalist_name
             Me.txtMappingName.IsReadOnly = True

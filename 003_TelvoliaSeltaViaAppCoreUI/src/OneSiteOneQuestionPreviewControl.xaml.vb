@@ -219,7 +219,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
 
                 Case Types.FormControlType.Repeat
                     Try
-                        Dim repeat_text = New TextBlock() With {.Text = element.ItemDescription & " hinzufügen", .HorizontalAlignment = Windows.HorizontalAlignment.Center, .TextWrapping = TextWrapping.Wrap, .Margin = New Thickness(0, 4, 0, 0)}
+                        Dim repeat_text = New TextBlock() With {.Text = element.ItemDescription & " hinzufügen", .HorizontalAlignment = System.Windows.HorizontalAlignment.Center, .TextWrapping = TextWrapping.Wrap, .Margin = New Thickness(0, 4, 0, 0)}
                         repeat_text.SetValue(TextBlock.FontWeightProperty, FontWeights.Bold)
 
                         ' The colour binding is attached only when ToHtml gives non-blank text, so
@@ -254,7 +254,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                             .Height = 20,
                             .Margin = New Thickness(0, 8, 0, 0),
                             .Padding = New Thickness(0),
-                            .HorizontalAlignment = Windows.HorizontalAlignment.Center
+                            .HorizontalAlignment = System.Windows.HorizontalAlignment.Center
                         }
 
                         border_icon_before.Child = rect_icon_before
@@ -264,7 +264,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                         ' Shows the allowed repeat range, e.g. Minimum 1 and Maximum 5 give "( 1 /
                         ' 5 )".
                         repeat_count.Text = "( " & element.Minimum & " / " & element.Maximum & " )"
-                        repeat_count.HorizontalAlignment = Windows.HorizontalAlignment.Center
+                        repeat_count.HorizontalAlignment = System.Windows.HorizontalAlignment.Center
                         repeat_count.FontSize = 10
                         Dim amount As TextBlock = repeat_count
                         pnlControls.Children.Add(repeat_count)
@@ -284,7 +284,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                         ' Without any overview column, a notice is shown in place of an empty
                         ' grid.
                         If Not dg.Columns.Any() Then
-                            Dim nodatagrid = New TextBlock() With {.HorizontalAlignment = Windows.HorizontalAlignment.Center, .Text = "Kein Baustein für Übersicht ausgewählt.", .Margin = New Thickness(0, 4, 0, 4)}
+                            Dim nodatagrid = New TextBlock() With {.HorizontalAlignment = System.Windows.HorizontalAlignment.Center, .Text = "Kein Baustein für Übersicht ausgewählt.", .Margin = New Thickness(0, 4, 0, 4)}
                             pnlControls.Children.Add(nodatagrid)
                         Else
                             pnlControls.Children.Add(dg)
@@ -294,13 +294,13 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                         _logger.Fatal("Exception while handling repeat control", exRep)
                     End Try
 
-                Case Types.FormControlType.FormulaLabel
+                Case Types.FormControlType.Formula
                     Try
                         Select Case element.FormulaMode
                             Case Types.FormulaModeEnum.Datetime
                                 Dim placeholder = New TextBox() With {.Text = "0d,00:00", .IsReadOnly = True}
                                 pnlControls.Children.Add(placeholder)
-                            Case Types.FormulaModeEnum.Numeric
+                            Case Types.FormulaModeEnum.Numbers
                                 Dim placeholder = New TextBox() With {.Text = "0", .IsReadOnly = True}
 
                                 Dim multi_binding = New MultiBinding()
@@ -340,20 +340,20 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                         End If
 
                         Select Case element.Mode
-                            Case Types.TimeMode.Time_Date
+                            Case Types.TimeMode.Date
                                 Dim date_picker = New DateTimePicker() With {.Format = DateTimeFormat.Custom, .FormatString = "dd.MM.yyyy", .Watermark = "Datum auswählen", .TimePickerVisibility = Visibility.Collapsed, .CultureInfo = New CultureInfo("de-DE")}
                                 date_picker.SetBinding(DateTimePicker.ValueProperty, New Binding("Element.Content"))
                                 date_picker.IsEnabled = Not calc
 
                                 pnlControls.Children.Add(date_picker)
-                            Case Types.TimeMode.time_Time_Only
+                            Case Types.TimeMode.Time
                                 Dim time_picker = New TimePicker() With {.Format = DateTimeFormat.Custom, .FormatString = "HH:mm", .Watermark = "Uhrzeit auswählen", .CultureInfo = New CultureInfo("de-DE")}
                                 time_picker.SetBinding(TimePicker.ValueProperty, New Binding("Element.Content"))
                                 time_picker.IsEnabled = Not calc
 
                                 pnlControls.Children.Add(time_picker)
 
-                            Case Types.TimeMode.Gps
+                            Case Types.TimeMode.TimeStamp
 
                                 Try
                                     Dim rect_gps = New Shapes.Rectangle
@@ -407,7 +407,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                 Case Types.FormControlType.Signature
                     Try
                         Dim stacker As New StackPanel() With {.Orientation = Orientation.Horizontal}
-                        stacker.HorizontalAlignment = Windows.HorizontalAlignment.Center
+                        stacker.HorizontalAlignment = System.Windows.HorizontalAlignment.Center
                         Dim rect_camera1 As New Shapes.Rectangle
                         rect_camera1.Width = 20
                         rect_camera1.Height = 25
@@ -431,7 +431,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                 Case Types.FormControlType.Camera
                     Try
                         Dim stacker As New StackPanel() With {.Orientation = Orientation.Horizontal}
-                        stacker.HorizontalAlignment = Windows.HorizontalAlignment.Center
+                        stacker.HorizontalAlignment = System.Windows.HorizontalAlignment.Center
                         Dim rect_camera1 As New Shapes.Rectangle
                         rect_camera1.Width = 30
                         rect_camera1.Height = 25
@@ -616,7 +616,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                         _logger.Fatal("Exception while handling drawing control", ex)
                     End Try
 
-                Case Types.FormControlType.Label
+                Case Types.FormControlType.Separator
                     Try
                         ' Three rows: an empty 70-pixel space at the top, the separator in the
                         ' middle row, and the label in the 20-pixel bottom row.
@@ -629,7 +629,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                         label_separator.SetValue(Grid.RowProperty, 1)
                         label_grid.Children.Add(label_separator)
 
-                        Dim element_label = New TextBlock() With {.Text = element.Label, .HorizontalAlignment = Windows.HorizontalAlignment.Center, .VerticalAlignment = Windows.VerticalAlignment.Bottom, .TextWrapping = TextWrapping.Wrap, .Margin = New Thickness(0, 0, 0, 5)}
+                        Dim element_label = New TextBlock() With {.Text = element.Label, .HorizontalAlignment = System.Windows.HorizontalAlignment.Center, .VerticalAlignment = System.Windows.VerticalAlignment.Bottom, .TextWrapping = TextWrapping.Wrap, .Margin = New Thickness(0, 0, 0, 5)}
                         element_label.SetValue(Grid.RowProperty, 2)
                         ' The label is drawn inside the grid, so the header label is collapsed to
                         ' avoid showing it twice.
@@ -656,9 +656,9 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                         _logger.Fatal("Exception while handling slider control", ex)
                     End Try
 
-                Case Types.FormControlType.String
+                Case Types.FormControlType.Textbox
                     Try
-                        If element.TextMode = Types.TextboxMode.Maske Then
+                        If element.TextMode = Types.TextboxMode.IsMasked Then
                             Dim mask_textbox = New MaskedTextBox() With {.IsEnabled = False, .Margin = New Thickness(0, 4, 0, 0)}
                             mask_textbox.SetBinding(MaskedTextBox.HeightProperty, GetBinding(element, "TextBoxHeightInPreview"))
                             mask_textbox.SetBinding(MaskedTextBox.MaxLengthProperty, GetBinding(element, "Maximum"))
@@ -675,7 +675,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                             ' Multi-line previews are always read-only. Single-line ones take
                             ' IsReadOnly as it is when the preview is built; a later change
                             ' reaches them through the rebuild.
-                            If element.TextMode = Types.TextboxMode.MultiLine Then
+                            If element.TextMode = Types.TextboxMode.IsMultiLine Then
                                 text_textbox.Height = 55
                                 text_textbox.VerticalScrollBarVisibility = ScrollBarVisibility.Auto
                                 text_textbox.IsReadOnly = True
@@ -691,7 +691,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                         _logger.Fatal("Exception while handling datetime control", ex)
                     End Try
 
-                Case Types.FormControlType.Option
+                Case Types.FormControlType.Options
                     Try
                         Dim combo_grid = New Grid
                         combo_grid.ColumnDefinitions.Add(New ColumnDefinition())
@@ -757,12 +757,12 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                         _logger.Fatal("Exception while handling radiobutton control", ex)
                     End Try
 
-                Case Types.FormControlType.Placeholder
+                Case Types.FormControlType.None
                     ' Hidden rather than Collapsed keeps the Auto column's width, so the preview
                     ' does not shift sideways.
                     RightArrowVisibility = Visibility.Hidden
 
-                Case Types.FormControlType.Matrix
+                Case Types.FormControlType.RatingScale
                     Try
                         Dim matrix_view = New MatrixViewControl()
                         matrix_view.Init(element, Me.App.Layout)
@@ -780,7 +780,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                         ' use the same brush.
                         rating_control.StarForegroundColor = New SolidColorBrush(Color.FromArgb(element.Color.A, element.Color.R, element.Color.G, element.Color.B))
                         rating_control.StarOutlineColor = rating_control.StarForegroundColor
-                        rating_control.HorizontalAlignment = Windows.HorizontalAlignment.Center
+                        rating_control.HorizontalAlignment = System.Windows.HorizontalAlignment.Center
                         rating_control.SetBinding(RatingsControl.ValueProperty, New Binding("Element.Content") With {.Converter = New StringToIntegerConverter()})
                         ' The star count follows Maximum. Content is a string, converted to the
                         ' number of filled stars.
@@ -824,7 +824,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                 Case Types.FormControlType.CheckBox
                     Try
                         Dim theItemsControl As New ItemsControl
-                        theItemsControl.HorizontalAlignment = Windows.HorizontalAlignment.Center
+                        theItemsControl.HorizontalAlignment = System.Windows.HorizontalAlignment.Center
 
                         Dim factoryItemsPanel As New FrameworkElementFactory(GetType(StackPanel))
 
@@ -883,7 +883,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                 Case Types.FormControlType.Audio
                     Try
                         Dim stacker As New StackPanel() With {.Orientation = Orientation.Horizontal}
-                        stacker.HorizontalAlignment = Windows.HorizontalAlignment.Center
+                        stacker.HorizontalAlignment = System.Windows.HorizontalAlignment.Center
                         Dim rect_audio As New Shapes.Rectangle
                         rect_audio.Width = 20
                         rect_audio.Height = 25
@@ -1024,7 +1024,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                     If before.Content.First().FormControls.First().Required Then BeforePage += "*"
                     If before.Content.First().FormControls.First().IsReadOnly Then BeforePage += "🔒"
 
-                    If before.Content.First().FormControls.First().DataBindings.Any OrElse before.Content.First().FormControls.First().Type = Types.FormControlType.FormulaLabel Then BeforePage += " (ƒormel)"
+                    If before.Content.First().FormControls.First().DataBindings.Any OrElse before.Content.First().FormControls.First().Type = Types.FormControlType.Formula Then BeforePage += " (ƒormel)"
                 End If
 
                 If index < App.Pages.Count - 1 Then
@@ -1034,7 +1034,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                     If after.Content.First().FormControls.First().Required Then AfterPage += "*"
                     If after.Content.First().FormControls.First().IsReadOnly Then AfterPage += "🔒"
 
-                    If after.Content.First().FormControls.First().DataBindings.Any OrElse after.Content.First().FormControls.First().Type = Types.FormControlType.FormulaLabel Then AfterPage += " (ƒormel)"
+                    If after.Content.First().FormControls.First().DataBindings.Any OrElse after.Content.First().FormControls.First().Type = Types.FormControlType.Formula Then AfterPage += " (ƒormel)"
                 End If
             End If
         End If

@@ -343,7 +343,7 @@ Public Class OptionsDialog
                 ' The view is copied first because removing from the source collection while
                 ' enumerating its view would change the sequence being enumerated.
                 Dim filter_items As New List(Of IValue)
-                For Each val In Options
+                For Each val As IValue In Options
                     filter_items.Add(val)
                 Next
                 For Each filter As IValue In filter_items
@@ -376,7 +376,7 @@ Public Class OptionsDialog
                 Dim values = _options_lists.Where(Function(f) f.IsDefault).ToList
                 If values.Count > 1 Then
                     Dim i As Integer = 0
-                    For Each val In values
+                    For Each val As IValue In values
                         If i > 0 Then
                             val.IsDefault = False
                         End If
@@ -654,7 +654,7 @@ Public Class OptionsDialog
     End Sub
     Private Sub CommandBinding_Executed_SelectImage(sender As Object, e As ExecutedRoutedEventArgs)
         ' The button's DataContext is the row's ValueJson.
-        Dim val As ValueJson = DirectCast(DirectCast(e.OriginalSource, Windows.Controls.Button).DataContext, ValueJson)
+        Dim val As ValueJson = DirectCast(DirectCast(e.OriginalSource, System.Windows.Controls.Button).DataContext, ValueJson)
         Dim openDialog As New Microsoft.Win32.OpenFileDialog With {
             .Filter = "PNG Grafik (*.png)|*.png|JPG Grafik (*.jpg)|*.jpg",
             .Title = "Grafik wählen"
@@ -691,13 +691,13 @@ Public Class OptionsDialog
             e.Handled = True
             Return
         End If
-        Dim val As ValueJson = DirectCast(DirectCast(e.OriginalSource, Windows.Controls.Button).DataContext, ValueJson)
+        Dim val As ValueJson = DirectCast(DirectCast(e.OriginalSource, System.Windows.Controls.Button).DataContext, ValueJson)
         e.CanExecute = val IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(val.CustomData)
         e.Handled = True
     End Sub
     Private Sub CommandBinding_Executed_DeleteImage(sender As Object, e As ExecutedRoutedEventArgs)
         If MsgBox("Möchten Sie das Bild wirklich löschen?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Bild löschen") = MsgBoxResult.Yes Then
-            DirectCast(DirectCast(e.OriginalSource, Windows.Controls.Button).DataContext, ValueJson).CustomData = Nothing
+            DirectCast(DirectCast(e.OriginalSource, System.Windows.Controls.Button).DataContext, ValueJson).CustomData = Nothing
         End If
         e.Handled = True
     End Sub
@@ -781,7 +781,7 @@ Public Class OptionsDialog
     Private Sub CheckBox_Click_EnableStyling(sender As Object, e As RoutedEventArgs)
         Dim val As ValueJson = sender.DataContext
         If val.LabelStyle Is Nothing Then
-            val.LabelStyle = New Models.BriteNex.TextStyle With {.Size = Types.TextSizeEnum.Default, .Alignment = Types.TextAlignmentEnum.Left}
+            val.LabelStyle = New Models.BriteNex.TextStyle With {.Size = Types.TextSizeEnum.Normal, .Alignment = Types.TextAlignmentEnum.Left}
         Else
             val.LabelStyle = Nothing
         End If

@@ -34,11 +34,11 @@ Partial Public Class PageElementsListViewControl
         Set(value As WorkflowAppDesigner)
             _app = value
             If PageElements IsNot Nothing Then
-                ' Re-enable group and Printer entries first so they come back when the design
-                ' changes away from Document; only these two types are ever switched off here.
-                For Each element In From p As FormControlDesigner In PageElements Where p.Type = FormControlType.group OrElse p.Type = FormControlType.Printer
+                ' Re-enable group and SendData entries first so they come back when the design
+                ' changes away from None; only these two types are ever switched off here.
+                For Each element In From p As FormControlDesigner In PageElements Where p.Type = FormControlType.group OrElse p.Type = FormControlType.SendData
                     element.IsEnabled = True
-                    If _app IsNot Nothing AndAlso _app.Layout.PredefinedDesign = Design.Document Then element.IsEnabled = False
+                    If _app IsNot Nothing AndAlso _app.Layout.PredefinedDesign = Design.None Then element.IsEnabled = False
                 Next
             End If
 
@@ -57,7 +57,7 @@ Partial Public Class PageElementsListViewControl
                 ' A group entry is never cloned. The host creates the group through AddGroup,
                 ' and in a Document design the double-click is ignored.
                 If TypeOf sender.DataContext Is IFormControl AndAlso CType(sender.DataContext, IFormControl).Type = FormControlType.group Then
-                    If App.Layout.PredefinedDesign = Design.Document Then 'Print document. only 1 page.
+                    If App.Layout.PredefinedDesign = Design.None Then 'Print document. only 1 page.
                         Return
                     Else
                         RaiseEvent AddGroup()
@@ -69,7 +69,7 @@ Partial Public Class PageElementsListViewControl
             ' The palette entry stays in the list untouched, and the host receives a clone.
             Dim newElement As FormControlDesigner = CType(CType(sender, ListViewItem).DataContext.Clone, FormControlDesigner)
             ' These choice types start with one value entry marked as default.
-            If newElement.Type = FormControlType.checkbox OrElse newElement.Type = FormControlType.options OrElse newElement.Type = FormControlType.combobox Then
+            If newElement.Type = FormControlType.checkbox OrElse newElement.Type = FormControlType.options OrElse newElement.Type = FormControlType.Options Then
                 newElement.Values.Add(New ValueJson() With {.IsDefault = True})
             End If
             RaiseEvent AddElement(newElement)
@@ -89,7 +89,7 @@ Partial Public Class PageElementsListViewControl
         PageElements.Add(New AudioFormControl())
         PageElements.Add(New LocationFormControl())
 
-        PageElements.Add(New DataSetFormControl With {.Category = CategoryTypeEnum.Data})
+        PageElements.Add(New DataSetFormControl With {.Category = CategoryTypeEnum.Input})
         PageElements.Add(New BarcodeFormControl())
 
         ' Numeric field, limited to zero and above for both integer and double values.
@@ -110,9 +110,9 @@ Partial Public Class PageElementsListViewControl
         PageElements.Add(New RadioButtonFormControl())
 
         ' Email and password are capped at 254.
-        PageElements.Add(New TextBoxFormControl With {.TextMode = TextboxMode.email, .Maximum = 254}) 'Emailadres
-        PageElements.Add(New TextBoxFormControl With {.TextMode = TextboxMode.password, .Maximum = 254}) 'Password
-        PageElements.Add(New TextBoxFormControl With {.TextMode = TextboxMode.url, .Maximum = Int32.MaxValue, .Minimum = Int32.MinValue}) 'URL
+        PageElements.Add(New TextBoxFormControl With {.TextMode = TextboxMode.IsMailInput, .Maximum = 254}) 'Emailadres
+        PageElements.Add(New TextBoxFormControl With {.TextMode = TextboxMode.IsPassword, .Maximum = 254}) 'Password
+        PageElements.Add(New TextBoxFormControl With {.TextMode = TextboxMode.IsUrl, .Maximum = Int32.MaxValue, .Minimum = Int32.MinValue}) 'URL
 
         PageElements.Add(New DocumentFormControl)
         PageElements.Add(New RatingScaleFormControl())
@@ -122,13 +122,13 @@ Partial Public Class PageElementsListViewControl
         PageElements.Add(New StarRatingFormControl() With {.Maximum = 5})
 
         PageElements.Add(New SeparatorFormControl)
-        PageElements.Add(New FormulaFormControl With {.FormulaMode = FormulaModeEnum.Normal})
-        PageElements.Add(New FormulaFormControl With {.FormulaMode = FormulaModeEnum.Cell})
-        PageElements.Add(New FormulaFormControl With {.FormulaMode = FormulaModeEnum.Data})
+        PageElements.Add(New FormulaFormControl With {.FormulaMode = FormulaModeEnum.Numbers})
+        PageElements.Add(New FormulaFormControl With {.FormulaMode = FormulaModeEnum.Numbers})
+        PageElements.Add(New FormulaFormControl With {.FormulaMode = FormulaModeEnum.String})
 
         'System elements
         PageElements.Add(New SliderFormControl With {.Category = CategoryTypeEnum.System})
-        PageElements.Add(New TextBoxFormControl With {.TextMode = TextboxMode.fixedtext, .Category = CategoryTypeEnum.System})
+        PageElements.Add(New TextBoxFormControl With {.TextMode = TextboxMode.IsSingleLine, .Category = CategoryTypeEnum.System})
         PageElements.Add(New FileFormControl With {.Category = CategoryTypeEnum.System})
         PageElements.Add(New BarcodeGeneratorFormControl With {.Category = CategoryTypeEnum.System})
 

@@ -9,9 +9,9 @@ Public NotInheritable Class RepeatModeMultiConverter
         ' Both bindings must be resolved. Otherwise the result is False.
         If Not values(0) Is DependencyProperty.UnsetValue And Not values(1) Is DependencyProperty.UnsetValue Then
             Try
-                ' True only for a ComboBox whose design is not Browser. A failed cast is swallowed
+                ' True only for an Options element whose design is not None. A failed cast is swallowed
                 ' and gives False.
-                If DirectCast(values(0), FormControlType) = FormControlType.ComboBox AndAlso DirectCast(values(1), Design) <> Design.Browser Then
+                If DirectCast(values(0), FormControlType) = FormControlType.Options AndAlso DirectCast(values(1), Design) <> Design.None Then
                     Return True
                 End If
             Catch ex As Exception

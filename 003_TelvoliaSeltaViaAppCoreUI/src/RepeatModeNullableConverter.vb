@@ -7,9 +7,9 @@ Public NotInheritable Class RepeatModeNullableConverter
 
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
 
-        ' A missing value is shown as Once.
+        ' A missing value is shown as Inline.
         If value Is Nothing OrElse (TypeOf (value) Is RepeatModeEnum? AndAlso Not CType(value, RepeatModeEnum?).HasValue) Then
-            Return RepeatModeEnum.Once
+            Return RepeatModeEnum.Inline
         End If
 
         Return value
@@ -17,7 +17,7 @@ Public NotInheritable Class RepeatModeNullableConverter
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
 
-        ' ConvertBack passes the value through unchanged, so the Once default is never written
+        ' ConvertBack passes the value through unchanged, so the Inline default is never written
         ' back by this converter.
         Return value
     End Function

@@ -138,13 +138,13 @@ Public NotInheritable Class StyleSizeToDoubeConverter
         If value IsNot Nothing AndAlso TypeOf (value) Is TextSizeEnum Then
             Dim p As TextSizeEnum = value
             Select Case p
-                Case TextSizeEnum.XLarge
+                Case TextSizeEnum.Larger
                     Return Double.Parse(16)
                 Case TextSizeEnum.Large
                     Return Double.Parse(14)
                 Case TextSizeEnum.Small
                     Return Double.Parse(10)
-                Case TextSizeEnum.XSmall
+                Case TextSizeEnum.Smaller
                     Return Double.Parse(8)
             End Select
         End If

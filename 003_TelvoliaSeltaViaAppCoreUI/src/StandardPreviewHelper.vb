@@ -137,7 +137,7 @@ Public Class StandardPreviewHelper
 
     ''' <summary>
     ''' Renders each control as preview elements appended to pnlControls, in list order. Every
-    ''' item must be a FormControlDesigner that can also be cast to FormControlJson. An
+    ''' item must be a FormControlDesigner. An
     ''' exception outside the dataset branch ends the loop, and elements already added stay in
     ''' the panel.
     ''' </summary>
@@ -146,15 +146,15 @@ Public Class StandardPreviewHelper
             _logger.DebugFormat("try adding {0} controls to preview", controls.Count)
             For Each element As FormControlDesigner In controls
                 ' Control types without a Case add nothing to the preview.
-                Select Case CType(element, FormControlJson).Type
+                Select Case CType(element, FormControlDesigner).Type
                     Case FormControlType.Dataset
                         Try
                             _logger.DebugFormat("try adding dataset control")
 
                             'Der Label
                             HandleLabel(element, pnlControls)
-                            Dim columns = CType(element, FormControlJson).Values.Where(Function(f) f.Target = "Columns")
-                            Dim rows = CType(element, FormControlJson).Values.Where(Function(f) f.Target = "Rows")
+                            Dim columns = CType(element, FormControlDesigner).Values.Where(Function(f) f.Target = "Columns")
+                            Dim rows = CType(element, FormControlDesigner).Values.Where(Function(f) f.Target = "Rows")
                             Dim previewColDefault As New List(Of String)
                             Dim previewColIndex As Integer = -1
                             Dim previewDefaultRowIndex As Integer = -1
@@ -199,7 +199,7 @@ Public Class StandardPreviewHelper
 
 
                             cmb.SelectedIndex = previewDefaultRowIndex
-                            If CType(element, FormControlJson).IsAutoComplete Then
+                            If CType(element, FormControlDesigner).IsAutoComplete Then
                                 cmb.IsTextSearchEnabled = True
                                 cmb.IsEditable = True
                             End If
@@ -249,7 +249,7 @@ Public Class StandardPreviewHelper
                         HandleLabel(element, pnlControls)
                         ' MaskInput uses the masked box. Every other mode gets the watermark
                         ' box, with the label text as its watermark.
-                        If CType(element, FormControlJson).TextMode = TextboxMode.MaskInput Then
+                        If CType(element, FormControlDesigner).TextMode = TextboxMode.IsMasked Then
                             Dim txt As New Xceed.Wpf.Toolkit.MaskedTextBox With {.IsEnabled = False, .Margin = New Thickness(0, 4, 0, 0)}
                             txt.SetBinding(TextBox.HeightProperty, GetBinding(element, "TextBoxHeightInPreview", BindingMode.OneWay))
                             txt.SetBinding(TextBox.MaxLengthProperty, GetBinding(element, "Maximum", BindingMode.OneWay))
@@ -312,7 +312,7 @@ Public Class StandardPreviewHelper
                         Catch ex As Exception
 
                         End Try
-                    Case FormControlType.ImageSlider
+                    Case FormControlType.Image
                         'Der Label
                         HandleLabel(element, pnlControls)
                         Dim img As New System.Windows.Controls.Image
@@ -324,13 +324,13 @@ Public Class StandardPreviewHelper
                         ' AddRepeat renders its own label and then recurses into the group's
                         ' child controls.
                         AddRepeat(pnlControls, element)
-                    Case FormControlType.Matrix
+                    Case FormControlType.RatingScale
                         'Der Label
                         HandleLabel(element, pnlControls)
                         Dim matrix As New MatrixViewControl
                         matrix.Init(element, App.Layout)
                         AddControl(pnlControls, matrix, element)
-                    Case FormControlType.Rating
+                    Case FormControlType.StarRating
                         'Der Label
                         HandleLabel(element, pnlControls)
                         Dim rating As New RatingsControl
@@ -350,7 +350,7 @@ Public Class StandardPreviewHelper
                         rating.SetBinding(RatingsControl.NumberOfStarsProperty, GetBinding(element, "Maximum", BindingMode.OneWay))
                         rating.SetBinding(RatingsControl.ValueProperty, GetBinding(element, "Content", BindingMode.OneWay))
                         AddControl(pnlControls, rating, element)
-                    Case FormControlType.Image_Single
+                    Case FormControlType.Image
                         'Der Label
                         HandleLabel(element, pnlControls)
                         Dim btnPict As New StackPanel With {.Orientation = Orientation.Vertical, .Margin = New Thickness(0, 2, 0, 0), .HorizontalAlignment = HorizontalAlignment.Center}
@@ -385,11 +385,11 @@ Public Class StandardPreviewHelper
                         ' same name is overwritten.
                         AddHandler txt.MouseDown, Sub(sender, e)
                                                       If e.ChangedButton = MouseButton.Left Then
-                                                          If CType(element, FormControlJson).Values.Any Then
-                                                              Dim bstr = AppService.StringToByte(CType(element, FormControlJson).Values.First.Content)
-                                                              Dim fil = New FileInfo(CType(element, FormControlJson).Values.First.Text)
+                                                          If CType(element, FormControlDesigner).Values.Any Then
+                                                              Dim bstr = AppService.StringToByte(CType(element, FormControlDesigner).Values.First.Content)
+                                                              Dim fil = New FileInfo(CType(element, FormControlDesigner).Values.First.Text)
                                                               Dim tempDir = IO.Path.GetFullPath(IO.Path.GetTempPath())
-                                                              Dim fileName = IO.Path.GetFileName(CType(element, FormControlJson).Values.First.Text)
+                                                              Dim fileName = IO.Path.GetFileName(CType(element, FormControlDesigner).Values.First.Text)
                                                               If Not String.IsNullOrWhiteSpace(fileName) Then
                                                                   Dim tmpPath = IO.Path.GetFullPath(IO.Path.Combine(tempDir, fileName))
                                                                   Dim tmpDir = IO.Path.GetDirectoryName(tmpPath)
@@ -410,7 +410,7 @@ Public Class StandardPreviewHelper
                     Case FormControlType.DateTime
                         'Der Label
                         HandleLabel(element, pnlControls)
-                        Select Case CType(element, FormControlJson).Mode
+                        Select Case CType(element, FormControlDesigner).Mode
                             Case TimeMode.Date
                                 Dim datepicker As Xceed.Wpf.Toolkit.DateTimePicker = New Xceed.Wpf.Toolkit.DateTimePicker
                                 datepicker.Format = Xceed.Wpf.Toolkit.DateTimeFormat.Custom
@@ -442,7 +442,7 @@ Public Class StandardPreviewHelper
                                 timepicker.CultureInfo = New System.Globalization.CultureInfo("de-DE")
                                 timepicker.SetBinding(Xceed.Wpf.Toolkit.Primitives.UpDownBase(Of DateTime?).ValueProperty, GetBinding(element, "Content", BindingMode.OneWay))
                                 AddControl(pnlControls, timepicker, element)
-                            Case TimeMode.Icon
+                            Case TimeMode.TimeStamp
                                 Dim rec = New System.Windows.Shapes.Rectangle
                                 rec.Width = 25
                                 rec.Height = 25
@@ -477,7 +477,7 @@ Public Class StandardPreviewHelper
                                 pnlControls.Children.Add(timepicker)
                         End Select
 
-                    Case FormControlType.TextBlock
+                    Case FormControlType.Text
                         Dim tb As New TextBlock With {.TextWrapping = TextWrapping.Wrap}
                         tb.SetBinding(TextBlock.TextProperty, GetBinding(element, "Label", BindingMode.OneWay))
                         ' The label block collapses through StringToVisibilityConverter with
@@ -508,10 +508,10 @@ Public Class StandardPreviewHelper
                         ' is rendered. HasUnsavedChanges is read before the two assignments
                         ' and written back after them, so only previewing leaves the flag as
                         ' it was. Keep that read-clear-restore order.
-                        If Not String.IsNullOrWhiteSpace(CType(element, FormControlJson).BeforeText) OrElse Not String.IsNullOrWhiteSpace(CType(element, FormControlJson).AfterText) Then
+                        If Not String.IsNullOrWhiteSpace(CType(element, FormControlDesigner).BeforeText) OrElse Not String.IsNullOrWhiteSpace(CType(element, FormControlDesigner).AfterText) Then
                             Dim stay = App.HasUnsavedChanges
-                            CType(element, FormControlJson).BeforeText = ""
-                            CType(element, FormControlJson).AfterText = ""
+                            CType(element, FormControlDesigner).BeforeText = ""
+                            CType(element, FormControlDesigner).AfterText = ""
                             App.HasUnsavedChanges = stay
                         End If
                     Case FormControlType.Radiobutton
@@ -531,7 +531,7 @@ Public Class StandardPreviewHelper
                         itemsHost.ItemTemplateSelector = New RadioButtonItemsSelector()
                         itemsHost.SetBinding(ItemsControl.ItemsSourceProperty, GetBinding(element, "Values", BindingMode.OneWay))
                         AddControl(pnlControls, itemsHost, element)
-                    Case FormControlType.Combobox
+                    Case FormControlType.Options
                         'Der Label
                         HandleLabel(element, pnlControls)
                         Dim g As Grid = New Grid()
@@ -572,7 +572,7 @@ Public Class StandardPreviewHelper
                         rec.OpacityMask = New VisualBrush With {.Visual = appbar_pages}
                         stpl.Children.Add(rec)
                         AddControl(pnlControls, stpl, element)
-                    Case FormControlType.Document_Media
+                    Case FormControlType.File
                         'Der Label
                         HandleLabel(element, pnlControls)
 
@@ -599,7 +599,7 @@ Public Class StandardPreviewHelper
                         rec2.SetBinding(UIElement.VisibilityProperty, GetBinding(element, "CanLoadFromLibrary", New BooleanToVisibilityConverter, ""))
                         stpl.Children.Add(rec2)
                         AddControl(pnlControls, stpl, element)
-                    Case FormControlType.Coordinate
+                    Case FormControlType.Gps
                         'Der Label
                         HandleLabel(element, pnlControls)
                         Dim rec = New System.Windows.Shapes.Rectangle
@@ -619,7 +619,7 @@ Public Class StandardPreviewHelper
                         img.SetBinding(System.Windows.Controls.Image.SourceProperty, GetBinding(element, "Values", New Base64ValuesToBitmapImageConverter, "pack://application:,,,/Telvolia.App.Core.UI;component/Images/Drawing.png" _
                                         , Nothing))
                         AddControl(pnlControls, img, element)
-                    Case FormControlType.Divider
+                    Case FormControlType.Separator
                         AddBeforeText(pnlControls, element)
                         Dim spn As New Grid
                         spn.Background = System.Windows.Media.Brushes.LightGray
@@ -644,7 +644,7 @@ Public Class StandardPreviewHelper
                         txt.SetBinding(TextBlock.TextProperty, mb)
                         spn.Children.Add(txt)
                         AddControl(pnlControls, spn, element)
-                    Case FormControlType.Divider_Horizontal
+                    Case FormControlType.Separator
                         'Der Label
                         HandleLabel(element, pnlControls)
                         Dim sep As New Separator
@@ -672,7 +672,7 @@ Public Class StandardPreviewHelper
                         rec.OpacityMask = New VisualBrush With {.Visual = appbar_microphone_google}
                         StpPnl.Children.Add(rec)
                         AddControl(pnlControls, StpPnl, element)
-                    Case FormControlType.Geo_Location
+                    Case FormControlType.Location
                         'Der Label
                         HandleLabel(element, pnlControls)
                         Dim rec = New System.Windows.Shapes.Rectangle
@@ -753,7 +753,7 @@ Public Class StandardPreviewHelper
         If Not String.IsNullOrWhiteSpace(ColorTranslator.ToHtml(App.Layout.SchemaFontColor3)) Then
             rec.SetBinding(Shape.FillProperty, New Binding("App.Layout.SchemaFontColor3") With {.Mode = BindingMode.OneWay, .Converter = New StringToBrush})
         End If
-        rec.OpacityMask = New Windows.Media.VisualBrush With {.Visual = appbar_barcode}
+        rec.OpacityMask = New System.Windows.Media.VisualBrush With {.Visual = appbar_barcode}
         AddControl(pnlControls, rec, element)
         ' The value box is added without an element, so the help icon appears only once, next
         ' to the icon above.
@@ -794,16 +794,16 @@ Public Class StandardPreviewHelper
         Dim tmp As TextBlock = Nothing
         ' The label block is added only when Label has text. The asterisk appended below then
         ' shows in that block.
-        If Not String.IsNullOrWhiteSpace(CType(element, FormControlJson).Label) Then
-            tmp = New TextBlock With {.Text = CType(element, FormControlJson).Label, .TextWrapping = TextWrapping.Wrap, .Margin = New Thickness(0, 4, 0, 0)}
+        If Not String.IsNullOrWhiteSpace(CType(element, FormControlDesigner).Label) Then
+            tmp = New TextBlock With {.Text = CType(element, FormControlDesigner).Label, .TextWrapping = TextWrapping.Wrap, .Margin = New Thickness(0, 4, 0, 0)}
             AddColorToTextBlock(tmp)
             AddControl(pnlControls, tmp, Nothing)
         End If
 
         ' I put the required fellow inside the label field
-        If CType(element, FormControlJson).Required Then
+        If CType(element, FormControlDesigner).Required Then
             If tmp Is Nothing Then
-                tmp = New TextBlock With {.Text = CType(element, FormControlJson).Label, .TextWrapping = TextWrapping.Wrap, .Margin = New Thickness(0, 4, 0, 0)}
+                tmp = New TextBlock With {.Text = CType(element, FormControlDesigner).Label, .TextWrapping = TextWrapping.Wrap, .Margin = New Thickness(0, 4, 0, 0)}
                 AddColorToTextBlock(tmp)
             End If
             tmp.Text += "*"
@@ -829,7 +829,7 @@ Public Class StandardPreviewHelper
         Dim g As New Grid
         g.ColumnDefinitions.Add(New ColumnDefinition)
         g.ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(20)})
-        Dim txt As New TextBlock With {.Text = CType(element, FormControlJson).ItemDescription + " hinzufügen", .HorizontalAlignment = HorizontalAlignment.Center, .TextWrapping = TextWrapping.Wrap, .Margin = New Thickness(0, 4, 0, 0)}
+        Dim txt As New TextBlock With {.Text = CType(element, FormControlDesigner).ItemDescription + " hinzufügen", .HorizontalAlignment = HorizontalAlignment.Center, .TextWrapping = TextWrapping.Wrap, .Margin = New Thickness(0, 4, 0, 0)}
         txt.SetValue(TextBlock.FontWeightProperty, FontWeights.Bold)
         AddColorToTextBlock(txt)
         pnlContent.Children.Add(txt)
@@ -859,7 +859,7 @@ Public Class StandardPreviewHelper
 
         ' AfterText is read once here, not bound. Editing it later changes the icon only after
         ' the preview is rebuilt.
-        If Not String.IsNullOrWhiteSpace(CType(element, FormControlJson).AfterText) Then
+        If Not String.IsNullOrWhiteSpace(CType(element, FormControlDesigner).AfterText) Then
             Dim pop = New System.Windows.Shapes.Rectangle With {
                .Cursor = Cursors.Help,
                .Margin = New Thickness(0, 2, 0, 0),
@@ -868,21 +868,21 @@ Public Class StandardPreviewHelper
                .OpacityMask = New VisualBrush With {.Stretch = Stretch.Uniform, .Visual = appbar_information_circle}
            }
 
-            Dim toolTip As System.Windows.Controls.ToolTip = New System.Windows.Controls.ToolTip With {.Content = New TextBlock With {.Text = CType(element, FormControlJson).AfterText}}
+            Dim toolTip As System.Windows.Controls.ToolTip = New System.Windows.Controls.ToolTip With {.Content = New TextBlock With {.Text = CType(element, FormControlDesigner).AfterText}}
             pop.ToolTip = toolTip
             Grid.SetColumn(pop, 1)
             g.Children.Add(pop)
         End If
         Dim r As New TextBlock
         ' Shows the repeat bounds. Example: Minimum 1 and Maximum 5 give "( 1 / 5 )".
-        r.Text = "( " & CType(element, FormControlJson).Minimum & " / " & CType(element, FormControlJson).Maximum & " )"
+        r.Text = "( " & CType(element, FormControlDesigner).Minimum & " / " & CType(element, FormControlDesigner).Maximum & " )"
         r.HorizontalAlignment = HorizontalAlignment.Center
         r.FontSize = 10
         AddColorToTextBlock(r)
         pnlContent.Children.Add(r)
         g.Children.Add(pnlContent)
         pnlControls.Children.Add(g)
-        Dim txt2 As New TextBlock With {.Text = "n. " + CType(element, FormControlJson).ItemDescription, .FontSize = 13, .FontWeight = FontWeights.Bold, .Margin = New Thickness(5, 4, 0, 4)}
+        Dim txt2 As New TextBlock With {.Text = "n. " + CType(element, FormControlDesigner).ItemDescription, .FontSize = 13, .FontWeight = FontWeights.Bold, .Margin = New Thickness(5, 4, 0, 4)}
         txt2.SetValue(TextBlock.FontWeightProperty, FontWeights.Bold)
         If Not String.IsNullOrWhiteSpace(ColorTranslator.ToHtml(App.Layout.SchemaColor1)) Then
             txt2.SetBinding(TextBlock.ForegroundProperty, New Binding("App.Layout.SchemaColor1") With {.Mode = BindingMode.OneWay, .Converter = New StringToBrush})
@@ -890,7 +890,7 @@ Public Class StandardPreviewHelper
         ' The element must also be a RepeatFormControl, or the cast throws out to the caller's
         ' catch. A RepeatMode of Nothing is treated like any non-table mode and shows the "n.
         ' ..." title.
-        If CType(element, RepeatFormControl).RepeatMode.HasValue AndAlso CType(element, RepeatFormControl).RepeatMode.Value = RepeatModeEnum.Table Then
+        If CType(element, RepeatFormControl).RepeatMode.HasValue AndAlso CType(element, RepeatFormControl).RepeatMode.Value = RepeatModeEnum.Inline Then
             Dim dt As New DataGrid
             dt.HeadersVisibility = DataGridHeadersVisibility.All
             dt.AutoGenerateColumns = False
@@ -899,12 +899,12 @@ Public Class StandardPreviewHelper
             ' Only children flagged ShowInRepeatOverview get a column. All columns share width
             ' equally (5* each), and each header shows the child's Label through its own
             ' binding.
-            For Each fc As FormControlDesigner In CType(element, FormControlJson).FormControls.Where(Function(f) f.ShowInRepeatOverview)
+            For Each fc As FormControlDesigner In CType(element, FormControlDesigner).FormControls.Where(Function(f) f.ShowInRepeatOverview)
                 Dim col As New DataGridTextColumn() With {.Width = New DataGridLength(5, DataGridLengthUnitType.Star)}
                 Dim tmp As New DataTemplate
                 Dim spf As New FrameworkElementFactory(GetType(StackPanel))
                 ' I have to use the Label for displaying - not the inputfieldname
-                spf.Name = CType(fc, FormControlJson).InputFieldName
+                spf.Name = CType(fc, FormControlDesigner).InputFieldName
                 Dim txc As New FrameworkElementFactory(GetType(TextBlock))
                 txc.SetBinding(TextBlock.TextProperty, GetBinding(fc, "Label", BindingMode.OneWay))
                 spf.AppendChild(txc)
@@ -928,7 +928,7 @@ Public Class StandardPreviewHelper
         pnlControls.Children.Add(pnl)
         ' Children are rendered into a panel indented 10 pixels, through the same AddControls.
         ' Nested repeat groups recurse one level deeper for each nesting.
-        AddControls(pnl, CType(element, FormControlJson).FormControls)
+        AddControls(pnl, CType(element, FormControlDesigner).FormControls)
 
     End Sub
 

@@ -89,9 +89,9 @@ Partial Public Class UserPropertiesDialog
         Dim _bg As New BackgroundWorker
 
         If PasswordRequired Then
-            Busy(Resources.Strings.Busy_UserCreate)
+            Busy(Core.Resources.Strings.Busy_UserCreate)
         Else
-            Busy(Resources.Strings.Busy_UserUpdate)
+            Busy(Core.Resources.Strings.Busy_UserUpdate)
         End If
 
         AddHandler _bg.DoWork, AddressOf backgroundOk_doWork
@@ -110,7 +110,7 @@ Partial Public Class UserPropertiesDialog
     ''' <summary>
     ''' ShowDialog returns False, so the caller copies nothing back.
     ''' </summary>
-    Private Sub Button_Click_Close(sender As Object, e As Windows.RoutedEventArgs)
+    Private Sub Button_Click_Close(sender As Object, e As System.Windows.RoutedEventArgs)
         DialogResult = False
         Me.Close()
         e.Handled = True
@@ -143,12 +143,12 @@ Partial Public Class UserPropertiesDialog
             Dim _result = TelvoliaService.CreateUser(Account, User)
 
             If Not _result.Success Then
-                Throw New Exception(Resources.Strings.Users_CreateFailure & vbCrLf & _result.ErrorString)
+                Throw New Exception(Core.Resources.Strings.Users_CreateFailure & vbCrLf & _result.ErrorString)
             End If
         Else
             Dim _result = TelvoliaService.UpdateUser(Account, User)
             If Not _result.Success Then
-                Throw New Exception(Resources.Strings.Users_UpdateFailure & vbCrLf & _result.ErrorString)
+                Throw New Exception(Core.Resources.Strings.Users_UpdateFailure & vbCrLf & _result.ErrorString)
             End If
         End If
     End Sub
@@ -163,7 +163,7 @@ Partial Public Class UserPropertiesDialog
             DialogResult = True
             Me.Close()
         Else
-            MsgBox(es.Error.Message, MsgBoxStyle.Critical, Resources.Strings.Users_Caption)
+            MsgBox(es.Error.Message, MsgBoxStyle.Critical, Core.Resources.Strings.Users_Caption)
         End If
     End Sub
 

@@ -55,7 +55,7 @@ Public Class UsersDialog
         End Set
     End Property
 
-    Private _busy_message As String = Resources.Strings.Busy_Waiting
+    Private _busy_message As String = Core.Resources.Strings.Busy_Waiting
     Public Property BusyMessage As String
         Get
             Return _busy_message
@@ -80,8 +80,8 @@ Public Class UsersDialog
     ''' The preview handler marks the press handled, so the button never sees it and Click does not
     ''' fire a second time. Click still serves keyboard activation.
     ''' </summary>
-    Private Sub Button_Click_Delete(sender As Object, e As Windows.RoutedEventArgs)
-        If MsgBox(Resources.Strings.Question_DeleteUser, MsgBoxStyle.Question Or MsgBoxStyle.YesNo, Resources.Strings.Users_Caption) = MsgBoxResult.Yes Then
+    Private Sub Button_Click_Delete(sender As Object, e As System.Windows.RoutedEventArgs)
+        If MsgBox(Core.Resources.Strings.Question_DeleteUser, MsgBoxStyle.Question Or MsgBoxStyle.YesNo, Core.Resources.Strings.Users_Caption) = MsgBoxResult.Yes Then
             Dim user = CType(sender, FrameworkElement).DataContext
             If user IsNot Nothing AndAlso TypeOf user Is Model.User Then
                 Try
@@ -90,13 +90,13 @@ Public Class UsersDialog
                     TelvoliaService.DeleteUser(Account, user)
                     UsersView.Remove(user)
                 Catch ex As Exception
-                    MsgBox(Resources.Strings.Users_DeleteFailure, MsgBoxStyle.Critical, Resources.Strings.Users_Caption)
+                    MsgBox(Core.Resources.Strings.Users_DeleteFailure, MsgBoxStyle.Critical, Core.Resources.Strings.Users_Caption)
                 End Try
             End If
         End If
         e.Handled = True
     End Sub
-    Private Sub Button_Click_Edit(sender As Object, e As Windows.RoutedEventArgs)
+    Private Sub Button_Click_Edit(sender As Object, e As System.Windows.RoutedEventArgs)
         Dim user = CType(sender, FrameworkElement).DataContext
         If user IsNot Nothing AndAlso TypeOf user Is Model.User Then
             Dim _user = CType(user, Model.User)
@@ -120,7 +120,7 @@ Public Class UsersDialog
         e.Handled = True
     End Sub
 
-    Private Sub Button_Click_Close(sender As Object, e As Windows.RoutedEventArgs)
+    Private Sub Button_Click_Close(sender As Object, e As System.Windows.RoutedEventArgs)
         Me.Close()
     End Sub
 

@@ -196,39 +196,39 @@ Public Class VisibilityConditionWindow
                         _op.Text = "="
                     Case OperatorTypeEnum.greater
                         _op.Text = ">"
-                    Case OperatorTypeEnum.greaterequal
+                    Case OperatorTypeEnum.GREATEROREQUAL
                         _op.Text = ">="
                     Case OperatorTypeEnum.less
                         _op.Text = "<"
-                    Case OperatorTypeEnum.lessequal
+                    Case OperatorTypeEnum.LESSOREQUAL
                         _op.Text = "<="
-                    Case OperatorTypeEnum.unequal
+                    Case OperatorTypeEnum.NOTEQUALS
                         _op.Text = "<>"
-                    Case OperatorTypeEnum.active
+                    Case OperatorTypeEnum.TRUE
                         _op.Text = "Aktiv"
-                    Case OperatorTypeEnum.notactive
+                    Case OperatorTypeEnum.FALSE
                         _op.Text = "Nicht aktiv"
-                    Case OperatorTypeEnum.like_begin
+                    Case OperatorTypeEnum.STARTSWITH
                         _op.Text = "Beginnt mit"
-                    Case OperatorTypeEnum.like_end
+                    Case OperatorTypeEnum.ENDSWITH
                         _op.Text = "Endet mit"
-                    Case OperatorTypeEnum.like_all
+                    Case OperatorTypeEnum.CONTAINS
                         _op.Text = "Enthält"
-                    Case OperatorTypeEnum.not_like_begin
+                    Case OperatorTypeEnum.NOTSTARTSWITH
                         _op.Text = "Beginnt nicht mit"
-                    Case OperatorTypeEnum.not_like_end
+                    Case OperatorTypeEnum.NOTENDSWITH
                         _op.Text = "Endet nicht mit"
-                    Case OperatorTypeEnum.not_like_all
+                    Case OperatorTypeEnum.NOTCONTAINS
                         _op.Text = "Enthält nicht"
-                    Case OperatorTypeEnum.length_equals
+                    Case OperatorTypeEnum.LENGTHEQUALS
                         _op.Text = "Zeichenanzahl ="
-                    Case OperatorTypeEnum.length_unequal
+                    Case OperatorTypeEnum.LENGTHNOTEQUALS
                         _op.Text = "Zeichenanzahl <>"
-                    Case OperatorTypeEnum.length_greater
+                    Case OperatorTypeEnum.LENGTHGREATER
                         _op.Text = "Zeichenanzahl >"
-                    Case OperatorTypeEnum.length_less
+                    Case OperatorTypeEnum.LENGTHLESS
                         _op.Text = "Zeichenanzahl <"
-                    Case OperatorTypeEnum.visible_equals
+                    Case OperatorTypeEnum.VISIBLE
                         _op.Text = "Sichtbar"
                 End Select
                 _ops.Add(_op)
@@ -286,7 +286,7 @@ Public Class VisibilityConditionWindow
         If mode = Definitions.VisibilityConditionModeEnum.report_table_row Then
             ' Table row rules can only refer to the element's own child controls.
             For Each f As FormControlDesigner In element.FormControls.
-                Where(Function(a As FormControlDesigner) a.Category <> FormControlCategoryEnum.virtual)
+                Where(Function(a As FormControlDesigner) a.Category <> CategoryTypeEnum.System)
                 ' A rule may not refer to the element it controls. Virtual controls are never
                 ' offered.
                 If Not f.Id = element.Id Then
@@ -297,7 +297,7 @@ Public Class VisibilityConditionWindow
             For Each p As DalnoFen.Interfaces.BriteNex.IPage In app.Pages
                 For Each c As DalnoFen.Interfaces.BriteNex.IFormControl In p.Content
                     For Each f As FormControlDesigner In c.FormControls.
-                        Where(Function(a As FormControlDesigner) a.Category <> FormControlCategoryEnum.virtual)
+                        Where(Function(a As FormControlDesigner) a.Category <> CategoryTypeEnum.System)
                         If Not f.Id = element.Id Then
                             _form_controls.Add(f)
                             ' A repeat's children are offered only for the repeat that contains
@@ -325,7 +325,7 @@ Public Class VisibilityConditionWindow
         ' point do not reach the rule combos.
         Dim tmp = FormControls.ToList
         sw.Stop()
-        For Each c As Condition In Condition.Conditions
+        For Each c As Model.Condition In Condition.Conditions
             If Not String.IsNullOrWhiteSpace(c.Source) Then
                 ' A source naming a field that is no longer a candidate is blanked, so StopClosing
                 ' then reports the rule as incomplete.
@@ -340,10 +340,10 @@ Public Class VisibilityConditionWindow
             AddHandler c.PropertyChanged,
                 Sub(ss, ee)
                     If ee.PropertyName = "Source" Then
-                        HandleSourceChange(CType(ss, Condition))
+                        HandleSourceChange(CType(ss, Model.Condition))
                     End If
                     If ee.PropertyName = "Operator" Then
-                        HandleOperatorChange(CType(ss, Condition))
+                        HandleOperatorChange(CType(ss, Model.Condition))
                     End If
                 End Sub
         Next
@@ -356,17 +356,17 @@ Public Class VisibilityConditionWindow
         ' handled, and only NewItems(0), which matches the one-at-a-time add in Button_Click_Add.
         ' This is attached after the flag reset, so rules added later count as changes.
         AddHandler CType(Condition.Conditions, ObjectModel.ObservableCollection(Of DalnoFen.Interfaces.BriteNex.ICondition)).CollectionChanged,
-            Sub(s, e As Specialized.NotifyCollectionChangedEventArgs)
+            Sub(s As Object, e As Specialized.NotifyCollectionChangedEventArgs)
                 If e.Action = Specialized.NotifyCollectionChangedAction.Add Then
                     e.NewItems(0).FormControls = tmp
-                    HandleSourceChange(DirectCast(e.NewItems(0), Condition))
-                    AddHandler DirectCast(e.NewItems(0), Condition).PropertyChanged,
+                    HandleSourceChange(DirectCast(e.NewItems(0), Model.Condition))
+                    AddHandler DirectCast(e.NewItems(0), Model.Condition).PropertyChanged,
                         Sub(ss, ee)
                             If ee.PropertyName = "Source" Then
-                                HandleSourceChange(CType(ss, Condition))
+                                HandleSourceChange(CType(ss, Model.Condition))
                             End If
                             If ee.PropertyName = "Operator" Then
-                                HandleOperatorChange(CType(ss, Condition))
+                                HandleOperatorChange(CType(ss, Model.Condition))
                             End If
                         End Sub
                 End If
@@ -378,8 +378,8 @@ Public Class VisibilityConditionWindow
     ''' source field's type. Other operators take the type from the source field, or default when no
     ''' field matches.
     ''' </summary>
-    Private Sub HandleOperatorChange(condition As Condition)
-        If condition.Operator = OperatorTypeEnum.length_equals OrElse condition.Operator = OperatorTypeEnum.length_greater OrElse condition.Operator = OperatorTypeEnum.length_less OrElse condition.Operator = OperatorTypeEnum.length_unequal Then
+    Private Sub HandleOperatorChange(condition As Model.Condition)
+        If condition.Operator = OperatorTypeEnum.LENGTHEQUALS OrElse condition.Operator = OperatorTypeEnum.LENGTHGREATER OrElse condition.Operator = OperatorTypeEnum.LENGTHLESS OrElse condition.Operator = OperatorTypeEnum.LENGTHNOTEQUALS Then
             condition.SourceType = Definitions.ConditionSourceTypeEnum.text
         Else
             condition.SourceType = GetSourceType(FormControls.FirstOrDefault(Function(f) f.InputFieldName = condition.Source))
@@ -393,36 +393,36 @@ Public Class VisibilityConditionWindow
             Return Definitions.ConditionSourceTypeEnum.default
         Else
             Select Case element.Type
-                Case DalnoFen.Types.FormControlType.date_time
+                Case DalnoFen.Types.FormControlType.DateTime
                     Select Case element.Mode
-                        Case DalnoFen.Types.TimeMode.TimeOnly
+                        Case DalnoFen.Types.TimeMode.Time
                             Return Definitions.ConditionSourceTypeEnum.time
-                        Case DalnoFen.Types.TimeMode.DateOnly
+                        Case DalnoFen.Types.TimeMode.Date
                             Return Definitions.ConditionSourceTypeEnum.date_
-                        Case DalnoFen.Types.TimeMode.DateAndTime
+                        Case DalnoFen.Types.TimeMode.DateTime
                             Return Definitions.ConditionSourceTypeEnum.date_time
                     End Select
-                Case DalnoFen.Types.FormControlType.autoinc,
+                Case DalnoFen.Types.FormControlType.Formula,
                     DalnoFen.Types.FormControlType.slider,
                     DalnoFen.Types.FormControlType.repeat,
-                    DalnoFen.Types.FormControlType.progress
+                    DalnoFen.Types.FormControlType.StarRating
                     Return Definitions.ConditionSourceTypeEnum.text
                 Case DalnoFen.Types.FormControlType.options,
                     DalnoFen.Types.FormControlType.checkbox,
-                    DalnoFen.Types.FormControlType.dropdown,
-                    DalnoFen.Types.FormControlType.multiselect,
-                    DalnoFen.Types.FormControlType.range,
+                    DalnoFen.Types.FormControlType.Options,
+                    DalnoFen.Types.FormControlType.Options,
+                    DalnoFen.Types.FormControlType.RatingScale,
                     DalnoFen.Types.FormControlType.button
                     Return Definitions.ConditionSourceTypeEnum.number
-                Case DalnoFen.Types.FormControlType.text,
-                    DalnoFen.Types.FormControlType.textarea
+                Case DalnoFen.Types.FormControlType.Textbox,
+                    DalnoFen.Types.FormControlType.Textbox
                     Select Case element.TextMode
-                        Case DalnoFen.Types.TextboxMode.link,
-                             DalnoFen.Types.TextboxMode.any_text
+                        Case DalnoFen.Types.TextboxMode.IsUrl,
+                             DalnoFen.Types.TextboxMode.IsSingleLine
                             Return Definitions.ConditionSourceTypeEnum.text
-                        Case DalnoFen.Types.TextboxMode.multiline
+                        Case DalnoFen.Types.TextboxMode.IsMultiLine
                             Return Definitions.ConditionSourceTypeEnum.multiline
-                        Case DalnoFen.Types.TextboxMode.numeric
+                        Case DalnoFen.Types.TextboxMode.IsNumeric
                             Return Definitions.ConditionSourceTypeEnum.numeric
                         Case Else
                             Return Definitions.ConditionSourceTypeEnum.default
@@ -436,7 +436,7 @@ Public Class VisibilityConditionWindow
     ''' Rebuilds the allowed operators and value choices of a rule after its source changed, keeping
     ''' the current operator when it is still allowed.
     ''' </summary>
-    Private Sub HandleSourceChange(condition As Condition)
+    Private Sub HandleSourceChange(condition As Model.Condition)
         ' Saved first because replacing Operators can reset the bound operator selection.
         Dim Op As OperatorTypeEnum = condition.Operator
         Dim element = FormControls.FirstOrDefault(Function(f) f.InputFieldName = condition.Source)
@@ -445,17 +445,17 @@ Public Class VisibilityConditionWindow
                 Case FormControlType.checkbox, FormControlType.button
                     Dim ops = New List(Of OperatorItem)
                     ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.equals))
-                    ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.unequal))
-                    ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.visible_equals))
+                    ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.NOTEQUALS))
+                    ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.VISIBLE))
                     condition.Operators = ops
                 Case FormControlType.options
                     Dim ops = New List(Of OperatorItem)
-                    ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.active))
-                    ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.notactive))
-                    ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.visible_equals))
+                    ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.TRUE))
+                    ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.FALSE))
+                    ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.VISIBLE))
                     condition.Operators = ops
-                Case FormControlType.text, FormControlType.textarea
-                    If element.TextMode = TextboxMode.link OrElse element.TextMode = TextboxMode.any_text OrElse element.TextMode = TextboxMode.multiline Then
+                Case FormControlType.Textbox, FormControlType.Textbox
+                    If element.TextMode = TextboxMode.IsUrl OrElse element.TextMode = TextboxMode.IsSingleLine OrElse element.TextMode = TextboxMode.IsMultiLine Then
                         Dim ops = Operators.ToList
                         ' Positional: this needs at least 15 entries and drops positions 6 to 14.
                         ' With 19 operators, 10 remain.
@@ -464,24 +464,24 @@ Public Class VisibilityConditionWindow
                     Else
                         Dim ops = New List(Of OperatorItem)
                         ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.equals))
-                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.unequal))
-                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.like_all))
-                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.not_like_all))
-                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.like_begin))
-                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.not_like_begin))
-                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.like_end))
-                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.not_like_end))
-                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.length_equals))
-                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.length_unequal))
-                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.length_greater))
-                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.length_less))
-                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.visible_equals))
+                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.NOTEQUALS))
+                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.CONTAINS))
+                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.NOTCONTAINS))
+                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.STARTSWITH))
+                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.NOTSTARTSWITH))
+                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.ENDSWITH))
+                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.NOTENDSWITH))
+                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.LENGTHEQUALS))
+                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.LENGTHNOTEQUALS))
+                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.LENGTHGREATER))
+                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.LENGTHLESS))
+                        ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.VISIBLE))
                         condition.Operators = ops
                     End If
                 Case Else
                     Dim ops = Operators.ToList
-                    If element.Type = FormControlType.file_upload OrElse element.Type = FormControlType.autoinc OrElse element.Type = FormControlType.slider OrElse element.Type = FormControlType.range _
-                        OrElse element.Type = FormControlType.progress OrElse element.Type = FormControlType.date_time Then
+                    If element.Type = FormControlType.File OrElse element.Type = FormControlType.Formula OrElse element.Type = FormControlType.slider OrElse element.Type = FormControlType.RatingScale _
+                        OrElse element.Type = FormControlType.StarRating OrElse element.Type = FormControlType.DateTime Then
                         ' The higher positions go first, so position 6 below still means the same
                         ' operator. With 19 operators, this branch leaves 14 and the else branch
                         ' leaves 18. After RemoveRange(6, 2), that gives 12 or 16.
@@ -500,11 +500,11 @@ Public Class VisibilityConditionWindow
             ' Dictionary.Add throws on a repeated key.
             If element.Values.Any Then
                 For Each v In element.Values
-                    If element.Type = FormControlType.dropdown OrElse element.Type = FormControlType.multiselect Then
+                    If element.Type = FormControlType.Options OrElse element.Type = FormControlType.Options Then
                         If Not Value_Texts.ContainsKey(v.Content) Then
                             Value_Texts.Add(v.Content, v.Content)
                         End If
-                    ElseIf element.Type = FormControlType.range Then
+                    ElseIf element.Type = FormControlType.RatingScale Then
                         ' Range values with Target "Rows" go to the custom list; all other range
                         ' values are regular choices.
                         If v.Target = "Rows" Then
@@ -551,7 +551,7 @@ Public Class VisibilityConditionWindow
 
     Private Sub Button_Click_Add(sender As Object, e As RoutedEventArgs)
         Try
-            Condition.Conditions.Add(New Condition With {
+            Condition.Conditions.Add(New Model.Condition With {
                         .Operator = OperatorTypeEnum.equals
                     })
             e.Handled = True
@@ -601,7 +601,7 @@ Public Class VisibilityConditionWindow
     ''' Limits typed input in the rule combos to what the numeric textbox mode accepts.
     ''' </summary>
     Private Sub TextBox_PreviewTextInput(sender As Object, e As TextCompositionEventArgs)
-        e.Handled = Not KeyInputHelper.IsAllowed(e.Text, DalnoFen.Types.TextboxMode.numeric)
+        e.Handled = Not KeyInputHelper.IsAllowed(e.Text, DalnoFen.Types.TextboxMode.IsNumeric)
     End Sub
 
 #End Region
