@@ -23,7 +23,7 @@ Partial Public Class MainWindow
     Private Sub CommandBinding_Executed_Load(sender As Object, e As System.Windows.Input.ExecutedRoutedEventArgs)
         Using dialogOpenFileApp As New System.Windows.Forms.OpenFileDialog()
             Select Case DesignMode
-                Case DesignModeEnum.App, DesignModeEnum.AppPublish
+                Case DesignModeEnum.Design, DesignModeEnum.Transformer
                     dialogOpenFileApp.Filter = "Json-Datei (*.json)|*.json"
                     dialogOpenFileApp.DefaultExt = ".json"
                     dialogOpenFileApp.Title = "App laden"
@@ -40,9 +40,9 @@ Partial Public Class MainWindow
                             Dim t_load_app As WorkflowAppDesigner
                             t_load_app = AppService.LoadAppFromJson(t_json)
                             If (Not (t_load_app) Is Nothing) Then
-                                ' A file whose layout uses the Tile design is rejected as not
+                                ' A file whose layout uses no design (None) is rejected as not
                                 ' being an app definition.
-                                If (t_load_app.Layout.PredefinedDesign = DalnoFen.Types.Design.Tile) Then
+                                If (t_load_app.Layout.PredefinedDesign = DalnoFen.Types.Design.None) Then
                                     MsgBox("Die gewählte Datei enthält keine App-Definition.", MsgBoxStyle.Critical, Strings.AppDesigner_Title & " - App laden")
                                     Return
                                 End If
@@ -221,7 +221,7 @@ Partial Public Class MainWindow
                     End If
 
 
-                Case DesignModeEnum.DataList
+                Case DesignModeEnum.DataListMappingEditor
                     dialogOpenFileApp.Filter = "Json-Datei (*.json)|*.json"
                     dialogOpenFileApp.DefaultExt = ".json"
                     dialogOpenFileApp.Title = "Mapping laden"
@@ -238,7 +238,7 @@ Partial Public Class MainWindow
                             If (Not (t_load_mapping) Is Nothing) Then
                                 ' Only list mappings are accepted while a data list is being
                                 ' designed.
-                                If (Not (t_load_mapping.MappingType = MappingTypes.List)) Then
+                                If (Not (t_load_mapping.MappingType = MappingTypes.DataList)) Then
                                     MsgBox("Die gewählte Datei enthält keine Listen-Mapping-Definition.", MsgBoxStyle.Critical, Strings.AppDesigner_Title & " - Mapping laden")
                                     Return
                                 End If
@@ -391,11 +391,11 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub CommandBinding_CanExecute_Local(sender As Object, e As System.Windows.Input.CanExecuteRoutedEventArgs)
         Select Case DesignMode
-            Case DesignModeEnum.App, DesignModeEnum.AppPublish
+            Case DesignModeEnum.Design, DesignModeEnum.Transformer
                 e.CanExecute = (Not (Me.App) Is Nothing)
             Case DesignModeEnum.Mapping
                 e.CanExecute = (Not (Me.App) Is Nothing AndAlso Not (Me.Mapping) Is Nothing)
-            Case DesignModeEnum.DataList
+            Case DesignModeEnum.DataListMappingEditor
                 e.CanExecute = (Not (Me.DataList) Is Nothing)
         End Select
         e.Handled = True

@@ -14,6 +14,7 @@ Public Class Application
   End Sub
 
   Private Sub Application_Startup(ByVal sender As Object, ByVal e As System.Windows.StartupEventArgs) Handles Me.Startup
+    log4net.Config.XmlConfigurator.Configure(New System.IO.FileInfo(System.IO.Path.Combine(AppContext.BaseDirectory, "log4net.config")))
     _logger.Info("Start")
   End Sub
 

@@ -25,9 +25,9 @@ Partial Public Class MainWindow
                                                                   Me.previewControl3.Visibility = Visibility.Collapsed
                                                                   If Me.App IsNot Nothing Then
                                                                       Select Case Me.App.Layout.PredefinedDesign
-                                                                          Case DalnoFen.Types.Design.ComfortOnly
+                                                                          Case DalnoFen.Types.Design.Standard
                                                                               Me.previewControl2.Visibility = Visibility.Visible
-                                                                          Case DalnoFen.Types.Design.SingleStep
+                                                                          Case DalnoFen.Types.Design.Grouped
                                                                               Me.previewControl3.Visibility = Visibility.Visible
                                                                           Case Else
                                                                               Me.previewControl.Visibility = Visibility.Visible
@@ -62,17 +62,17 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub peListViewControl_AddElement(element As FormControlDesigner) Handles peListViewControl.AddElement
-        ' Single elements can be added only in the Default design.
-        If (Me.App IsNot Nothing AndAlso Me.App.Layout.PredefinedDesign = DalnoFen.Types.Design.Default) Then
+        ' Single elements can be added only in the Profi design.
+        If (Me.App IsNot Nothing AndAlso Me.App.Layout.PredefinedDesign = DalnoFen.Types.Design.Profi) Then
             element.LogTimestamp = Me.App.LogTimestamp
             AppService.SetUniqueInputFieldName(Me.App, element)
             pListViewControl.AddElement(element)
         End If
     End Sub
     Private Sub peListViewControl_AddGroup() Handles peListViewControl.AddGroup
-        ' Groups are added only in the non-Default designs, always to the first page. First()
+        ' Groups are added only in the non-Profi designs, always to the first page. First()
         ' throws if the app has no pages.
-        If (Me.App IsNot Nothing AndAlso Me.App.Layout.PredefinedDesign <> DalnoFen.Types.Design.Default) Then
+        If (Me.App IsNot Nothing AndAlso Me.App.Layout.PredefinedDesign <> DalnoFen.Types.Design.Profi) Then
             Dim form_controls = Me.App.Pages.First().Content
             Dim group = New GroupFormControl()
             group.Id = Guid.NewGuid
@@ -94,7 +94,7 @@ Partial Public Class MainWindow
 
             ' All / Default
             Select Case Me.App.Layout.PredefinedDesign
-                Case DalnoFen.Types.Design.SingleStep
+                Case DalnoFen.Types.Design.Grouped
                     Me.previewControl3.Fill(element)
                 Case Else
                     Me.previewControl.Fill(element)
@@ -162,13 +162,7 @@ Partial Public Class MainWindow
         ' until login succeeds.
         If Me.Account Is Nothing Then
             '1 - log in
-            Application.Current.Dispatcher.BeginInvoke(New Action(Sub()
-                                                                      _logger.DebugFormat("show login control")
-
-                                                                      Busy("")
-
-                                                                      Me.configControl_ShowLogin()
-                                                                  End Sub))
+            Application.Current.Dispatcher.BeginInvoke(New Action(AddressOf ShowLoginControl))
         Else
             '2 - publish or mapping - publish
             '3 - mapping or editing depends on template
@@ -180,7 +174,8 @@ Partial Public Class MainWindow
 
                                               DesignMode = DesignModeEnum.Design
 
-                                              Me.Account.Reload()
+                                              Dim loader As New AccountLoader(Nothing) With {.RequiresLogin = login, .Window = Me}
+                                              loader.LoadAccount()
                                           End If
 
                                       End Sub
@@ -203,13 +198,13 @@ Partial Public Class MainWindow
             peListViewControl.App = Me.App
             HandlePreviewVisibility()
 
-            ' ComfortOnly and SingleStep share pListViewControl2 and differ only in the preview.
+            ' Standard and Grouped share pListViewControl2 and differ only in the preview.
             ' Every other design uses pListViewControl and previewControl.
             Select Case Me.App.Layout.PredefinedDesign
-                Case DalnoFen.Types.Design.ComfortOnly
+                Case DalnoFen.Types.Design.Standard
                     pListViewControl2.Init(Me.App, Me.DesignMode)
                     previewControl2.Init(Me.App)
-                Case DalnoFen.Types.Design.SingleStep
+                Case DalnoFen.Types.Design.Grouped
                     pListViewControl2.Init(Me.App, Me.DesignMode)
                     previewControl3.Init(Me.App)
                 Case Else
@@ -304,7 +299,7 @@ Partial Public Class MainWindow
     Private Sub CommandBinding_CanExecute_Save(sender As Object, e As CanExecuteRoutedEventArgs)
         ' Modes not listed here leave CanExecute at its default of False.
         Select Case Me.DesignMode
-            Case DesignModeEnum.Design, DesignModeEnum.Check
+            Case DesignModeEnum.Design, DesignModeEnum.Transformer
                 e.CanExecute = (Me.App IsNot Nothing AndAlso Me.App.CanSave)
             Case DesignModeEnum.Mapping
                 ' A mapping that still carries the all-nines app id cannot be saved. The app has
@@ -313,8 +308,8 @@ Partial Public Class MainWindow
                                 AndAlso Mapping IsNot Nothing _
                                 AndAlso Mapping.IsChanged _
                                 AndAlso Mapping.AppId <> Guid.Parse("99999999-9999-9999-9999-999999999999"))
-            Case DesignModeEnum.Writemapping
-                ' Writemapping needs a data list rather than an app.
+            Case DesignModeEnum.DataListMappingEditor
+                ' The data-list mapping needs a data list rather than an app.
                 e.CanExecute = (DataList IsNot Nothing _
                                 AndAlso Mapping IsNot Nothing _
                                 AndAlso Mapping.IsChanged)
@@ -324,7 +319,7 @@ Partial Public Class MainWindow
 
     Private Sub CommandBinding_Executed_Save(sender As Object, e As ExecutedRoutedEventArgs)
         Select Case Me.DesignMode
-            Case DesignModeEnum.Design, DesignModeEnum.Check
+            Case DesignModeEnum.Design, DesignModeEnum.Transformer
                 Dim IsNewApp As Boolean = True
                 Dim CloneRequested As Boolean = False
                 ' GetValueOrDefault yields Guid.Empty when Id has no value, so both a missing id
@@ -336,13 +331,16 @@ Partial Public Class MainWindow
                 End If
                 Busy("App wird validiert")
                 Dim worker = New BackgroundWorker
+                Dim save As New SaveClosure(Nothing) With {.Owner = Me, .IsNewApp = IsNewApp, .CloneRequested = CloneRequested}
                 AddHandler worker.DoWork, Sub(ss, ee)
                                               'App validieren und prüfen ob apps überschrieben werden
                                               _logger.DebugFormat("saving app: {0}", Me.App)
+                                              ' OnSaveDoWork leaves the save result in ee.Result.
                                               ' DoWork runs on a background thread, so ReloadApp
                                               ' only posts the reload of the returned app to the
-                                              ' dispatcher. Nothing here assigns ee.Result.
-                                              ReloadApp(Me.App, AppService.SaveWorkflowApp(Account, Me.App, DesignMode, IsNewApp, CloneRequested))
+                                              ' dispatcher.
+                                              save.OnSaveDoWork(ss, ee)
+                                              If ee.Result IsNot Nothing Then ReloadApp(Me.App, ee.Result)
                                           End Sub
 
                 AddHandler worker.RunWorkerCompleted, Sub(ss, ee)
@@ -379,7 +377,7 @@ Partial Public Class MainWindow
 
                 worker.RunWorkerAsync()
 
-            Case DesignModeEnum.Mapping, DesignModeEnum.Writemapping
+            Case DesignModeEnum.Mapping, DesignModeEnum.DataListMappingEditor
                 ' The notice is informational only. Saving continues after it is closed.
                 If Account IsNot Nothing AndAlso Not Account.Configuration.HasPRIS() Then
                     Dim dialog As Window = New NoPrisNotice()
@@ -448,7 +446,7 @@ Partial Public Class MainWindow
                                               ' In Mapping mode the mapping always takes the
                                               ' current app's name, but takes its XmlVersion and
                                               ' AppVersion only where those are blank. In
-                                              ' Writemapping mode there is no app, so the name is
+                                              ' data-list mapping mode there is no app, so the name is
                                               ' cleared and blank versions default to "2.0" and
                                               ' "1.0".
                                               If DesignMode = DesignModeEnum.Mapping Then

@@ -13,49 +13,13 @@ Partial Public Class MainWindow
     '#### ShowControl #####
     Private Sub ShowPublishControl() Handles configControlNew.ShowPublish
 
-        ' Validation runs on a BackgroundWorker. Its RunWorkerCompleted handler comes back on the
-        ' UI thread because the worker is started from it, so the message boxes and control calls
-        ' inside can touch the window directly.
+        ' Validation runs on a BackgroundWorker.
         Dim worker As New BackgroundWorker
         Busy("App wird validiert")
         AddHandler worker.DoWork, AddressOf PublishApp
-        AddHandler worker.RunWorkerCompleted, Sub(ss As Object, ee As RunWorkerCompletedEventArgs)
-                                                  ' The busy overlay is cleared first, so it is gone
-                                                  ' on every exit path below.
-                                                  Busy("")
-                                                  ' An exception thrown in PublishApp shows up here as
-                                                  ' ee.Error; the publish window is then never opened.
-                                                  If ee.Error IsNot Nothing Then
-                                                      MsgBox(ee.Error.Message, MsgBoxStyle.Critical, Core.Resources.Strings.AppDesigner_Title + " - Publizieren fehlgeschlagen")
-                                                      Exit Sub
-                                                  End If
-                                                  If ee.Result IsNot Nothing AndAlso TypeOf ee.Result Is Model.Result Then
-                                                      With CType(ee.Result, Model.Result)
-                                                          ' A failed Model.Result stops here, so the publish
-                                                          ' window only opens after a successful validation.
-                                                          If Not .Success Then
-                                                              MsgBox(.ErrorString, MsgBoxStyle.Critical, Core.Resources.Strings.AppDesigner_Title + " - Publizieren fehlgeschlagen")
-                                                              Exit Sub
-                                                          End If
-                                                          If .Success Then
-                                                              ' Clearing the unsaved flag stops the close and
-                                                              ' login prompts from warning about this app.
-                                                              ' InvalidateRequerySuggested makes WPF re-run every
-                                                              ' CanExecute handler now instead of waiting for the
-                                                              ' next input.
-                                                              Me.App.ResetUnsavedChanges()
-                                                              System.Windows.Input.CommandManager.InvalidateRequerySuggested()
-                                                          End If
-                                                      End With
-                                                  End If
-                                                  ' A Boolean result skips the publish window. Any
-                                                  ' other result opens it, including Nothing or a
-                                                  ' successful Model.Result.
-                                                  If Not TypeOf ee.Result Is Boolean Then
-                                                      publishControl.Reset()
-                                                      publishWindow.WindowState = Xceed.Wpf.Toolkit.WindowState.Open
-                                                  End If
-                                              End Sub
+        ' OnPublishCompleted runs on the UI thread because the worker is started from it, so
+        ' the message boxes and control calls inside can touch the window directly.
+        AddHandler worker.RunWorkerCompleted, AddressOf OnPublishCompleted
         worker.RunWorkerAsync()
 
 
@@ -79,7 +43,7 @@ Partial Public Class MainWindow
 
     Private Sub configControl_ShowSettings() Handles configControlNew.ShowSettings
         Select Case Me.DesignMode
-            Case DesignModeEnum.LayoutEditor, DesignModeEnum.Transformer
+            Case DesignModeEnum.Design, DesignModeEnum.Transformer
                 If App IsNot Nothing Then
                     Dim f As Model.FormControlDesigner = Nothing
                     ' Targets come from the first form control of the first content of the first
@@ -101,7 +65,7 @@ Partial Public Class MainWindow
 
             ' In both mapping modes the window opens only when a mapping is loaded; there are no
             ' targets to prepare.
-            Case DesignModeEnum.MappingEditor, DesignModeEnum.DataListMappingEditor
+            Case DesignModeEnum.Mapping, DesignModeEnum.DataListMappingEditor
                 If Mapping IsNot Nothing Then
 
                     settingsMappingWindow.WindowState = Xceed.Wpf.Toolkit.WindowState.Open
@@ -137,10 +101,10 @@ Partial Public Class MainWindow
     'NEW
     Private Sub CommandBinding_CanExecute_New(ByVal sender As System.Object, ByVal e As System.Windows.Input.CanExecuteRoutedEventArgs)
         Select Case Me.DesignMode
-            Case DesignModeEnum.LayoutEditor, DesignModeEnum.Transformer
+            Case DesignModeEnum.Design, DesignModeEnum.Transformer
                 ' Allow with login
                 e.CanExecute = Account IsNot Nothing AndAlso (_app_count < Account.Configuration.Apps Or Account.Configuration.Apps < 0)
-            Case DesignModeEnum.MappingEditor
+            Case DesignModeEnum.Mapping
                 ' Allow with login and app id
                 e.CanExecute = Account IsNot Nothing AndAlso App IsNot Nothing AndAlso App.Id.HasValue AndAlso App.Id.Value <> Guid.Empty
             Case DesignModeEnum.DataListMappingEditor
@@ -153,9 +117,9 @@ Partial Public Class MainWindow
 
     Private Sub CommandBinding_Executed_New(ByVal sender As System.Object, ByVal e As System.Windows.Input.ExecutedRoutedEventArgs)
         Select Case Me.DesignMode
-            Case DesignModeEnum.LayoutEditor, DesignModeEnum.Transformer
+            Case DesignModeEnum.Design, DesignModeEnum.Transformer
                 Call configControl_ShowNewApp()
-            Case DesignModeEnum.MappingEditor
+            Case DesignModeEnum.Mapping
                 Call configControl_ShowNewMapping()
             Case DesignModeEnum.DataListMappingEditor
                 ' Reached only when CanExecute passed, so DataList is not Nothing in this mode.
@@ -167,9 +131,9 @@ Partial Public Class MainWindow
     'SETTINGS
     Private Sub CommandBinding_CanExecute_Settings(ByVal sender As System.Object, ByVal e As System.Windows.Input.CanExecuteRoutedEventArgs)
         Select Case Me.DesignMode
-            Case DesignModeEnum.LayoutEditor, DesignModeEnum.Transformer
+            Case DesignModeEnum.Design, DesignModeEnum.Transformer
                 e.CanExecute = App IsNot Nothing
-            Case DesignModeEnum.MappingEditor
+            Case DesignModeEnum.Mapping
                 e.CanExecute = Mapping IsNot Nothing
             Case DesignModeEnum.DataListMappingEditor
                 e.CanExecute = Mapping IsNot Nothing
@@ -178,9 +142,9 @@ Partial Public Class MainWindow
     End Sub
     Private Sub CommandBinding_Executed_Settings(ByVal sender As System.Object, ByVal e As System.Windows.Input.ExecutedRoutedEventArgs)
         Select Case Me.DesignMode
-            Case DesignModeEnum.LayoutEditor, DesignModeEnum.Transformer
+            Case DesignModeEnum.Design, DesignModeEnum.Transformer
                 Call configControl_ShowSettings()
-            Case DesignModeEnum.MappingEditor, DesignModeEnum.DataListMappingEditor
+            Case DesignModeEnum.Mapping, DesignModeEnum.DataListMappingEditor
                 Call configControl_ShowSettings()
         End Select
         e.Handled = True
@@ -206,7 +170,7 @@ Partial Public Class MainWindow
         If Account IsNot Nothing Then
             ' DataList.Name is safe to read here only because CanExecute_New required DataList for
             ' this mode.
-            newMappingControl.Init(Account.DataListMappings.ToList, Account, Nothing, Types.MappingTypes.DataListMapping, DataList.Name)
+            newMappingControl.Init(Account.DataListMappings.ToList, Account, Nothing, Types.MappingTypes.DataList, DataList.Name)
             newMappingWindow.WindowState = Xceed.Wpf.Toolkit.WindowState.Open
             newMappingControl.FocusFirst()
         End If
@@ -214,7 +178,7 @@ Partial Public Class MainWindow
 
     Private Sub configControl_ShowNewMapping()
         If App IsNot Nothing Then
-            newMappingControl.Init(App.Mappings.ToList, Account, App, Types.MappingTypes.AppMapping, "")
+            newMappingControl.Init(App.Mappings.ToList, Account, App, Types.MappingTypes.Result, "")
             newMappingWindow.WindowState = Xceed.Wpf.Toolkit.WindowState.Open
             newMappingControl.FocusFirst()
         End If
@@ -260,12 +224,12 @@ Partial Public Class MainWindow
     Private Sub newAppControl_CreateApp(newApp As Model.WorkflowAppDesigner, transformer As Boolean) Handles newAppControl.CreateApp
         Me.App = newApp
         peListViewControl.App = Me.App
-        ' SingleSite and Frame designs use the second list control and have no preview. Every
+        ' Standard and Grouped designs use the second list control and have no preview. Every
         ' other design uses the first list control plus the preview.
         Select Case Me.App.Layout.PredefinedDesign
-            Case Types.Design.SingleSite
+            Case Types.Design.Standard
                 pListViewControl2.Init(Me.App, Me.DesignMode)
-            Case Types.Design.Frame
+            Case Types.Design.Grouped
                 pListViewControl2.Init(Me.App, Me.DesignMode)
             Case Else
                 pListViewControl.Init(Me.App, Me.DesignMode)
@@ -430,16 +394,15 @@ Partial Public Class MainWindow
 
             End If
 
-            System.Windows.Application.Current.Dispatcher.BeginInvoke(Sub()
-                                                                      End Sub)
+            Dim layout As New LayoutState With {.Settings = appSettings, .Owner = Me}
+            System.Windows.Application.Current.Dispatcher.BeginInvoke(New Action(AddressOf layout.ApplyAccountSettings))
 
             ' load layout
             If appSettings.Layout Is Nothing Then
                 ' Exit still passes through Finally, so the busy overlay is cleared.
                 Exit Sub
             End If
-            System.Windows.Application.Current.Dispatcher.BeginInvoke(Sub()
-                                                                      End Sub)
+            System.Windows.Application.Current.Dispatcher.BeginInvoke(New Action(AddressOf layout.RestoreWindowLayout))
         Catch ex As Exception
             _logger.Warn("Exception", ex)
         Finally

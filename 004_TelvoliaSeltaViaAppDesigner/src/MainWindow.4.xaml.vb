@@ -37,12 +37,12 @@ Partial Public Class MainWindow
 
     Private Sub CommandBinding_CanExecute_Undo(sender As Object, e As Input.CanExecuteRoutedEventArgs)
         Select Case DesignMode
-            Case DesignModeEnum.NoMapping, DesignModeEnum.DataBuilder
+            Case DesignModeEnum.Design, DesignModeEnum.Transformer
                 ' An app without a non-empty Id has never been saved, so there is no server copy
                 ' to reload and Undo stays disabled.
                 e.CanExecute = App IsNot Nothing AndAlso App.HasUnsavedChanges AndAlso App.Id.HasValue AndAlso App.Id.Value <> Guid.Empty
 
-            Case DesignModeEnum.MappingBuilder
+            Case DesignModeEnum.Mapping
                 ' A mapping is reloaded by its Id, so it must have a non-empty Id as well as
                 ' changes.
                 e.CanExecute = App IsNot Nothing AndAlso Mapping IsNot Nothing AndAlso Mapping.Id.HasValue AndAlso Mapping.Id.Value <> Guid.Empty AndAlso Mapping.IsChanged
@@ -78,7 +78,7 @@ Partial Public Class MainWindow
 
         End Select
 
-        If DesignMode = DesignModeEnum.MappingBuilder Then
+        If DesignMode = DesignModeEnum.Mapping Then
             HandleMappingUndo()
 
         Else
@@ -243,16 +243,16 @@ Partial Public Class MainWindow
 
     Private Sub CommandBinding_CanExecute_Load(sender As Object, e As Input.CanExecuteRoutedEventArgs)
         Select Case DesignMode
-            Case DesignModeEnum.NoMapping, DesignModeEnum.DataBuilder
+            Case DesignModeEnum.Design, DesignModeEnum.Transformer
                 ' A negative licensed limit means no limit. For example, with a limit of 5, four
                 ' apps allow New and five disable it, while a limit of -1 always allows it.
                 e.CanExecute = Account IsNot Nothing AndAlso (_app_count < Account.Configuration.Apps Or Account.Configuration.Apps < 0)
 
-            Case DesignModeEnum.MappingBuilder
+            Case DesignModeEnum.Mapping
                 e.CanExecute = Account IsNot Nothing AndAlso App IsNot Nothing
 
-            Case DesignModeEnum.UserConfiguration
-                ' User configuration needs only a data list, not an account or app.
+            Case DesignModeEnum.DataListMappingEditor
+                ' The data-list mapping needs only a data list, not an account or app.
                 e.CanExecute = DataList IsNot Nothing
 
         End Select

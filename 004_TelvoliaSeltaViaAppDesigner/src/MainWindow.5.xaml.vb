@@ -18,7 +18,7 @@ Partial Public Class MainWindow
     Private Sub CommandBinding_Executed_Local(ByVal sender As Object, ByVal e As ExecutedRoutedEventArgs)
         Try
             Select Case DesignMode
-                Case DesignModeEnum.Normal, DesignModeEnum.Resource
+                Case DesignModeEnum.Design, DesignModeEnum.Transformer
                     ' An app with no resources gets the default icon and logo before saving. The
                     ' written file then always has at least these two entries, under the keys
                     ' "Resource.Icon" and "Resource.Logo".
@@ -84,9 +84,9 @@ Partial Public Class MainWindow
                             ShowTextToast("Mapping lokal speichern", $"Mapping-Datei erfolgreich unter ""{saveFileDialog1.FileName}"" gespeichert.")
                         End If
                     End Using
-                ' List mode writes the same Mapping object as mapping mode. Only the suggested
+                ' Data-list mapping mode writes the same Mapping object as mapping mode. Only the suggested
                 ' file name differs, and it is taken from DataList.Name.
-                Case DesignModeEnum.List
+                Case DesignModeEnum.DataListMappingEditor
                     Using saveFileDialog1 = New System.Windows.Forms.SaveFileDialog()
                         saveFileDialog1.Filter = "Mapping-Datei (*.json)|*.json"
                         saveFileDialog1.DefaultExt = ".json"
@@ -271,13 +271,13 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub CommandBinding_Executed_ElementDelete(sender As Object, e As ExecutedRoutedEventArgs)
-        ' The list control to use depends on the app's predefined design. ModernTiles and
-        ' TakeoverCard use pListViewControl2, and SimpleList uses pListViewControl.
+        ' The list control to use depends on the app's predefined design. Standard and
+        ' Grouped use pListViewControl2, and Profi uses pListViewControl.
         Select Case App.Layout.PredefinedDesign
-            Case DalnoFen.Types.Design.ModernTiles, DalnoFen.Types.Design.TakeoverCard
+            Case DalnoFen.Types.Design.Standard, DalnoFen.Types.Design.Grouped
                 pListViewControl2.RemoveElementUI(_selected_element)
-            Case DalnoFen.Types.Design.SimpleList
-                ' In SimpleList, if the command came from a page, that page replaces the selected
+            Case DalnoFen.Types.Design.Profi
+                ' In Profi, if the command came from a page, that page replaces the selected
                 ' element, so the page itself is removed. Duplicate does not apply this override.
                 If e.OriginalSource.DataContext IsNot Nothing And TypeOf e.OriginalSource.DataContext Is IPage Then
                     _selected_element = e.OriginalSource.DataContext
@@ -296,9 +296,9 @@ Partial Public Class MainWindow
 
     Private Sub CommandBinding_Executed_ElementDuplicate(sender As Object, e As ExecutedRoutedEventArgs)
         Select Case App.Layout.PredefinedDesign
-            Case DalnoFen.Types.Design.ModernTiles, DalnoFen.Types.Design.TakeoverCard
+            Case DalnoFen.Types.Design.Standard, DalnoFen.Types.Design.Grouped
                 pListViewControl2.DuplicateElementUI(_selected_element)
-            Case DalnoFen.Types.Design.SimpleList
+            Case DalnoFen.Types.Design.Profi
                 pListViewControl.DuplicateElementUI(_selected_element)
             Case Else
                 MsgBox("not defined")
@@ -434,8 +434,8 @@ Partial Public Class MainWindow
             mapping.AppId = App.Id.Value
             mapping.AppName = App.Name
         End If
-        If DesignMode = DesignModeEnum.List Then
-            ' In list mode the new mapping is tied to the current data list.
+        If DesignMode = DesignModeEnum.DataListMappingEditor Then
+            ' In data-list mapping mode the new mapping is tied to the current data list.
             mapping.DataListMapping.DataListId = DataList.Id
         End If
         configControlNew.AddMapping(mapping, True)
@@ -459,7 +459,7 @@ Partial Public Class MainWindow
                 For Each fc In p.Content
                     For Each fcc In fc.FormControls
                         CType(fcc, FormControlDesigner).IsMapped = HasFormControlMapping(CType(fcc, FormControlJson).InputFieldName)
-                        If CType(fcc, FormControlJson).Type = FormControlType.Grid Then
+                        If CType(fcc, FormControlJson).Type = FormControlType.Repeat Then
                             For Each faq In CType(fcc, FormControlJson).FormControls
                                 CType(faq, FormControlDesigner).IsMapped = HasFormControlMapping(CType(faq, FormControlJson).InputFieldName)
                             Next
@@ -479,7 +479,7 @@ Partial Public Class MainWindow
 
         ' Names are compared without regard to case, so the input field "kunde" matches a map item
         ' "KUNDE".
-        Return Mapping.MapItems.Where(Function(m) m.NAME.ToUpper = input_field_name.ToUpper).Any
+        Return Mapping.MapItems.Where(Function(m) m.SourceName.ToUpper = input_field_name.ToUpper).Any
     End Function
 
     Private Sub _app_HasChanged() Handles _app.HasChanged

@@ -36,7 +36,7 @@ Partial Public Class MainWindow
         If presenter.UpdateInfo.Available Then
             ' The update check above runs synchronously, but the dialog is only queued on the
             ' dispatcher, so the remaining initialization finishes before it appears.
-            Application.Current.Dispatcher.BeginInvoke(New UiCallback(AddressOf presenter.ShowUpdateDialog), Nothing)
+            Application.Current.Dispatcher.BeginInvoke(New UiCallback(AddressOf presenter.ShowUpdateDialog))
         End If
         Busy("Initialisiere Stage 3 - UI bereitstellen")
         LoadLayout()
@@ -63,7 +63,7 @@ Partial Public Class MainWindow
         Busy("Initialisiere Stage 3 - UI bereitstellen")
         ' Queued rather than called, so sample data is created only after this method and
         ' InitAll have returned.
-        Application.Current.Dispatcher.BeginInvoke(New UiCallback(AddressOf RunCreateSampleData), Nothing)
+        Application.Current.Dispatcher.BeginInvoke(New UiCallback(AddressOf RunCreateSampleData))
         HandlePreviewVisibility()
         _logger.Debug("InitAll(true)")
         InitAll(True)
@@ -84,7 +84,7 @@ Partial Public Class MainWindow
         Busy("")
         ' Account can be Nothing here, so it is checked before its configuration is read.
         If Account IsNot Nothing AndAlso Account.Configuration.IsTestPackage Then
-            Application.Current.Dispatcher.BeginInvoke(New UiCallback(AddressOf ShowTestModeDialog), Nothing)
+            Application.Current.Dispatcher.BeginInvoke(New UiCallback(AddressOf ShowTestModeDialog))
         End If
     End Sub
 
@@ -131,7 +131,7 @@ Partial Public Class MainWindow
             merger.IndustryPackages = CCService.GetSpecialPackages(Account, SpecialPackagesTypeEnum.DataLists, True)
             ' The merge is queued on the dispatcher and runs after this method returns. If any
             ' fetch above throws, it is logged and no merge is queued, but loading continues.
-            Application.Current.Dispatcher.BeginInvoke(New UiCallback(AddressOf merger.MergeDataLists), Nothing)
+            Application.Current.Dispatcher.BeginInvoke(New UiCallback(AddressOf merger.MergeDataLists))
         Catch ex As Exception
             _logger.Error("Exception while refreshing datalists", ex)
         End Try

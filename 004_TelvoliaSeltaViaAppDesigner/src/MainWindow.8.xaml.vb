@@ -200,19 +200,13 @@ Partial Public Class MainWindow
                     ' LoadAccount runs on the background worker, so anything that touches the
                     ' window after a failed login is queued to the UI thread; Exit Sub then
                     ' skips every later loading step.
-                    Application.Current.Dispatcher.BeginInvoke(Sub()
-                                                                   _logger.DebugFormat("show login control")
-                                                                   'handle showing login
-                                                                   Window.Busy("")
-
-                                                                   Window.configControl_ShowLogin()
-                                                               End Sub, Nothing)
+                    Application.Current.Dispatcher.BeginInvoke(New Action(AddressOf Window.ShowLoginControl))
                     Exit Sub
                 End If
 
                 ' Queued, not awaited: the user list may be swapped after the following
                 ' service calls have started. Users are replaced entirely, ordered by Id.
-                Application.Current.Dispatcher.BeginInvoke(Sub()
+                Application.Current.Dispatcher.BeginInvoke(New Action(Sub()
                                                                If Window.Account.Users.Any Then
                                                                    Window.Account.Users.Clear()
                                                                End If
@@ -220,7 +214,7 @@ Partial Public Class MainWindow
                                                                For Each user In _analysis.Users.OrderBy(Function(f) f.Id)
                                                                    Window.Account.Users.Add(user)
                                                                Next
-                                                           End Sub, Nothing)
+                                                           End Sub))
             End If
 
             Window.Busy("Vertragsdaten werden geladen")
@@ -260,7 +254,7 @@ Partial Public Class MainWindow
 
             Window.Busy("Standard-Wertelisten werden geladen")
 
-            Dim _analysis_base_datalist As Result = Window.CCService.GetSpecialPackages(Window.Account, SpecialPackagesTypeEnum.DataList, False)
+            Dim _analysis_base_datalist As Result = Window.CCService.GetSpecialPackages(Window.Account, SpecialPackagesTypeEnum.DataLists, False)
 
             Window.Busy("Branchen-Apps werden geladen")
 
@@ -268,7 +262,7 @@ Partial Public Class MainWindow
 
             Window.Busy("Branchen-Wertelisten werden geladen")
 
-            Dim _analysis_base_datalist_template As Result = Window.CCService.GetSpecialPackages(Window.Account, SpecialPackagesTypeEnum.DataList, True)
+            Dim _analysis_base_datalist_template As Result = Window.CCService.GetSpecialPackages(Window.Account, SpecialPackagesTypeEnum.DataLists, True)
 
             ' Groups are cleared first and the collection reference is replaced only when the
             ' server returned any, so an empty result leaves an empty list.
@@ -281,26 +275,9 @@ Partial Public Class MainWindow
             ' This block is queued to the UI thread and not awaited, so it can run after
             ' configControlNew.Init and HandleAppCount below. The results it reads are
             ' captured locals, so later code here does not change them.
-            Application.Current.Dispatcher.BeginInvoke(Sub()
-                                                           Window.Account.DataLists.Clear()
-                                                           If _analysis_datalists.DataLists.Any Then
-                                                               For Each item In _analysis_datalists.DataLists
-                                                                   item.Mapping = Window.Account.DataListMappings.Where(Function(f) f.DataListMapping.DataListId = item.Id).FirstOrDefault
-                                                                   Window.Account.DataLists.Add(item)
-                                                               Next
-                                                           End If
-
-                                                           If _analysis_base_datalist.DataLists.Any Then
-                                                               For Each item In _analysis_base_datalist.DataLists
-                                                                   Window.Account.DataLists.Add(item)
-                                                               Next
-                                                           End If
-
-                                                           If _analysis_base_datalist_template.DataLists.Any Then
-                                                               For Each item In _analysis_base_datalist_template.DataLists
-                                                                   Window.Account.DataLists.Add(item)
-                                                               Next
-                                                           End If
+            Dim merger As New DataListMerger(Nothing) With {.Owner = Window, .DataLists = _analysis_datalists, .SecondaryResult = _analysis_base_datalist, .IndustryPackages = _analysis_base_datalist_template}
+            Application.Current.Dispatcher.BeginInvoke(New Action(Sub()
+                                                           merger.MergeDataLists()
 
                                                            'remove the custom colorschemes before adding the ones from the server
                                                            If Window.Account.ColorSchemes.Any Then
@@ -341,7 +318,7 @@ Partial Public Class MainWindow
                                                                Next
                                                            End If
 
-                                                       End Sub, Nothing)
+                                                       End Sub))
 
             Window.Busy("UI wird aktualisiert")
 

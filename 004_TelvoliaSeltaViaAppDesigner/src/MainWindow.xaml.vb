@@ -74,23 +74,7 @@ Partial Public Class MainWindow
     Private _app_count As Integer = 0
 
 
-    Friend WithEvents mainGrid As Global.System.Windows.Controls.Grid
-    Friend WithEvents configControlNew As Global.Telvolia.SeltaVia.App.Core.UI.FluentRibbonMenu
-    Friend WithEvents subGrid As Global.System.Windows.Controls.Grid
-    Friend WithEvents colFormControls As Global.System.Windows.Controls.ColumnDefinition
-    Friend WithEvents colMain As Global.System.Windows.Controls.ColumnDefinition
-    Friend WithEvents colMapping As Global.System.Windows.Controls.ColumnDefinition
-    Friend WithEvents colTransformer As Global.System.Windows.Controls.ColumnDefinition
-    Friend WithEvents colProperties As Global.System.Windows.Controls.ColumnDefinition
-    Friend WithEvents colPreview As Global.System.Windows.Controls.ColumnDefinition
-    Friend WithEvents peListViewControl As Global.Telvolia.SeltaVia.App.Core.UI.PageElementsListViewControl
-    Friend WithEvents mappingControl As Global.MappingGUI_UserControl.MapGUI_UserControl
-    Friend WithEvents transformerControl As Global.DalnoFen.AppTransformer.Usercontrol.Control
-    Friend WithEvents tabContent As Global.System.Windows.Controls.TabControl
-    Friend WithEvents tabOneSiteOneQuestion As Global.System.Windows.Controls.TabItem
-    Friend WithEvents pListViewControl As Global.Telvolia.SeltaVia.App.Core.UI.PagesListViewControl
-    Friend WithEvents tabSingleSite As Global.System.Windows.Controls.TabItem
-    Friend WithEvents pListViewControl2 As Global.Telvolia.SeltaVia.App.Core.UI.SingleSitePagesListViewControl
+    Private _myapp As ICApp
 
 
     ''' <summary>
@@ -204,7 +188,7 @@ Partial Public Class MainWindow
 
 
     ''' <summary>
-    ''' In PreviewApp mode the list drives Mapping: a list sets Mapping to its own mapping, and
+    ''' In data-list mapping mode the list drives Mapping: a list sets Mapping to its own mapping, and
     ''' Nothing clears Mapping. In other modes Mapping is left alone. The Mapping notification
     ''' fires before the DataList one.
     ''' </summary>
@@ -215,9 +199,9 @@ Partial Public Class MainWindow
         Set(value As DataList)
             _datalist = value
 
-            If DesignMode = DesignModeEnum.PreviewApp AndAlso _datalist IsNot Nothing Then
+            If DesignMode = DesignModeEnum.DataListMappingEditor AndAlso _datalist IsNot Nothing Then
                 Mapping = _datalist.Mapping
-            ElseIf DesignMode = DesignModeEnum.PreviewApp Then
+            ElseIf DesignMode = DesignModeEnum.DataListMappingEditor Then
                 Mapping = Nothing
             End If
 
@@ -369,9 +353,10 @@ Partial Public Class MainWindow
 
             If viewSettings Is Nothing Then Return
 
-            ' Dark is chosen only when the system background is exactly black; any other
-            ' colour keeps the light defaults. Nothing here switches back to light.
-            If viewSettings.GetColorValue(UIColorType.Background) = Windows.UI.Colors.Black Then
+            ' Dark is chosen only when the system background is exactly black (opaque, all
+            ' channels 0); any other colour keeps the light defaults. Nothing here switches back
+            ' to light.
+            If viewSettings.GetColorValue(UIColorType.Background) = New Windows.UI.Color With {.A = 255} Then
                 _theme = ThemeEnum.Dark
                 _theme_uri = New Uri("pack://application:,,,/Telvolia.App.Core.UI;component/Assets/Themes/Dark.xaml")
 
