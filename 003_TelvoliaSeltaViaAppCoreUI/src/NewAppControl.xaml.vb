@@ -68,7 +68,8 @@ Partial Public Class NewAppControl
         Next
 
         ' Index 1 is the second entry added above. AppTypes holds only Std, Grp and Profi, in enum
-        ' order.
+        ' order. AppTypes is a plain list, so the combo is refreshed after refilling it.
+        cboTypes.Items.Refresh()
         cboTypes.SelectedIndex = 1
 
         If apps.Any Then
@@ -255,6 +256,9 @@ Partial Public Class NewAppControl
 
             Exit Sub
         End If
+
+        ' The chosen design; a template chosen below sets its own design instead.
+        If cboTypes.SelectedItem IsNot Nothing Then App.Layout.PredefinedDesign = CType(cboTypes.SelectedItem, AppType).Type
 
         If Not Me.cboTemplate.SelectedIndex < 1 Then
             Dim sel_template As AppTemplate = Me.cboTemplate.SelectedItem

@@ -45,7 +45,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.Commands
             try
             {
                 // Attach new items to source Codes
-                if (navigationControllerViewModel.MainViewModel.TransformSelectorViewModel.SelectedTransformDataModeEnumType == TransformDataModeTypes.IxtaTo_To_IxtaTo && navigationControllerViewModel.MainViewModel.CreatorViewModel.IsCreateIxtaToChkBoxChecked)
+                if (navigationControllerViewModel.MainViewModel.TransformSelectorViewModel.SelectedTransformDataModeEnumType == TransformDataModeTypes.SqlTable_To_IxtaTo && navigationControllerViewModel.MainViewModel.CreatorViewModel.IsCreateIxtaToChkBoxChecked)
                 {
                     navigationControllerViewModel.MainViewModel.CommonHelper.WriteToAppCreatorDebugWindow($"Erweitere App \"{navigationControllerViewModel.MainViewModel.IxtaToModel.Name}\"...");
                     navigationControllerViewModel.MainViewModel.TransformerViewModel.TransformerFactoryItem.WriteMappingToTarget(navigationControllerViewModel.MainViewModel.TransformerViewModel.TransformerMapping);

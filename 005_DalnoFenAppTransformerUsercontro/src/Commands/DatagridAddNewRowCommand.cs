@@ -55,9 +55,13 @@ namespace DalnoFen.AppTransformer.Usercontrol.Commands
                     dataGridListItems.CommitEdit();
                 }
 
-                if (dataGridListItems.CanAddNew)
+                // The mapping's tables and relations are lists of interfaces, whose items the view
+                // cannot construct, so those rows are created here.
+                IEditableCollectionViewAddNewItem addNewItemView = dataGrid.Items;
+                object newItem = viewModel is TablesViewModel ? new DalnoFen.Models.Pris.Table() : viewModel is RelationsViewModel ? new DalnoFen.Models.Pris.Relation() : null;
+                if (newItem != null ? addNewItemView.CanAddNewItem : dataGridListItems.CanAddNew)
                 {
-                    _ = dataGridListItems.AddNew();
+                    _ = newItem != null ? addNewItemView.AddNewItem(newItem) : dataGridListItems.AddNew();
                     if (viewModel is TransformerViewModel)
                     {
                         // New transformer rows start selected and editable; their table defaults

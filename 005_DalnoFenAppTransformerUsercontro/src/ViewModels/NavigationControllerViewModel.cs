@@ -196,10 +196,8 @@ namespace DalnoFen.AppTransformer.Usercontrol.ViewModels
                             break;
 
                         case TablesViewModel _:
-                            // After ConfigureAwait(false) the rest of this case may run off the UI
-                            // thread, so the following Tables.Add can touch a bound collection
-                            // from a worker thread.
-                            MainViewModel.TablesViewModel.TableTableNames = await Task.Run(() => MainViewModel.CommonHelper.GetSqlTableNames()).ConfigureAwait(false);
+                            // Resumes on the UI thread: the Tables.Add below changes a bound collection.
+                            MainViewModel.TablesViewModel.TableTableNames = await Task.Run(() => MainViewModel.CommonHelper.GetSqlTableNames());
                             // Guarantees at least one table row exists so the grid has a row to
                             // edit on the first visit.
                             if (MainViewModel.PRIS_Mapping.Tables.Count == 0) MainViewModel.PRIS_Mapping.Tables.Add(new Table());
