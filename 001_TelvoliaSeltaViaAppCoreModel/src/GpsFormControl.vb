@@ -1,4 +1,3 @@
-Imports DalnoFen.Types
 ''' <summary>
 ''' Block that records the device position as GPS coordinates.
 ''' </summary>

@@ -1,4 +1,3 @@
-Imports DalnoFen.Types
 ''' <summary>
 ''' Structure block holding the controls of a page.
 ''' </summary>

@@ -1,4 +1,3 @@
-Imports DalnoFen.Types
 ''' <summary>
 ''' Display block showing an image; it takes no input.
 ''' </summary>

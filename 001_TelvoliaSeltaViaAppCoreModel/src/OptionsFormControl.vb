@@ -1,4 +1,3 @@
-Imports DalnoFen.Types
 ''' <summary>
 ''' Selection list block; its values are the options offered.
 ''' </summary>

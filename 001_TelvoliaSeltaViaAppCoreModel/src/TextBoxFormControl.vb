@@ -1,4 +1,3 @@
-Imports DalnoFen.Types
 ''' <summary>
 ''' Text input block; TextMode makes it a single- or multi-line, number, e-mail, phone or web field.
 ''' </summary>

@@ -1,5 +1,4 @@
 Imports System.ComponentModel
-Imports System.Windows
 Imports DalnoFen.Types
 Imports Telvolia.SeltaVia.App.Core.Model
 Imports log4net

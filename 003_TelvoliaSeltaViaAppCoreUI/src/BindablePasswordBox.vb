@@ -1,5 +1,3 @@
-Imports System.Windows
-Imports System.Windows.Controls
 
 ''' <summary>
 ''' A PasswordBox whose Password can be bound. PasswordBox.Password is no dependency property, so

@@ -1,4 +1,3 @@
-Imports System.Windows
 
 ''' <summary>
 ''' Attached button settings. BtnType names the kind of button ("Primary", "Secondary", ...) for

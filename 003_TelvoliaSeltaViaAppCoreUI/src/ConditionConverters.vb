@@ -1,7 +1,4 @@
 Imports System.Globalization
-Imports System.Windows
-Imports System.Windows.Data
-Imports System.Windows.Media
 Imports DalnoFen.Types
 
 ''' <summary>

@@ -1,7 +1,5 @@
 Imports System.Collections.ObjectModel
 Imports System.ComponentModel
-Imports System.Windows
-Imports System.Windows.Controls
 Imports System.Windows.Controls.Primitives
 Imports DalnoFen.Models.Pris
 Imports DalnoFen.Types

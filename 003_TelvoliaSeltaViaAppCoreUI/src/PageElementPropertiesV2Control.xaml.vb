@@ -1,6 +1,5 @@
 Imports System.Collections.ObjectModel
 Imports System.ComponentModel
-Imports System.Windows
 Imports DalnoFen.Interfaces.BriteNex
 Imports DalnoFen.Types
 Imports Telvolia.SeltaVia.App.Core.Definitions

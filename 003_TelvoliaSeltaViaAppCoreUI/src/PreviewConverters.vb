@@ -1,9 +1,5 @@
 Imports System.Collections.ObjectModel
 Imports System.Globalization
-Imports System.Windows
-Imports System.Windows.Data
-Imports System.Windows.Documents
-Imports System.Windows.Media
 Imports Drawing = System.Drawing
 
 ''' <summary>

@@ -1,6 +1,4 @@
 Imports System.ComponentModel
-Imports System.Windows
-Imports System.Windows.Input
 Imports Telvolia.SeltaVia.App.Core.Model
 Imports Telvolia.SeltaVia.App.Core.Services
 Imports log4net

@@ -1,6 +1,3 @@
-Imports System.Windows
-Imports System.Windows.Controls
-Imports System.Windows.Media
 
 ''' <summary>
 ''' A row of NumberOfStars stars in the preview, of which the first Value are filled. It is redrawn

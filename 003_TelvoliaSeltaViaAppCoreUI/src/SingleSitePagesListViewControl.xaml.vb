@@ -1,5 +1,4 @@
 Imports System.ComponentModel
-Imports System.Windows
 Imports DalnoFen.Interfaces.BriteNex
 Imports Telvolia.SeltaVia.App.Core.Definitions
 Imports Telvolia.SeltaVia.App.Core.Model
