@@ -44,6 +44,7 @@ Public Class DataList
     ''' including one assigned through Items.
     ''' </summary>
     Private WithEvents _items As New ObservableCollection(Of IValue)
+    <JsonProperty>
     Public Property Items As IList(Of IValue) Implements IDataList.Items
         Get
             Return _items

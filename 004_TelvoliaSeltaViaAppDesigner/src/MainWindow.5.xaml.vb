@@ -176,8 +176,8 @@ Partial Public Class MainWindow
     Private Sub settingsControl_SaveColorScheme() Handles settingsControl.SaveColorScheme
         Dim color As ColorScheme = Nothing
 
-        ' The new scheme is added to Account.ColorSchemes before it is saved. Passing color.Id =
-        ' Guid.Empty tells SaveColorScheme whether the scheme is new.
+        ' The new scheme is added to Account.ColorSchemes before it is saved. An Id that is
+        ' Nothing or Guid.Empty tells SaveColorScheme that the scheme is new.
         color = New ColorSchemeCustom
         color.Title = App.Name
 
@@ -191,7 +191,7 @@ Partial Public Class MainWindow
         color.SchemaFontColor2 = App.Layout.SchemaFontColor2
         color.SchemaFontColor3 = App.Layout.SchemaFontColor3
 
-        CCService.SaveColorScheme(Account, color, color.Id = Guid.Empty)
+        CCService.SaveColorScheme(Account, color, If(color.Id = Guid.Empty, True))
         ' This must stay after the save call. The app takes whatever Id the scheme holds once
         ' SaveColorScheme has run.
         App.SchemaColorId = color.Id

@@ -53,11 +53,25 @@ Public Class PortalServicesTests
         Dim account = LoggedIn()
         Dim service As New TelvoliaService()
         Dim list As New DataList() With {.Name = "Orte"}
+        list.Items.Add(New ValueJson() With {.Text = "Berlin"})
+        list.Items.Add(New ValueJson() With {.Text = "Köln"})
 
         Assert.True(service.SaveDataList(account, list, True).Success)
         Dim back = Assert.Single(service.GetDataListById(account, list.Id.Value).DataLists)
 
         Assert.Equal("Orte", back.Name)
+        Assert.Equal({"Berlin", "Köln"}, back.Items.Select(Function(i) i.Text))
+    End Sub
+
+    <Fact>
+    Public Sub NewColorSchemeIsSavedWithThePortalsId()
+        Dim account = LoggedIn()
+        Dim service As New TelvoliaService()
+        Dim scheme As New ColorSchemeCustom() With {.Title = "Hausfarben"}
+
+        Assert.True(service.SaveColorScheme(account, scheme, True).Success)
+
+        Assert.Equal("Hausfarben", service.GetColorSchemes(account).ColorSchemes.Single(Function(c) c.Id = scheme.Id).Title)
     End Sub
 
     <Fact>

@@ -7,8 +7,8 @@ using Newtonsoft.Json.Serialization;
 namespace DalnoFen.Interfaces.Designer
 {
     /// <summary>
-    /// Opt-in serialization, so Items carries no JsonProperty and is never written; only Name and
-    /// HashValue reach the JSON.
+    /// Opt-in serialization: Name and HashValue reach the JSON, and Items where the implementing
+    /// class marks it with JsonProperty.
     /// </summary>
     [JsonObject(MemberSerialization.OptIn, ItemNullValueHandling = NullValueHandling.Ignore, NamingStrategyType = typeof(CamelCaseNamingStrategy))]
     public interface IDataList : ISyncable, INotifyPropertyChanged
