@@ -18,6 +18,10 @@ namespace PellaNia.SyncTool
 		{
 		}
 
+		/// <summary>
+		/// The callers pass the SQL arguments one by one; NPoco 6 takes them as an array (with a
+		/// cancellation token).
+		/// </summary>
 		public Task<int> ExecuteAsync(string sql, params object[] args) => base.ExecuteAsync(sql, args);
 
 		/// <summary>

@@ -1,42 +1,43 @@
-// Stand-in for GongSolutions.Wpf.DragDrop (DragDrop attached properties), written from the project's own calls.
+// Stand-in for GongSolutions.Wpf.DragDrop (the DragDrop attached properties and DefaultDropHandler),
+// written from the project's own calls: 003's list views set dd:DragDrop.IsDragSource, IsDropTarget,
+// DragHandler and DropHandler, and 003's drop handlers fall back on DragDrop.DefaultDropHandler.
 using System;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Documents;
 using System.Windows.Input;
-using GongSolutions.Wpf.DragDrop.Utilities;
 
 namespace GongSolutions.Wpf.DragDrop
 {
 	/// <summary>
-	/// Attached properties that make an element (usually an ItemsControl) a drag source or a drop
-	/// target. They hook the WPF mouse and drag events and call the DragHandler / DropHandler, or
-	/// the default handlers, with an IDragInfo / IDropInfo.
+	/// Makes an element (mostly a list) a drag source or a drop target over WPF drag and drop. The
+	/// element's DragHandler / DropHandler decides, or the plain handlers here when none is set.
 	/// </summary>
 	public static class DragDrop
 	{
-		public static readonly DependencyProperty IsDragSourceProperty =
-			DependencyProperty.RegisterAttached("IsDragSource", typeof(bool), typeof(DragDrop), new UIPropertyMetadata(false, OnIsDragSourceChanged));
+		public static readonly DependencyProperty IsDragSourceProperty = DependencyProperty.RegisterAttached(
+			"IsDragSource", typeof(bool), typeof(DragDrop), new UIPropertyMetadata(false, (d, e) => ListenAsSource((UIElement)d, (bool)e.NewValue)));
 
-		public static readonly DependencyProperty IsDropTargetProperty =
-			DependencyProperty.RegisterAttached("IsDropTarget", typeof(bool), typeof(DragDrop), new UIPropertyMetadata(false, OnIsDropTargetChanged));
+		public static readonly DependencyProperty IsDropTargetProperty = DependencyProperty.RegisterAttached(
+			"IsDropTarget", typeof(bool), typeof(DragDrop), new UIPropertyMetadata(false, (d, e) => ListenAsTarget((UIElement)d, (bool)e.NewValue)));
 
-		public static readonly DependencyProperty DragHandlerProperty =
-			DependencyProperty.RegisterAttached("DragHandler", typeof(IDragSource), typeof(DragDrop), new UIPropertyMetadata(null));
+		public static readonly DependencyProperty DragHandlerProperty = DependencyProperty.RegisterAttached(
+			"DragHandler", typeof(IDragSource), typeof(DragDrop), new UIPropertyMetadata(null));
 
-		public static readonly DependencyProperty DropHandlerProperty =
-			DependencyProperty.RegisterAttached("DropHandler", typeof(IDropTarget), typeof(DragDrop), new UIPropertyMetadata(null));
+		public static readonly DependencyProperty DropHandlerProperty = DependencyProperty.RegisterAttached(
+			"DropHandler", typeof(IDropTarget), typeof(DragDrop), new UIPropertyMetadata(null));
 
-		/// <summary>The data format under which the dragged data travels.</summary>
-		public static readonly DataFormat DataFormat = DataFormats.GetDataFormat("GongSolutions.Wpf.DragDrop");
+		/// <summary>Moves or copies the dragged items into the target list at the insert position.</summary>
+		public static IDropTarget DefaultDropHandler { get; } = new ListDropHandler();
 
-		private static readonly IDragSource DefaultDragSource = new DefaultDragHandler();
-		private static DragInfo _pendingDrag;
-		private static Point _dragStart;
-		private static IDragInfo _currentDrag;
-		private static DropTargetInsertionAdorner _adorner;
+		/// <summary>The name under which the dragged data travels in the WPF data object.</summary>
+		internal const string DataName = "InProcessDraggedData";
 
-		public static IDropTarget DefaultDropHandler { get; } = new global::GongSolutions.Wpf.DragDrop.DefaultDropHandler();
+		private static readonly IDragSource PlainSource = new AnyItemSource();
+		private static DragStart _pressed;      // pressed on a source, not yet moved far enough
+		private static Point _pressedAt;
+		private static DragStart _running;      // the drag under way in this application
+		private static InsertLine _line;
 
 		public static bool GetIsDragSource(UIElement target) { return (bool)target.GetValue(IsDragSourceProperty); }
 
@@ -54,184 +55,173 @@ namespace GongSolutions.Wpf.DragDrop
 
 		public static void SetDropHandler(UIElement target, IDropTarget value) { target.SetValue(DropHandlerProperty, value); }
 
-		private static void OnIsDragSourceChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
+		private static IDragSource SourceHandlerOf(UIElement element) { return GetDragHandler(element) ?? PlainSource; }
+
+		private static IDropTarget TargetHandlerOf(object element) { return GetDropHandler((UIElement)element) ?? DefaultDropHandler; }
+
+		private static void ListenAsSource(UIElement element, bool on)
 		{
-			var element = (UIElement)d;
-			element.PreviewMouseLeftButtonDown -= DragSource_PreviewMouseLeftButtonDown;
-			element.PreviewMouseLeftButtonUp -= DragSource_PreviewMouseLeftButtonUp;
-			element.PreviewMouseMove -= DragSource_PreviewMouseMove;
-			if ((bool)e.NewValue)
-			{
-				element.PreviewMouseLeftButtonDown += DragSource_PreviewMouseLeftButtonDown;
-				element.PreviewMouseLeftButtonUp += DragSource_PreviewMouseLeftButtonUp;
-				element.PreviewMouseMove += DragSource_PreviewMouseMove;
-			}
+			element.PreviewMouseLeftButtonDown -= Pressed;
+			element.PreviewMouseLeftButtonUp -= Released;
+			element.PreviewMouseMove -= Moved;
+			if (!on)
+				return;
+			element.PreviewMouseLeftButtonDown += Pressed;
+			element.PreviewMouseLeftButtonUp += Released;
+			element.PreviewMouseMove += Moved;
 		}
 
-		private static void OnIsDropTargetChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
+		private static void ListenAsTarget(UIElement element, bool on)
 		{
-			var element = (UIElement)d;
-			element.DragEnter -= DropTarget_DragEnter;
-			element.DragOver -= DropTarget_DragOver;
-			element.DragLeave -= DropTarget_DragLeave;
-			element.Drop -= DropTarget_Drop;
-			element.AllowDrop = (bool)e.NewValue;
-			if ((bool)e.NewValue)
-			{
-				element.DragEnter += DropTarget_DragEnter;
-				element.DragOver += DropTarget_DragOver;
-				element.DragLeave += DropTarget_DragLeave;
-				element.Drop += DropTarget_Drop;
-			}
+			element.DragEnter -= Entered;
+			element.DragOver -= Over;
+			element.DragLeave -= Left;
+			element.Drop -= Dropped;
+			element.AllowDrop = on;
+			if (!on)
+				return;
+			element.DragEnter += Entered;
+			element.DragOver += Over;
+			element.DragLeave += Left;
+			element.Drop += Dropped;
 		}
 
-		private static void DragSource_PreviewMouseLeftButtonDown(object sender, MouseButtonEventArgs e)
+		private static void Pressed(object sender, MouseButtonEventArgs e)
 		{
-			// Tunnelling reaches outer sources first, so a nested source replaces the pending drag.
+			// Preview events reach the outer source first, so an inner source pressed later wins.
 			var source = (UIElement)sender;
 			var hit = e.OriginalSource as DependencyObject;
-			if (e.ClickCount != 1 || source.IsInputElementBelow(hit))
-			{
-				_pendingDrag = null;
+			_pressed = null;
+			if (e.ClickCount != 1 || ListGeometry.InInputOf(source, hit))
 				return;
-			}
-			if (sender is ItemsControl itemsControl)
+			if (sender is ItemsControl list)
 			{
-				var container = itemsControl.GetItemContainer(hit);
+				var container = ListGeometry.ContainerOf(list, hit);
 				if (container == null)
-				{
-					_pendingDrag = null;
 					return;
-				}
-				_pendingDrag = new DragInfo(source, itemsControl.ItemContainerGenerator.ItemFromContainer(container),
-					itemsControl.ItemContainerGenerator.IndexFromContainer(container), itemsControl.ItemsSource ?? itemsControl.Items);
+				_pressed = new DragStart(source, list.ItemContainerGenerator.ItemFromContainer(container),
+					list.ItemContainerGenerator.IndexFromContainer(container), list.ItemsSource ?? list.Items);
 			}
 			else
 			{
-				_pendingDrag = new DragInfo(source, (source as FrameworkElement)?.DataContext, -1, null);
+				_pressed = new DragStart(source, (source as FrameworkElement)?.DataContext, -1, null);
 			}
-			_dragStart = e.GetPosition(source);
+			_pressedAt = e.GetPosition(source);
 		}
 
-		private static void DragSource_PreviewMouseLeftButtonUp(object sender, MouseButtonEventArgs e)
+		private static void Released(object sender, MouseButtonEventArgs e)
 		{
-			_pendingDrag = null;
+			_pressed = null;
 		}
 
-		private static void DragSource_PreviewMouseMove(object sender, MouseEventArgs e)
+		private static void Moved(object sender, MouseEventArgs e)
 		{
-			var dragInfo = _pendingDrag;
-			if (dragInfo == null || !ReferenceEquals(dragInfo.VisualSource, sender) || e.LeftButton != MouseButtonState.Pressed)
+			var drag = _pressed;
+			if (drag == null || !ReferenceEquals(drag.VisualSource, sender) || e.LeftButton != MouseButtonState.Pressed)
 				return;
-			var position = e.GetPosition(dragInfo.VisualSource);
-			if (Math.Abs(position.X - _dragStart.X) < SystemParameters.MinimumHorizontalDragDistance
-				&& Math.Abs(position.Y - _dragStart.Y) < SystemParameters.MinimumVerticalDragDistance)
+			var offset = e.GetPosition(drag.VisualSource) - _pressedAt;
+			if (Math.Abs(offset.X) < SystemParameters.MinimumHorizontalDragDistance
+				&& Math.Abs(offset.Y) < SystemParameters.MinimumVerticalDragDistance)
 				return;
-			_pendingDrag = null;
+			_pressed = null;
 
-			var handler = GetDragHandler(dragInfo.VisualSource) ?? DefaultDragSource;
+			var handler = SourceHandlerOf(drag.VisualSource);
 			try
 			{
-				if (!handler.CanStartDrag(dragInfo))
+				if (!handler.CanStartDrag(drag))
 					return;
-				dragInfo.Effects = dragInfo.Data != null ? DragDropEffects.Copy | DragDropEffects.Move : DragDropEffects.None;
-				handler.StartDrag(dragInfo);
-				if (dragInfo.Effects == DragDropEffects.None || dragInfo.Data == null)
+				drag.Effects = drag.Data == null ? DragDropEffects.None : DragDropEffects.Copy | DragDropEffects.Move;
+				handler.StartDrag(drag);
+				if (drag.Data == null || drag.Effects == DragDropEffects.None)
 					return;
-				_currentDrag = dragInfo;
-				var result = System.Windows.DragDrop.DoDragDrop(dragInfo.VisualSource, new DataObject(DataFormat.Name, dragInfo.Data), dragInfo.Effects);
-				if (result == DragDropEffects.None)
+				_running = drag;
+				var outcome = System.Windows.DragDrop.DoDragDrop(drag.VisualSource, new DataObject(DataName, drag.Data), drag.Effects);
+				if (outcome == DragDropEffects.None)
 					handler.DragCancelled();
-				handler.DragDropOperationFinished(result, dragInfo);
+				handler.DragDropOperationFinished(outcome, drag);
 			}
-			catch (Exception ex)
+			catch (Exception ex) when (handler.TryCatchOccurredException(ex))
 			{
-				if (!handler.TryCatchOccurredException(ex))
-					throw;
 			}
 			finally
 			{
-				_currentDrag = null;
-				RemoveAdorner();
+				_running = null;
+				HideLine();
 			}
 		}
 
-		private static IDropTarget DropHandlerOf(object sender)
+		private static void Entered(object sender, DragEventArgs e)
 		{
-			return GetDropHandler((UIElement)sender) ?? DefaultDropHandler;
+			var point = new DropPoint(sender, e, _running);
+			TargetHandlerOf(sender).DragEnter(point);
+			Answer(sender, e, point);
 		}
 
-		private static void DropTarget_DragEnter(object sender, DragEventArgs e)
+		private static void Over(object sender, DragEventArgs e)
 		{
-			var dropInfo = new DropInfo(sender, e, _currentDrag);
-			DropHandlerOf(sender).DragEnter(dropInfo);
-			DragOverCore(sender, e, dropInfo);
+			Answer(sender, e, new DropPoint(sender, e, _running));
 		}
 
-		private static void DropTarget_DragOver(object sender, DragEventArgs e)
+		/// <summary>Asks the drop handler what it would do here and shows that.</summary>
+		private static void Answer(object sender, DragEventArgs e, DropPoint point)
 		{
-			DragOverCore(sender, e, new DropInfo(sender, e, _currentDrag));
-		}
-
-		private static void DragOverCore(object sender, DragEventArgs e, DropInfo dropInfo)
-		{
-			DropHandlerOf(sender).DragOver(dropInfo);
-			e.Effects = dropInfo.Effects;
+			TargetHandlerOf(sender).DragOver(point);
+			e.Effects = point.Effects;
 			e.Handled = true;
-			ShowAdorner((UIElement)sender, dropInfo);
+			ShowLine((UIElement)sender, point);
 		}
 
-		private static void DropTarget_DragLeave(object sender, DragEventArgs e)
+		private static void Left(object sender, DragEventArgs e)
 		{
-			RemoveAdorner();
-			DropHandlerOf(sender).DragLeave(new DropInfo(sender, e, _currentDrag));
+			HideLine();
+			TargetHandlerOf(sender).DragLeave(new DropPoint(sender, e, _running));
 			e.Handled = true;
 		}
 
-		private static void DropTarget_Drop(object sender, DragEventArgs e)
+		private static void Dropped(object sender, DragEventArgs e)
 		{
-			RemoveAdorner();
-			var dropInfo = new DropInfo(sender, e, _currentDrag);
-			var dropHandler = DropHandlerOf(sender);
-			dropHandler.DragOver(dropInfo);
-			dropHandler.Drop(dropInfo);
-			if (_currentDrag != null)
-				(GetDragHandler(_currentDrag.VisualSource) ?? DefaultDragSource).Dropped(dropInfo);
-			e.Effects = dropInfo.Effects;
+			HideLine();
+			var point = new DropPoint(sender, e, _running);
+			var handler = TargetHandlerOf(sender);
+			handler.DragOver(point);
+			handler.Drop(point);
+			if (_running != null)
+				SourceHandlerOf(_running.VisualSource).Dropped(point);
+			e.Effects = point.Effects;
 			e.Handled = true;
 		}
 
-		private static void ShowAdorner(UIElement target, DropInfo dropInfo)
+		private static void ShowLine(UIElement target, DropPoint point)
 		{
-			if (dropInfo.DropTargetAdorner != typeof(DropTargetInsertionAdorner))
+			if (point.DropTargetAdorner != DropTargetAdorners.Insert)
 			{
-				RemoveAdorner();
+				HideLine();
 				return;
 			}
-			if (_adorner != null && ReferenceEquals(_adorner.AdornedElement, target))
+			if (_line != null && ReferenceEquals(_line.AdornedElement, target))
 			{
-				_adorner.DropInfo = dropInfo;
-				_adorner.InvalidateVisual();
+				_line.At = point;
+				_line.InvalidateVisual();
 				return;
 			}
-			RemoveAdorner();
+			HideLine();
 			var layer = AdornerLayer.GetAdornerLayer(target);
 			if (layer == null)
 				return;
-			_adorner = new DropTargetInsertionAdorner(target, dropInfo);
-			layer.Add(_adorner);
+			_line = new InsertLine(target, point);
+			layer.Add(_line);
 		}
 
-		private static void RemoveAdorner()
+		private static void HideLine()
 		{
-			if (_adorner == null)
+			if (_line == null)
 				return;
-			AdornerLayer.GetAdornerLayer(_adorner.AdornedElement)?.Remove(_adorner);
-			_adorner = null;
+			AdornerLayer.GetAdornerLayer(_line.AdornedElement)?.Remove(_line);
+			_line = null;
 		}
 
-		/// <summary>Drags the item under the mouse, allowing copy and move.</summary>
-		private sealed class DefaultDragHandler : IDragSource
+		/// <summary>The drag handler of a source that sets none: drags the item pressed, as it is.</summary>
+		private sealed class AnyItemSource : IDragSource
 		{
 			public void StartDrag(IDragInfo dragInfo)
 			{

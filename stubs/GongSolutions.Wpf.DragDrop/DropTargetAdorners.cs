@@ -1,56 +1,57 @@
-// Stand-in for GongSolutions.Wpf.DragDrop (DropTargetAdorners, DropTargetInsertionAdorner), written from the project's own calls.
+// Stand-in for GongSolutions.Wpf.DragDrop (DropTargetAdorners.Insert), written from the project's own
+// calls: 003's drop handlers ask for an insertion line through IDropInfo.DropTargetAdorner.
 using System;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Documents;
 using System.Windows.Media;
-using GongSolutions.Wpf.DragDrop.Utilities;
 
 namespace GongSolutions.Wpf.DragDrop
 {
-	/// <summary>The adorners a drop handler can ask for through IDropInfo.DropTargetAdorner.</summary>
+	/// <summary>The marks a drop handler can ask for on its target.</summary>
 	public static class DropTargetAdorners
 	{
-		/// <summary>A line at the insert position.</summary>
+		/// <summary>A line where the data would be inserted.</summary>
 		public static Type Insert
 		{
-			get { return typeof(DropTargetInsertionAdorner); }
+			get { return typeof(InsertLine); }
 		}
 	}
 
-	/// <summary>Draws a line on the target list where the dragged data would be inserted.</summary>
-	public class DropTargetInsertionAdorner : Adorner
+	/// <summary>Draws a gray line on the target list between the items where the data would go.</summary>
+	internal sealed class InsertLine : Adorner
 	{
-		private static readonly Pen LinePen = new Pen(Brushes.Gray, 2);
+		private static readonly Pen Stroke = new Pen(Brushes.Gray, 2);
 
-		public DropTargetInsertionAdorner(UIElement adornedElement, IDropInfo dropInfo) : base(adornedElement)
+		public InsertLine(UIElement list, DropPoint at) : base(list)
 		{
-			DropInfo = dropInfo;
+			At = at;
 			IsHitTestVisible = false;
 		}
 
-		public IDropInfo DropInfo { get; set; }
+		public DropPoint At { get; set; }
 
 		protected override void OnRender(DrawingContext drawingContext)
 		{
-			var itemsControl = AdornedElement as ItemsControl;
-			if (itemsControl == null || itemsControl.Items.Count == 0)
+			var list = AdornedElement as ItemsControl;
+			var count = list == null ? 0 : list.Items.Count;
+			if (count == 0)
 				return;
-			var index = Math.Min(DropInfo.InsertIndex, itemsControl.Items.Count);
-			var after = index == itemsControl.Items.Count;
-			var container = itemsControl.ItemContainerGenerator.ContainerFromIndex(after ? index - 1 : index) as FrameworkElement;
-			if (container == null || !container.IsVisible)
+			var index = Math.Min(At.InsertIndex, count);
+			var atEnd = index == count;
+			var next = list.ItemContainerGenerator.ContainerFromIndex(atEnd ? count - 1 : index) as FrameworkElement;
+			if (next == null || !next.IsVisible)
 				return;
-			var bounds = container.TransformToAncestor(itemsControl).TransformBounds(new Rect(container.RenderSize));
-			if (itemsControl.IsHorizontal(container))
+			var box = next.TransformToAncestor(list).TransformBounds(new Rect(next.RenderSize));
+			if (ListGeometry.RunsAcross(next))
 			{
-				var x = after ? bounds.Right : bounds.Left;
-				drawingContext.DrawLine(LinePen, new Point(x, bounds.Top), new Point(x, bounds.Bottom));
+				var x = atEnd ? box.Right : box.Left;
+				drawingContext.DrawLine(Stroke, new Point(x, box.Top), new Point(x, box.Bottom));
 			}
 			else
 			{
-				var y = after ? bounds.Bottom : bounds.Top;
-				drawingContext.DrawLine(LinePen, new Point(bounds.Left, y), new Point(bounds.Right, y));
+				var y = atEnd ? box.Bottom : box.Top;
+				drawingContext.DrawLine(Stroke, new Point(box.Left, y), new Point(box.Right, y));
 			}
 		}
 	}

@@ -1,4 +1,5 @@
-// Stand-in for GongSolutions.Wpf.DragDrop (IDragInfo, DragInfo), written from the project's own calls.
+// Stand-in for GongSolutions.Wpf.DragDrop (IDragInfo), written from the project's own calls: 003
+// DropHandlers and MyDefaultDropHandler read and replace the dragged data.
 using System.Collections;
 using System.Windows;
 
@@ -18,19 +19,18 @@ namespace GongSolutions.Wpf.DragDrop
 		object SourceItem { get; }
 
 		int SourceIndex { get; }
-
-		IEnumerable SourceCollection { get; }
 	}
 
-	public class DragInfo : IDragInfo
+	/// <summary>A drag pressed on a drag source: the element, the item pressed and its list.</summary>
+	internal sealed class DragStart : IDragInfo
 	{
-		public DragInfo(UIElement visualSource, object sourceItem, int sourceIndex, IEnumerable sourceCollection)
+		public DragStart(UIElement element, object item, int index, IEnumerable list)
 		{
-			VisualSource = visualSource;
-			SourceItem = sourceItem;
-			SourceIndex = sourceIndex;
-			SourceCollection = sourceCollection;
-			Data = sourceItem;
+			VisualSource = element;
+			SourceItem = item;
+			SourceIndex = index;
+			List = list;
+			Data = item;
 		}
 
 		public object Data { get; set; }
@@ -43,6 +43,7 @@ namespace GongSolutions.Wpf.DragDrop
 
 		public int SourceIndex { get; }
 
-		public IEnumerable SourceCollection { get; }
+		/// <summary>The items of the source (its ItemsSource, else its Items); null off a list.</summary>
+		public IEnumerable List { get; }
 	}
 }

@@ -1,9 +1,10 @@
-// Stand-in for GongSolutions.Wpf.DragDrop (IDropInfo, DropInfo), written from the project's own calls.
+// Stand-in for GongSolutions.Wpf.DragDrop (IDropInfo), written from the project's own calls: 003
+// DropHandlers and MyDefaultDropHandler read where the data is over and answer with Effects and
+// DropTargetAdorner.
 using System;
 using System.Collections;
 using System.Windows;
 using System.Windows.Controls;
-using GongSolutions.Wpf.DragDrop.Utilities;
 
 namespace GongSolutions.Wpf.DragDrop
 {
@@ -19,36 +20,33 @@ namespace GongSolutions.Wpf.DragDrop
 
 		DragDropEffects Effects { get; set; }
 
-		/// <summary>The adorner type to draw on the target (DropTargetAdorners), or null.</summary>
+		/// <summary>The adorner to draw on the target (DropTargetAdorners.Insert), or null.</summary>
 		Type DropTargetAdorner { get; set; }
 
 		/// <summary>The index in the target's items before which the data goes.</summary>
 		int InsertIndex { get; }
 
-		/// <summary>InsertIndex mapped to the target's source collection (before sorting or filtering).</summary>
+		/// <summary>InsertIndex in the target's source collection (before sorting or filtering).</summary>
 		int UnfilteredInsertIndex { get; }
 
 		IEnumerable TargetCollection { get; }
-
-		DragDropKeyStates KeyStates { get; }
 	}
 
-	public class DropInfo : IDropInfo
+	/// <summary>One moment of a drag over a drop target, read off the WPF drag event.</summary>
+	internal sealed class DropPoint : IDropInfo
 	{
-		public DropInfo(object sender, DragEventArgs e, IDragInfo dragInfo)
+		public DropPoint(object target, DragEventArgs e, IDragInfo drag)
 		{
-			DragInfo = dragInfo;
-			VisualTarget = sender as UIElement;
-			KeyStates = e.KeyStates;
-			var format = DragDrop.DataFormat.Name;
-			Data = e.Data.GetDataPresent(format) ? e.Data.GetData(format) : e.Data;
-
-			var itemsControl = sender as ItemsControl;
-			if (itemsControl == null)
-				return;
-			TargetCollection = itemsControl.ItemsSource ?? itemsControl.Items;
-			InsertIndex = itemsControl.GetInsertIndex(e.OriginalSource as DependencyObject, e.GetPosition);
-			UnfilteredInsertIndex = itemsControl.GetUnfilteredIndex(InsertIndex);
+			DragInfo = drag;
+			VisualTarget = target as UIElement;
+			Keys = e.KeyStates;
+			Data = e.Data.GetDataPresent(DragDrop.DataName) ? e.Data.GetData(DragDrop.DataName) : e.Data;
+			if (target is ItemsControl list)
+			{
+				TargetCollection = list.ItemsSource ?? list.Items;
+				InsertIndex = ListGeometry.InsertIndexAt(list, e.OriginalSource as DependencyObject, e.GetPosition);
+				UnfilteredInsertIndex = ListGeometry.SourceIndexOf(list, InsertIndex);
+			}
 		}
 
 		public object Data { get; }
@@ -67,6 +65,7 @@ namespace GongSolutions.Wpf.DragDrop
 
 		public IEnumerable TargetCollection { get; }
 
-		public DragDropKeyStates KeyStates { get; }
+		/// <summary>Mouse buttons and modifier keys held (Ctrl asks for a copy).</summary>
+		public DragDropKeyStates Keys { get; }
 	}
 }

@@ -14,8 +14,6 @@ namespace LumenWorks.Framework.IO.Csv
 {
 	public class CsvReader : IDataReader
 	{
-		public const string DefaultHeaderName = "Column";
-
 		private TextReader _reader;
 		private readonly bool _hasHeaders;
 		private readonly char _delimiter;
@@ -46,12 +44,10 @@ namespace LumenWorks.Framework.IO.Csv
 			{
 				_headers = new string[first.Length];
 				for (int i = 0; i < first.Length; i++)
-					_headers[i] = DefaultHeaderName + i.ToString(CultureInfo.InvariantCulture);
+					_headers[i] = "Column" + i.ToString(CultureInfo.InvariantCulture);
 				_pending = first;
 			}
 		}
-
-		public string[] GetFieldHeaders() => (string[])_headers.Clone();
 
 		public int FieldCount => _headers.Length;
 

@@ -1,129 +1,101 @@
-// Stand-in for System.Windows.Interactivity (Interaction, BehaviorCollection, TriggerCollection), written from the project's own calls.
+// Stand-in for System.Windows.Interactivity (Interaction.Behaviors, Interaction.Triggers), written from
+// the project's own calls: 007 MapGUI_UserControl.xaml fills both lists on its elements.
 using System.Collections.Generic;
 using System.Collections.Specialized;
 using System.Linq;
 
 namespace System.Windows.Interactivity
 {
-	/// <summary>The attached Behaviors and Triggers collections of an element.</summary>
+	/// <summary>
+	/// The behaviors and triggers of an element. Each list is made on first use and kept on the
+	/// element; what is put in it is hooked to the element, what is taken out is unhooked.
+	/// </summary>
 	public static class Interaction
 	{
-		private static readonly DependencyProperty BehaviorsProperty =
-			DependencyProperty.RegisterAttached("ShadowBehaviors", typeof(BehaviorCollection), typeof(Interaction), new FrameworkPropertyMetadata(null));
+		private static readonly DependencyProperty BehaviorListProperty =
+			DependencyProperty.RegisterAttached("BehaviorList", typeof(FreezableCollection<ElementHook>), typeof(Interaction));
 
-		private static readonly DependencyProperty TriggersProperty =
-			DependencyProperty.RegisterAttached("ShadowTriggers", typeof(TriggerCollection), typeof(Interaction), new FrameworkPropertyMetadata(null));
+		private static readonly DependencyProperty TriggerListProperty =
+			DependencyProperty.RegisterAttached("TriggerList", typeof(FreezableCollection<EventTrigger>), typeof(Interaction));
 
-		public static BehaviorCollection GetBehaviors(DependencyObject obj)
+		public static FreezableCollection<ElementHook> GetBehaviors(DependencyObject element)
 		{
-			var behaviors = (BehaviorCollection)obj.GetValue(BehaviorsProperty);
-			if (behaviors == null)
-			{
-				behaviors = new BehaviorCollection();
-				obj.SetValue(BehaviorsProperty, behaviors);
-				behaviors.Attach(obj);
-			}
-			return behaviors;
+			return ListOn<ElementHook>(element, BehaviorListProperty);
 		}
 
-		public static TriggerCollection GetTriggers(DependencyObject obj)
+		public static FreezableCollection<EventTrigger> GetTriggers(DependencyObject element)
 		{
-			var triggers = (TriggerCollection)obj.GetValue(TriggersProperty);
-			if (triggers == null)
+			return ListOn<EventTrigger>(element, TriggerListProperty);
+		}
+
+		private static FreezableCollection<T> ListOn<T>(DependencyObject element, DependencyProperty slot) where T : ElementHook
+		{
+			var list = (FreezableCollection<T>)element.GetValue(slot);
+			if (list != null)
+				return list;
+			// Kept as a property value of the element, the list and its items see the element's
+			// DataContext, so bindings inside them resolve.
+			list = new FreezableCollection<T>();
+			element.SetValue(slot, list);
+			var hooked = new List<T>();
+			((INotifyCollectionChanged)list).CollectionChanged += (sender, e) =>
 			{
-				triggers = new TriggerCollection();
-				obj.SetValue(TriggersProperty, triggers);
-				triggers.Attach(obj);
-			}
-			return triggers;
+				foreach (var gone in hooked.Where(hook => !list.Contains(hook)).ToList())
+				{
+					hooked.Remove(gone);
+					gone.Unhook();
+				}
+				foreach (var added in list.Where(hook => !hooked.Contains(hook)).ToList())
+				{
+					hooked.Add(added);
+					added.Hook(element);
+				}
+			};
+			return list;
 		}
 	}
 
-	/// <summary>
-	/// A collection that attaches each item to the owner element as it is added and detaches it
-	/// as it is removed.
-	/// </summary>
-	public abstract class AttachableCollection<T> : FreezableCollection<T> where T : DependencyObject
+	/// <summary>Something that works on the one element it is hooked to (a behavior or a trigger).</summary>
+	public abstract class ElementHook : Freezable
 	{
-		private readonly List<T> _attached = new List<T>();
-		private DependencyObject _owner;
+		internal DependencyObject Element { get; private set; }
 
-		internal AttachableCollection()
+		internal void Hook(DependencyObject element)
 		{
-			((INotifyCollectionChanged)this).CollectionChanged += OnCollectionChanged;
-		}
-
-		internal void Attach(DependencyObject owner)
-		{
-			_owner = owner;
-			foreach (T item in this)
-				AttachItem(item);
-		}
-
-		private void OnCollectionChanged(object sender, NotifyCollectionChangedEventArgs e)
-		{
-			if (_owner == null)
+			if (ReferenceEquals(element, Element))
 				return;
-			foreach (var item in _attached.Except(this).ToList())
-			{
-				DetachItem(item);
-				_attached.Remove(item);
-			}
-			foreach (T item in this)
-				AttachItem(item);
+			if (Element != null)
+				throw new InvalidOperationException(GetType().Name + " already works on another element.");
+			if (!Fits(element))
+				throw new InvalidOperationException(GetType().Name + " does not work on a " + element.GetType().Name + ".");
+			Element = element;
+			OnAttached();
 		}
 
-		private void AttachItem(T item)
+		internal void Unhook()
 		{
-			if (_attached.Contains(item))
+			if (Element == null)
 				return;
-			_attached.Add(item);
-			ItemAttach(item, _owner);
+			OnDetaching();
+			Element = null;
 		}
 
-		private void DetachItem(T item)
+		internal virtual bool Fits(DependencyObject element)
 		{
-			ItemDetach(item);
+			return true;
 		}
 
-		internal abstract void ItemAttach(T item, DependencyObject owner);
-
-		internal abstract void ItemDetach(T item);
-	}
-
-	public sealed class BehaviorCollection : AttachableCollection<Behavior>
-	{
-		internal override void ItemAttach(Behavior item, DependencyObject owner)
+		protected virtual void OnAttached()
 		{
-			item.Attach(owner);
 		}
 
-		internal override void ItemDetach(Behavior item)
+		protected virtual void OnDetaching()
 		{
-			item.Detach();
 		}
 
 		protected override Freezable CreateInstanceCore()
 		{
-			return new BehaviorCollection();
-		}
-	}
-
-	public sealed class TriggerCollection : AttachableCollection<TriggerBase>
-	{
-		internal override void ItemAttach(TriggerBase item, DependencyObject owner)
-		{
-			item.Attach(owner);
-		}
-
-		internal override void ItemDetach(TriggerBase item)
-		{
-			item.Detach();
-		}
-
-		protected override Freezable CreateInstanceCore()
-		{
-			return new TriggerCollection();
+			return (Freezable)Activator.CreateInstance(GetType());
 		}
 	}
 }

@@ -1,16 +1,17 @@
-// Stand-in for System.Windows.Interactivity (InvokeCommandAction), written from the project's own calls.
+// Stand-in for System.Windows.Interactivity (InvokeCommandAction), written from the project's own calls:
+// 007 MapGUI_UserControl.xaml binds Command and CommandParameter.
 using System.Windows.Input;
 
 namespace System.Windows.Interactivity
 {
-	/// <summary>Executes Command with CommandParameter when its trigger fires.</summary>
-	public sealed class InvokeCommandAction : TriggerAction
+	/// <summary>Executes Command with CommandParameter (when it can) each time its EventTrigger fires.</summary>
+	public sealed class InvokeCommandAction : Freezable
 	{
 		public static readonly DependencyProperty CommandProperty =
-			DependencyProperty.Register("Command", typeof(ICommand), typeof(InvokeCommandAction), new FrameworkPropertyMetadata(null));
+			DependencyProperty.Register("Command", typeof(ICommand), typeof(InvokeCommandAction), new PropertyMetadata(null));
 
 		public static readonly DependencyProperty CommandParameterProperty =
-			DependencyProperty.Register("CommandParameter", typeof(object), typeof(InvokeCommandAction), new FrameworkPropertyMetadata(null));
+			DependencyProperty.Register("CommandParameter", typeof(object), typeof(InvokeCommandAction), new PropertyMetadata(null));
 
 		public ICommand Command
 		{
@@ -24,12 +25,17 @@ namespace System.Windows.Interactivity
 			set { SetValue(CommandParameterProperty, value); }
 		}
 
-		protected override void Invoke(object parameter)
+		internal void Run()
 		{
 			var command = Command;
-			var commandParameter = CommandParameter;
-			if (command != null && command.CanExecute(commandParameter))
-				command.Execute(commandParameter);
+			var parameter = CommandParameter;
+			if (command != null && command.CanExecute(parameter))
+				command.Execute(parameter);
+		}
+
+		protected override Freezable CreateInstanceCore()
+		{
+			return new InvokeCommandAction();
 		}
 	}
 }

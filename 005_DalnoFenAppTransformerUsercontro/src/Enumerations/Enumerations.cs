@@ -10,8 +10,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.Enumerations
         {
             SqlTable_To_IxtaTo,
             IxtaTo_To_SqlTable,
-            Html_To_IxtaTo,
-            IxtaTo_To_IxtaTo
+            Html_To_IxtaTo
         }
 
         public enum FormControlTypesExtended
