@@ -221,6 +221,25 @@ Partial Public Class MainWindow
         pListViewControl.ElementForward()
     End Sub
 
+    Private Sub previewControl3_ElementBackward() Handles previewControl3.ElementBackward
+        SelectNeighbourGroup(-1)
+    End Sub
+
+    Private Sub previewControl3_ElementFordward() Handles previewControl3.ElementFordward
+        SelectNeighbourGroup(1)
+    End Sub
+
+    ''' <summary>
+    ''' The grouped preview's chevrons show the group before or after the shown one on page 1.
+    ''' </summary>
+    Private Sub SelectNeighbourGroup(offset As Integer)
+        Dim groups As IList(Of IFormControl) = App.Pages.First.Content
+        Dim index As Integer = groups.IndexOf(previewControl3.Group)
+        If index >= 0 AndAlso index + offset >= 0 AndAlso index + offset < groups.Count Then
+            pListViewControl_ElementSelected(groups(index + offset))
+        End If
+    End Sub
+
     Private Sub newAppControl_CreateApp(newApp As Model.WorkflowAppDesigner, transformer As Boolean) Handles newAppControl.CreateApp
         Me.App = newApp
         peListViewControl.App = Me.App
