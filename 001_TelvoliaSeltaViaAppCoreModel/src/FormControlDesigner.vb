@@ -87,6 +87,17 @@ Public Class FormControlDesigner
     End Property
 
     ''' <summary>
+    ''' Icons of the copy and delete buttons of the element rows.
+    ''' </summary>
+    Public ReadOnly Property CopyIcon As String = "pack://application:,,,/Telvolia.App.Core.UI;component/Images/copy_16x16.png"
+    Public ReadOnly Property DeleteIcon As String = "pack://application:,,,/Telvolia.App.Core.UI;component/Images/delete_16x16.png"
+
+    ''' <summary>
+    ''' The page whose Content holds this control; set by PageDesigner.
+    ''' </summary>
+    Public Property SelectedPage As PageDesigner
+
+    ''' <summary>
     ''' The preset value edited in the designer; it is written to JSON as the default value.
     ''' </summary>
     Private _content As String = ""
@@ -252,19 +263,29 @@ Public Class FormControlDesigner
     End Sub
 
     ''' <summary>
-    ''' A new control of the same preset with this one's serialized settings and category, under a
-    ''' new Id.
+    ''' A new control of the same preset with this one's serialized settings (conditions as the
+    ''' designer's types), category and preset values (Content, also of its children), under a new
+    ''' Id.
     ''' </summary>
     Public Function Clone() As FormControlDesigner
         Dim copy = CType(Activator.CreateInstance(Me.GetType()), FormControlDesigner)
-        Dim settings As New JsonSerializerSettings With {.NullValueHandling = NullValueHandling.Ignore}
-        settings.Converters.Add(New DalnoFenFormControlConverter())
-        settings.Converters.Add(New DalnoFenValueConverter())
+        Dim settings = DesignerJson.CreateSettings()
         JsonConvert.PopulateObject(JsonConvert.SerializeObject(Me, settings), copy, settings)
         copy.Category = Category
         copy.Id = Guid.NewGuid()
+        CopyContent(Me, copy)
         Return copy
     End Function
+
+    ''' <summary>
+    ''' Content is not written to JSON; the copy and its children, read in order, get it here.
+    ''' </summary>
+    Private Shared Sub CopyContent(source As IFormControl, copy As IFormControl)
+        If TypeOf source Is FormControlDesigner AndAlso TypeOf copy Is FormControlDesigner Then CType(copy, FormControlDesigner).Content = CType(source, FormControlDesigner).Content
+        For i = 0 To Math.Min(source.FormControls.Count, copy.FormControls.Count) - 1
+            CopyContent(source.FormControls(i), copy.FormControls(i))
+        Next
+    End Sub
 
     Private Sub Me_PropertyChanged(sender As Object, e As PropertyChangedEventArgs)
         If StateProperties.Contains(e.PropertyName) Then Return

@@ -353,3 +353,25 @@ Public Class DalnoFenLayoutConverter
         Return New Layout()
     End Function
 End Class
+
+''' <summary>
+''' The settings of the designer's JSON with every converter above and DalnoFen's value converters;
+''' JsonService and FormControlDesigner.Clone use them.
+''' </summary>
+Public Module DesignerJson
+    Public Function CreateSettings() As JsonSerializerSettings
+        Dim settings As New JsonSerializerSettings With {.ReferenceLoopHandling = ReferenceLoopHandling.Ignore, .NullValueHandling = NullValueHandling.Ignore}
+        For Each converter As JsonConverter In {
+            New DalnoFenWorkflowAppConverter, New DalnoFenPageConverter, New DalnoFenDataBindingConverter, New DalnoFenFormControlConverter,
+            New DalnoFenValueConverter, New DalnoFenResourceConverter, New DalnoFenLayoutConverter, New DalnoFenTextStyleConverter,
+            New DalnoFenVisibilityConditionConverter, New DalnoFenConditionConverter, New DalnoFenContractConverter, New DalnoFenReportConverter,
+            New DalnoFenDataListConverter, New DalnoFenColorSchemeConverter, New DalnoFenMappingConverter, New DalnoFenMapItemConverter,
+            New DalnoFenRelationConverter, New DalnoFenStateMappingConverter, New DalnoFenTableConverter, New DalnoFenUserMappingConverter,
+            New DalnoFenTaskMappingConverter, New DalnoFenTaskPropertyConverter, New DalnoFenDoneItemConverter, New DalnoFenDatabaseConverter,
+            New DalnoFenUserConverter, New DalnoFenAddressConverter, New DalnoFen.JsonConverter.ColorJsonConverter,
+            New DalnoFen.JsonConverter.DateTimeJsonConverter, New DalnoFen.JsonConverter.StringGuidConverter, New DalnoFen.JsonConverter.DecimalConverter}
+            settings.Converters.Add(converter)
+        Next
+        Return settings
+    End Function
+End Module

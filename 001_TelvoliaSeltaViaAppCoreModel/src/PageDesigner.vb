@@ -17,6 +17,11 @@ Public Class PageDesigner
         AddHandler CType(Content, INotifyCollectionChanged).CollectionChanged, AddressOf Content_CollectionChanged
     End Sub
 
+    ''' <summary>
+    ''' Whether the groups of the page show their frame next to the delete button.
+    ''' </summary>
+    Public Property ShowTrash As Boolean = True
+
     Private Sub Content_CollectionChanged(sender As Object, e As NotifyCollectionChangedEventArgs)
         If e.OldItems IsNot Nothing Then
             For Each c In e.OldItems.OfType(Of FormControlDesigner)()
@@ -28,6 +33,7 @@ Public Class PageDesigner
             For Each c In e.NewItems.OfType(Of FormControlDesigner)()
                 AddHandler c.ControlChanged, AddressOf Control_ControlChanged
                 AddHandler c.InputFieldNameChanged, AddressOf Control_InputFieldNameChanged
+                c.SelectedPage = Me
             Next
         End If
         RaiseEvent GroupsChanged(True)

@@ -109,7 +109,7 @@ Public Class MyDefaultDragHandler
 
 
                     Dim page As Model.PageDesigner = New Model.PageDesigner()
-                    Dim t As Model.GroupFormControl = New Model.GroupFormControl()
+                    Dim t As Model.GroupFormControl = New Model.GroupFormControl With {.Id = Guid.NewGuid()}
                     ' A clone is dragged so the palette item itself is never changed.
                     Dim s As Model.FormControlDesigner = dragInfo.SourceItem.Clone
                     s.LogTimestamp = app.LogTimestamp

@@ -364,7 +364,7 @@ Public Class GroupBoxWithListView
             HandlePastedItem(pastedControl)
             If l.Name = "lvPage" Then
                 Dim newPage As PageDesigner = New PageDesigner()
-                Dim newGroup As GroupFormControl = New GroupFormControl()
+                Dim newGroup As GroupFormControl = New GroupFormControl With {.Id = Guid.NewGuid()}
                 newGroup.FormControls.Add(pastedControl)
                 newPage.Content.Add(newGroup)
                 ' Inserted after the selected entry. With SelectedIndex 2, the new page lands at

@@ -158,7 +158,7 @@ Public Class MyDefaultDropHandler
                 ' to be added before First can reach it.
                 With CType(target.ItemsSource, ObservableCollection(Of IPage))
                     droppedData = New PageDesigner
-                    Call droppedData.Content.Add(New GroupFormControl())
+                    Call droppedData.Content.Add(New GroupFormControl With {.Id = Guid.NewGuid()})
                     Call droppedData.Content.First.FormControls.Add(dropInfo.DragInfo.Data)
                     dropInfo.DragInfo.Data = droppedData
 

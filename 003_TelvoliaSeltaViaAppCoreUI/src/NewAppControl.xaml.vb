@@ -319,7 +319,7 @@ Partial Public Class NewAppControl
         ' raised with no pages.
         If Not App.Layout.PredefinedDesign = Design.Profi AndAlso Not App.Pages.Any() Then
             App.Pages.Add(New PageDesigner())
-            App.Pages.First().Content.Add(New GroupFormControl())
+            App.Pages.First().Content.Add(New GroupFormControl With {.Id = Guid.NewGuid()})
         End If
 
         RaiseEvent CreateApp(App, Me.UseTransformer)

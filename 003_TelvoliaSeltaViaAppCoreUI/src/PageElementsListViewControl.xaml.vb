@@ -93,7 +93,7 @@ Partial Public Class PageElementsListViewControl
         PageElements.Add(New BarcodeFormControl())
 
         ' Numeric field, limited to zero and above for both integer and double values.
-        PageElements.Add(New TextBoxFormControl With {.Maximum = Int32.MaxValue, .Minimum = 0, .MaximumDouble = [Double].MaxValue, .MinimumDouble = 0}) 'Numeric
+        PageElements.Add(New TextBoxFormControl With {.Header = "Zahlenfeld", .Maximum = Int32.MaxValue, .Minimum = 0, .MaximumDouble = [Double].MaxValue, .MinimumDouble = 0}) 'Numeric
         PageElements.Add(New CameraFormControl)
 
 
@@ -110,9 +110,9 @@ Partial Public Class PageElementsListViewControl
         PageElements.Add(New RadioButtonFormControl())
 
         ' Email and password are capped at 254.
-        PageElements.Add(New TextBoxFormControl With {.TextMode = TextboxMode.IsMailInput, .Maximum = 254}) 'Emailadres
-        PageElements.Add(New TextBoxFormControl With {.TextMode = TextboxMode.IsPassword, .Maximum = 254}) 'Password
-        PageElements.Add(New TextBoxFormControl With {.TextMode = TextboxMode.IsUrl, .Maximum = Int32.MaxValue, .Minimum = Int32.MinValue}) 'URL
+        PageElements.Add(New TextBoxFormControl With {.Header = "E-Mail", .TextMode = TextboxMode.IsMailInput, .Maximum = 254}) 'Emailadres
+        PageElements.Add(New TextBoxFormControl With {.Header = "Passwort", .TextMode = TextboxMode.IsPassword, .Maximum = 254}) 'Password
+        PageElements.Add(New TextBoxFormControl With {.Header = "Webadresse", .TextMode = TextboxMode.IsUrl, .Maximum = Int32.MaxValue, .Minimum = Int32.MinValue}) 'URL
 
         PageElements.Add(New DocumentFormControl)
         PageElements.Add(New RatingScaleFormControl())
@@ -128,7 +128,7 @@ Partial Public Class PageElementsListViewControl
 
         'System elements
         PageElements.Add(New SliderFormControl With {.Category = CategoryTypeEnum.System})
-        PageElements.Add(New TextBoxFormControl With {.TextMode = TextboxMode.IsSingleLine, .Category = CategoryTypeEnum.System})
+        PageElements.Add(New TextBoxFormControl With {.Header = "Fester Text", .TextMode = TextboxMode.IsSingleLine, .Category = CategoryTypeEnum.System})
         PageElements.Add(New FileFormControl With {.Category = CategoryTypeEnum.System})
         PageElements.Add(New BarcodeGeneratorFormControl With {.Category = CategoryTypeEnum.System})
 

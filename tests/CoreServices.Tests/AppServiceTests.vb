@@ -54,6 +54,40 @@ Public Class AppServiceTests
         Assert.False(back.HasUnsavedChanges)
     End Sub
 
+    <Theory>
+    <InlineData(Design.Standard)>
+    <InlineData(Design.Profi)>
+    Public Sub NewAppWithADuplicatedControlUnderARuleSavesToAFileAndOpensAgain(design As Design)
+        ' Made as NewAppControl makes it (without its default images, which need WPF): one page
+        ' holding one group.
+        Dim app As New WorkflowAppDesigner() With {.Name = "Neu"}
+        app.Layout.PredefinedDesign = design
+        app.Pages.Add(New PageDesigner())
+        app.Pages.First().Content.Add(New GroupFormControl With {.Id = Guid.NewGuid(), .Title = "Person"})
+        Dim mail As New TextBoxFormControl With {.Id = Guid.NewGuid(), .InputFieldName = "mail", .Content = "a@b.de", .VisibilityCondition = New VisibilityCondition}
+        mail.VisibilityCondition.Conditions.Add(New Condition() With {.Source = "name", .[Operator] = OperatorTypeEnum.EQUALS, .Value = "x"})
+        Dim group = app.Pages.First().Content.First()
+        group.FormControls.Add(mail)
+        Dim duplicate = mail.Clone()
+        AppService.SetUniqueInputFieldName(app, duplicate)
+        group.FormControls.Add(duplicate)
+        Dim service As New AppService()
+        Dim saved = Path.GetTempFileName()
+
+        File.WriteAllText(saved, service.ToJson(app))
+        Dim back = service.LoadAppFromJson(File.ReadAllText(saved))
+        File.Delete(saved)
+
+        Dim backGroup = back.Pages.Single().Content.Single()
+        Assert.Equal("Person", backGroup.Title)
+        Assert.All(backGroup.FormControls, Sub(c)
+                                               Assert.Equal("a@b.de", Assert.IsType(Of TextBoxFormControl)(c).Content)
+                                               Assert.Equal("name", Assert.IsType(Of Condition)(c.VisibilityCondition.Conditions.Single()).Source)
+                                           End Sub)
+        Assert.Equal({"mail", "mail_1"}, backGroup.FormControls.Select(Function(c) c.InputFieldName))
+        Assert.Equal("Neu", service.CloneIxtaTo(back).Name)
+    End Sub
+
     <Fact>
     Public Sub ValidateAppRejectsDuplicateFieldNames()
         Dim app = NewApp(Design.Profi, NewGroup("Eins", New TextBoxFormControl() With {.Id = Guid.NewGuid(), .InputFieldName = "name"}),
