@@ -259,8 +259,8 @@ Public Class AppService
         Dim l_ids As New List(Of Guid)
 
         Select Case app.Layout.PredefinedDesign
-            Case Design.Standard
-                ' Standard keeps a single page in the designer. The first content of every later
+            Case Design.Grouped
+                ' Grouped keeps a single page in the designer. The first content of every later
                 ' page is appended to the first page and that page is removed; any further
                 ' contents of those pages are not carried over. Looping over a list copy lets
                 ' pages be removed during the loop.
@@ -288,7 +288,7 @@ Public Class AppService
                         Next
                     Next
                 Next
-            Case Design.Grouped
+            Case Design.Profi
                 For Each p In app.Pages
                     For Each c In p.Content
                         If Not l_ids.Contains(c.Id.Value) Then
@@ -300,7 +300,7 @@ Public Class AppService
                     Next
 
                     Try
-                        ' Grouped treats each page as one element: only the first control of the
+                        ' Profi treats each page as one element: only the first control of the
                         ' first content is handled. A page title that differs from the control's
                         ' Header is copied into its Title. A page without content makes the line
                         ' after the Catch throw.
@@ -313,7 +313,7 @@ Public Class AppService
                     Dim el As FormControlDesigner = CType(p.Content.FirstOrDefault().FormControls.FirstOrDefault(), FormControlDesigner)
                     LoadHandleFormControl(el)
                 Next
-            Case Design.Profi
+            Case Design.Standard
                 For Each p In app.Pages
                     For Each c In p.Content
                         If Not l_ids.Contains(c.Id.Value) Then
@@ -377,7 +377,7 @@ Public Class AppService
         If element Is Nothing Then
             Return False
         Else
-            Return element.Type = FormControlType.Text OrElse element.Type = FormControlType.DateTime OrElse
+            Return element.Type = FormControlType.Formula OrElse element.Type = FormControlType.DateTime OrElse
                 element.Type = FormControlType.Slider OrElse element.Type = FormControlType.Textbox OrElse
                 element.Type = FormControlType.StarRating
         End If
@@ -536,14 +536,14 @@ Public Class AppService
         app.HasUnsavedChanges = hasChanges
 
         ' app_copy is the same object as app, so the ID fixes and the Values rewriting below also
-        ' change the caller's app. Only the Standard branch switches to a separately deserialized
+        ' change the caller's app. Only the Grouped branch switches to a separately deserialized
         ' copy, before splitting pages.
         Dim app_copy = app
         Dim hasUnsavedChanges = app_copy.HasUnsavedChanges
         FixDuplicateId(app_copy)
 
         Select Case app_copy.Layout.PredefinedDesign
-            Case Design.Standard
+            Case Design.Grouped
                 For Each p In app_copy.Pages
                     For Each c In p.Content
                         For Each el In c.FormControls
@@ -585,10 +585,10 @@ Public Class AppService
                     Next
                 Next
                 Return JsonService.Serialize(CType(app_copy, ICApp))
-            Case Design.Grouped
+            Case Design.Profi
                 For Each p In app_copy.Pages
                     Try
-                        ' This is the save-side counterpart of the tab load: the page title is
+                        ' This is the save-side counterpart of the Profi load: the page title is
                         ' taken from the page's first control's HeaderTitle.
                         p.Title = CType(p.Content.FirstOrDefault().FormControls.FirstOrDefault(), FormControlDesigner).HeaderTitle
                     Catch ex As Exception
@@ -597,7 +597,7 @@ Public Class AppService
                     Dim el As FormControlDesigner = CType(p.Content.FirstOrDefault().FormControls.FirstOrDefault(), FormControlDesigner)
                     SaveHandleFormControl(el)
                 Next
-            Case Design.Profi
+            Case Design.Standard
                 For Each p In app_copy.Pages
                     For Each c In p.Content
                         For Each el In c.FormControls

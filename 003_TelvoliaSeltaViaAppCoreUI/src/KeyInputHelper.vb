@@ -10,11 +10,11 @@ Public Class KeyInputHelper
     ''' </summary>
     Public Shared Function IsAllowed(text As String, mode As TextboxMode)
         Select Case mode
-            Case TextboxMode.IsDouble
+            Case TextboxMode.IsDouble, TextboxMode.IsCurrency
                 Dim regex As New Regex("^[0-9.\-]+$") 'Regex that matches allowed text
                 Return regex.IsMatch(text)
 
-            Case TextboxMode.IsNumeric
+            Case TextboxMode.IsNumber, TextboxMode.IsNumeric
                 Dim regex As New Regex("^[0-9]+$") 'Regex that matches allowed text
                 Return regex.IsMatch(text)
 

@@ -404,7 +404,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
 
                     pnlControls.Children.Add(preview_button)
 
-                Case Types.FormControlType.Signature
+                Case Types.FormControlType.File
                     Try
                         Dim stacker As New StackPanel() With {.Orientation = Orientation.Horizontal}
                         stacker.HorizontalAlignment = System.Windows.HorizontalAlignment.Center
@@ -616,7 +616,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                         _logger.Fatal("Exception while handling drawing control", ex)
                     End Try
 
-                Case Types.FormControlType.Separator
+                Case Types.FormControlType.Signature
                     Try
                         ' Three rows: an empty 70-pixel space at the top, the separator in the
                         ' middle row, and the label in the 20-pixel bottom row.

@@ -69,7 +69,7 @@ Partial Public Class PageElementsListViewControl
             ' The palette entry stays in the list untouched, and the host receives a clone.
             Dim newElement As FormControlDesigner = CType(CType(sender, ListViewItem).DataContext.Clone, FormControlDesigner)
             ' These choice types start with one value entry marked as default.
-            If newElement.Type = FormControlType.checkbox OrElse newElement.Type = FormControlType.options OrElse newElement.Type = FormControlType.Options Then
+            If newElement.Type = FormControlType.checkbox OrElse newElement.Type = FormControlType.RadioButton OrElse newElement.Type = FormControlType.Options Then
                 newElement.Values.Add(New ValueJson() With {.IsDefault = True})
             End If
             RaiseEvent AddElement(newElement)
@@ -123,7 +123,7 @@ Partial Public Class PageElementsListViewControl
 
         PageElements.Add(New SeparatorFormControl)
         PageElements.Add(New FormulaFormControl With {.FormulaMode = FormulaModeEnum.Numbers})
-        PageElements.Add(New FormulaFormControl With {.FormulaMode = FormulaModeEnum.Numbers})
+        PageElements.Add(New FormulaFormControl With {.FormulaMode = FormulaModeEnum.DateTime})
         PageElements.Add(New FormulaFormControl With {.FormulaMode = FormulaModeEnum.String})
 
         'System elements

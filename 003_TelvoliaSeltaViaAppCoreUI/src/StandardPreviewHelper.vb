@@ -350,7 +350,7 @@ Public Class StandardPreviewHelper
                         rating.SetBinding(RatingsControl.NumberOfStarsProperty, GetBinding(element, "Maximum", BindingMode.OneWay))
                         rating.SetBinding(RatingsControl.ValueProperty, GetBinding(element, "Content", BindingMode.OneWay))
                         AddControl(pnlControls, rating, element)
-                    Case FormControlType.Image
+                    Case FormControlType.Document
                         'Der Label
                         HandleLabel(element, pnlControls)
                         Dim btnPict As New StackPanel With {.Orientation = Orientation.Vertical, .Margin = New Thickness(0, 2, 0, 0), .HorizontalAlignment = HorizontalAlignment.Center}
@@ -558,7 +558,7 @@ Public Class StandardPreviewHelper
                         g.Children.Add(btnAdd)
                         Grid.SetColumn(btnAdd, 1)
                         AddControl(pnlControls, g, element)
-                    Case FormControlType.Document
+                    Case FormControlType.File
                         'Der Label
                         HandleLabel(element, pnlControls)
                         Dim stpl As New StackPanel With {.Orientation = Orientation.Horizontal}
@@ -572,7 +572,7 @@ Public Class StandardPreviewHelper
                         rec.OpacityMask = New VisualBrush With {.Visual = appbar_pages}
                         stpl.Children.Add(rec)
                         AddControl(pnlControls, stpl, element)
-                    Case FormControlType.File
+                    Case FormControlType.Camera
                         'Der Label
                         HandleLabel(element, pnlControls)
 
@@ -619,7 +619,7 @@ Public Class StandardPreviewHelper
                         img.SetBinding(System.Windows.Controls.Image.SourceProperty, GetBinding(element, "Values", New Base64ValuesToBitmapImageConverter, "pack://application:,,,/Telvolia.App.Core.UI;component/Images/Drawing.png" _
                                         , Nothing))
                         AddControl(pnlControls, img, element)
-                    Case FormControlType.Separator
+                    Case FormControlType.Signature
                         AddBeforeText(pnlControls, element)
                         Dim spn As New Grid
                         spn.Background = System.Windows.Media.Brushes.LightGray

@@ -407,7 +407,7 @@ Public Class VisibilityConditionWindow
                     DalnoFen.Types.FormControlType.repeat,
                     DalnoFen.Types.FormControlType.StarRating
                     Return Definitions.ConditionSourceTypeEnum.text
-                Case DalnoFen.Types.FormControlType.options,
+                Case DalnoFen.Types.FormControlType.RadioButton,
                     DalnoFen.Types.FormControlType.checkbox,
                     DalnoFen.Types.FormControlType.Options,
                     DalnoFen.Types.FormControlType.Options,
@@ -448,7 +448,7 @@ Public Class VisibilityConditionWindow
                     ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.NOTEQUALS))
                     ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.VISIBLE))
                     condition.Operators = ops
-                Case FormControlType.options
+                Case FormControlType.RadioButton
                     Dim ops = New List(Of OperatorItem)
                     ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.TRUE))
                     ops.Add(Operators.FirstOrDefault(Function(o) o.Value = OperatorTypeEnum.FALSE))

@@ -30,10 +30,10 @@ Partial Public Class MainWindow
             Dim jsonString As String = CType(sender, DalnoFen.AppTransformer.Usercontrol.Control).IxtaToModel.ToJson()
             Dim _wfa = JsonService.Deserialize(Of WorkflowAppDesigner)(jsonString)
 
-            ' Only these two designs merge anything; for any other design the app is left
+            ' Only the three offered designs merge anything; for None the app is left
             ' unchanged, but the steps after the Select still run.
             Select Case _wfa.Layout.PredefinedDesign
-                Case Design.Grouped
+                Case Design.Profi
                     'clear subpages ids
                     For Each _p In _wfa.Pages.Where(Function(f) f.ReferenceId = New Guid("99999999-9999-9999-9999-999999999999"))
                         _p.ReferenceId = Guid.Empty
@@ -48,7 +48,7 @@ Partial Public Class MainWindow
                         App.Pages.Add(_p)
                     Next
 
-                Case Design.Profi, Design.Standard
+                Case Design.Standard, Design.Grouped
                     ' Only the first page of both the converted app and App is used here, so both
                     ' need at least one page or First() throws.
                     For Each _c In _wfa.Pages.First().Content.Where(Function(f) f.ReferenceId = New Guid("99999999-9999-9999-9999-999999999999"))

@@ -354,10 +354,10 @@ namespace PellaNia.SyncTool
 
         private async Task<bool> ProcessResultAsync(IResult ixtaToResult, List<IInputControl> inputFields, IMapping mapping, IMapping taskMapping, MainViewModel mainViewModel = null)
         {
-            // A single Collection field is a repeated block. Each item is processed recursively as
+            // A single RepeatList field is a repeated block. Each item is processed recursively as
             // its own result. The && becomes & so every item is processed even after one fails,
             // and true is returned only if all succeed.
-            if (inputFields.Count == 1 && inputFields[0].DataType == ResultDataTypeEnum.StringCollection)
+            if (inputFields.Count == 1 && inputFields[0].DataType == ResultDataTypeEnum.RepeatList)
             {
                 mainViewModel?.AddLogInfo("Processing result loop...", showDateTime: true);
                 var result = true;

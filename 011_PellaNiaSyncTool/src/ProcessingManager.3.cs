@@ -132,7 +132,7 @@ namespace PellaNia.SyncTool {
 							}
 						}
 					}
-					else if (inputField.DataType == ResultDataTypeEnum.RepeatList)
+					else if (inputField.DataType == ResultDataTypeEnum.Detail)
 					{
 						inputField.Values.ToList().ForEach(x => {
 							var subDetailResults = new List<MappedResult>();
@@ -206,7 +206,7 @@ namespace PellaNia.SyncTool {
 							detailsTables.Add(inputField.InputName);
 						});
 					}
-					else if (inputField.DataType == ResultDataTypeEnum.Group)
+					else if (inputField.DataType == ResultDataTypeEnum.RepeatList)
 					{
 						foreach (var item in inputField.Items)
 						{

@@ -29,9 +29,22 @@ namespace AppTransformer.Tests
 
         public void Dispose() => File.Delete(file);
 
-        private IxtaTo Transform(Design design)
+        private static IxtaTo NewApp(Design design)
         {
             IxtaTo app = WizardModel.App("Kontakt", design);
+            // As the new-app dialog makes them, Standard and Grouped apps start with one empty group.
+            if (design != Design.Profi)
+            {
+                var page = new Page();
+                page.Content.Add(new FormControl(FormControlType.Group));
+                app.Pages.Add(page);
+            }
+            return app;
+        }
+
+        private IxtaTo Transform(Design design)
+        {
+            IxtaTo app = NewApp(design);
             var mainViewModel = WizardModel.Create(app, new Mapping());
             mainViewModel.HtmlSourceSelectorViewModel.HtmlSourceUri = new Uri(file).AbsoluteUri;
 
@@ -44,17 +57,24 @@ namespace AppTransformer.Tests
             return app;
         }
 
+        private static IxtaTo FromSqlTable(Design design)
+        {
+            IxtaTo app = NewApp(design);
+            var mainViewModel = WizardModel.Create(app, new Mapping());
+            var mapping = new TransformerMapping();
+            mapping.TransformerItems.Add(new TransformerItem { IsItemSelected = true, FormControlName = "Anzahl", FormControlType = FormControlTypesExtended.Zahlenfeld_ganzzahlig });
+            mapping.TransformerItems.Add(new TransformerItem { IsItemSelected = true, FormControlName = "Datum", FormControlType = FormControlTypesExtended.Datumserfassung });
+
+            mainViewModel.TransformFactory.GetInstance(TransformDataModeTypes.SqlTable_To_IxtaTo).WriteMappingToTarget(mapping);
+            return app;
+        }
+
         [Fact]
-        public void FormFieldsBecomeControlsInOneAppCreatorSectionOfTheFirstPage()
+        public void FormFieldsBecomeControlsWithLabelsModesAndValues()
         {
             IxtaTo app = Transform(Design.Standard);
 
-            var section = (FormControl)app.Pages.Single().Content.Single();
-            Assert.Equal(FormControlType.Separator, section.Type);
-            Assert.Equal("App-Creator", section.Title);
-            var controls = section.FormControls.Cast<FormControl>().ToList();
-            // password and untyped inputs are left out; the radio group is one control.
-            Assert.Equal(new[] { "vorname", "mail", "land", "anrede", "agb", "notiz" }, controls.Select(c => c.InputFieldName));
+            var controls = app.Pages.Single().Content.Last().FormControls.Cast<FormControl>().ToList();
             Assert.Equal("Vorname", controls[0].Label);
             Assert.Equal(TextboxMode.IsMailInput, controls[1].TextMode);
             Assert.Equal(new[] { "DE", "AT" }, controls[2].Values.Select(v => v.Text));
@@ -63,13 +83,36 @@ namespace AppTransformer.Tests
             Assert.All(controls, c => Assert.Equal(Guid.Parse("99999999-9999-9999-9999-999999999999"), c.ReferenceId));
         }
 
-        [Fact]
-        public void GroupedDesignGivesEachFieldItsOwnPage()
+        [Theory]
+        [InlineData(Design.Standard)]
+        [InlineData(Design.Grouped)]
+        [InlineData(Design.Profi)]
+        public void HtmlPageAndSqlTableAddTheirFieldsInEveryDesign(Design design)
         {
-            IxtaTo app = Transform(Design.Grouped);
+            // password and untyped inputs are left out; the radio group is one control.
+            AssertFieldsAdded(Transform(design), design, "vorname", "mail", "land", "anrede", "agb", "notiz");
+            AssertFieldsAdded(FromSqlTable(design), design, "Anzahl", "Datum");
+        }
 
-            Assert.Equal(new[] { "vorname", "mail", "land", "anrede", "agb", "notiz" }, app.Pages.Select(p => p.Title));
-            Assert.All(app.Pages, p => Assert.Single(p.Content.Single().FormControls));
+        private static void AssertFieldsAdded(IxtaTo app, Design design, params string[] names)
+        {
+            if (design == Design.Profi)
+            {
+                // Each field gets a page of its own, holding one group with that field.
+                Assert.Equal(names, app.Pages.Select(p => p.Title));
+                Assert.All(app.Pages, p => Assert.Equal(FormControlType.Group, p.Content.Single().Type));
+                Assert.Equal(names, app.Pages.Select(p => p.Content.Single().FormControls.Single().InputFieldName));
+            }
+            else
+            {
+                // The fields go into an "App-Creator" group on page 1, and the empty leading group
+                // is marked deleted.
+                var contents = app.Pages.Single().Content;
+                Assert.NotNull(contents[0].DeletedAt);
+                Assert.Equal(FormControlType.Group, contents[1].Type);
+                Assert.Equal("App-Creator", contents[1].Title);
+                Assert.Equal(names, contents[1].FormControls.Select(c => c.InputFieldName));
+            }
         }
     }
 }

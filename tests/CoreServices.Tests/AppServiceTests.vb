@@ -23,31 +23,52 @@ Public Class AppServiceTests
         Return app
     End Function
 
-    <Fact>
-    Public Sub AppSavedAsJsonLoadsBackWithPagesControlsAndConditions()
+    <Theory>
+    <InlineData(Design.Standard)>
+    <InlineData(Design.Grouped)>
+    <InlineData(Design.Profi)>
+    Public Sub AppSavedAsJsonLoadsBackWithPagesControlsAndConditions(appDesign As Design)
         Dim name As New TextBoxFormControl() With {.Id = Guid.NewGuid(), .InputFieldName = "name", .Content = "Max"}
+        Dim sum As New FormulaFormControl() With {.Id = Guid.NewGuid(), .InputFieldName = "summe", .Content = "[a]+1"}
+        Dim hint As New TextFormControl() With {.Id = Guid.NewGuid(), .InputFieldName = "hinweis"}
+        hint.Values.Add(New ValueJson() With {.Content = "Hallo"})
         Dim choice As New CheckboxFormControl() With {.Id = Guid.NewGuid(), .InputFieldName = "wahl"}
+        choice.Values.Add(New ValueJson() With {.Content = "ja", .IsDefault = True})
         Dim condition As New VisibilityCondition()
         condition.Conditions.Add(New Condition() With {.Source = "name", .[Operator] = OperatorTypeEnum.EQUALS, .Value = "x"})
         choice.VisibilityCondition = condition
-        Dim app = NewApp(Design.Standard, NewGroup("Person", name), NewGroup("Auswahl", choice))
+        Dim app As WorkflowAppDesigner
+        If appDesign = Design.Profi Then
+            ' Profi holds one control per page, each in a group of its own.
+            app = NewApp(appDesign, NewGroup("Name", name))
+            For Each c In {sum, hint, choice}
+                Dim page As New PageDesigner() With {.Id = Guid.NewGuid()}
+                page.Content.Add(NewGroup(c.InputFieldName, c))
+                app.Pages.Add(page)
+            Next
+        Else
+            app = NewApp(appDesign, NewGroup("Person", name, sum), NewGroup("Auswahl", hint, choice))
+        End If
         Dim service As New AppService()
 
         Dim json = service.ToJson(app)
         Dim back = service.LoadAppFromJson(json)
 
-        ' Saved, each content of the single designer page is a page of its own; loaded, they are
-        ' one page again.
-        Assert.Equal(2, service.JsonService.Deserialize(Of DalnoFen.Interfaces.BriteNex.ICApp)(json).Pages.Count)
+        ' Saved, each group of a Grouped app is a page of its own; loaded, they are one page again.
+        Assert.Equal(If(appDesign = Design.Standard, 1, If(appDesign = Design.Grouped, 2, 4)),
+                     service.JsonService.Deserialize(Of DalnoFen.Interfaces.BriteNex.ICApp)(json).Pages.Count)
         Assert.Equal("Prüfung", back.Name)
-        Dim contents = Assert.Single(back.Pages).Content
-        Assert.Equal({"Person", "Auswahl"}, contents.Select(Function(c) c.Title))
-        Dim backName = Assert.IsAssignableFrom(Of FormControlDesigner)(Assert.Single(contents(0).FormControls))
-        Assert.Equal(FormControlType.Textbox, backName.Type)
-        Assert.Equal("Max", backName.Content)
-        Dim backChoice = Assert.Single(contents(1).FormControls)
-        Assert.Equal("wahl", backChoice.InputFieldName)
-        Dim backCondition = Assert.Single(backChoice.VisibilityCondition.Conditions)
+        If appDesign <> Design.Profi Then
+            Assert.Equal({"Person", "Auswahl"}, Assert.Single(back.Pages).Content.Select(Function(c) c.Title))
+        End If
+        Dim controls = back.Pages.SelectMany(Function(p) p.Content).SelectMany(Function(c) c.FormControls).Cast(Of FormControlDesigner)().ToList()
+        Assert.Equal({"name", "summe", "hinweis", "wahl"}, controls.Select(Function(c) c.InputFieldName))
+        Assert.Equal(FormControlType.Textbox, controls(0).Type)
+        Assert.Equal("Max", controls(0).Content)
+        Assert.Equal("[a]+1", controls(1).Content)
+        Assert.Equal("Hallo", Assert.Single(controls(2).Values).Content)
+        Assert.Equal("ja", Assert.Single(controls(3).Values).Content)
+        Dim backCondition = Assert.Single(controls(3).VisibilityCondition.Conditions)
         Assert.Equal("name", backCondition.Source)
         Assert.Equal(OperatorTypeEnum.EQUALS, backCondition.[Operator])
         Assert.Equal("x", backCondition.Value)

@@ -9,12 +9,14 @@ Public Class KeyInputHelperTests
         Assert.True(KeyInputHelper.IsAllowed("2024", TextboxMode.IsNumeric))
         Assert.False(KeyInputHelper.IsAllowed("2a", TextboxMode.IsNumeric))
         Assert.False(KeyInputHelper.IsAllowed("", TextboxMode.IsNumeric))
+        Assert.False(KeyInputHelper.IsAllowed("2a", TextboxMode.IsNumber))
     End Sub
 
     <Fact>
     Public Sub DecimalInputTakesPointAndMinusButNoComma()
         Assert.True(KeyInputHelper.IsAllowed("-1.5", TextboxMode.IsDouble))
         Assert.False(KeyInputHelper.IsAllowed("1,5", TextboxMode.IsDouble))
+        Assert.False(KeyInputHelper.IsAllowed("1,5", TextboxMode.IsCurrency))
     End Sub
 
     <Fact>

@@ -106,6 +106,21 @@ namespace SyncTool.Tests
 		}
 
 		[Fact]
+		public void RepeatResultIsLinkedOnceForEachOfItsItems()
+		{
+			var mapItems = new List<IMapItem> { new MapItem { Field = "PartName", SourceName = "Part", Table = "Parts" } };
+			var gridResults = new List<MappedResult>();
+			// A repeat's result carries its entries as Items, under the data type its control reports.
+			var repeat = new InputControl { InputName = "Parts", DataType = new FormControl(FormControlType.Repeat).ResultDataType };
+			foreach (var part in new[] { "Bolt", "Nut" })
+				repeat.Items.Add(new Item { InputFields = { Field("Part", ResultDataTypeEnum.String, part) } });
+
+			LinkResults(new List<IInputControl> { repeat }, mapItems, gridResults);
+
+			Assert.Equal(new[] { "Bolt", "Nut" }, gridResults.Select(r => r.MappedItems.First(i => i.Field == "PartName").Value));
+		}
+
+		[Fact]
 		public void ResultWithoutSuccessMarkerIsUnprocessedAndGetsATryMarker()
 		{
 			var manager = new ProcessingManager(ViewModel());

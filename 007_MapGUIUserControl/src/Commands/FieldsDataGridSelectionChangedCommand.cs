@@ -54,7 +54,7 @@ namespace MapGUI_UserControl.Commands
                 {
                     switch (formControl.Type)
                     {
-                        case DalnoFen.Types.FormControlType.Checkbox:
+                        case DalnoFen.Types.FormControlType.Camera:
                             {
                                 // Maximum 0 means no indexed values, so the index picker is
                                 // cleared and disabled; a negative Maximum changes neither the
@@ -82,9 +82,9 @@ namespace MapGUI_UserControl.Commands
                                 break;
                             }
 
-                        // Same index rule as the single checkbox: Maximum 0 disables the picker, a
+                        // Same index rule as the camera: Maximum 0 disables the picker, a
                         // positive Maximum numbers it.
-                        case DalnoFen.Types.FormControlType.Options:
+                        case DalnoFen.Types.FormControlType.Drawing:
                             {
                                 if (formControl.Maximum == 0)
                                 {
@@ -105,7 +105,8 @@ namespace MapGUI_UserControl.Commands
                                 break;
                             }
 
-                        // Same index rule as the checkbox and combo box cases.
+                        // Same index rule as the camera and drawing cases.
+                        case DalnoFen.Types.FormControlType.Audio:
                             {
                                 if (formControl.Maximum == 0)
                                 {

@@ -29,7 +29,7 @@ namespace DalnoFen.Types
         False = 0x000d,
         StringCollection = 0x000e,
         TimeSpan = 0x000f,
-        Group = 0x0010,
+        Detail = 0x0010,
         Calculation = 0x0011,
     }
 }

@@ -823,7 +823,7 @@ namespace DalnoFen.Models.BriteNex
                     case FormControlType.Location:
                         return ResultDataTypeEnum.Gps;
                     case FormControlType.Repeat:
-                        return ResultDataTypeEnum.StringCollection;
+                        return ResultDataTypeEnum.RepeatList;
                     case FormControlType.Signature:
                         return ResultDataTypeEnum.Signature;
                     case FormControlType.RatingScale:

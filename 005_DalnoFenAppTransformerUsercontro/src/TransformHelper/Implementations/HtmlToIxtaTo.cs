@@ -299,7 +299,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
 
                         switch (this.mainViewModel.IxtaToModel.Layout.PredefinedDesign)
                         {
-                            case Design.Grouped:
+                            case Design.Profi:
                                 // A control with an empty InputFieldName is not placed, in either
                                 // design.
                                 if (newFormControl != null && !string.IsNullOrEmpty(newFormControl.InputFieldName))
@@ -311,10 +311,10 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                     };
 
                                     formControls.Title = transformerItem.FormControlName;
-                                    // In the free design each field gets its own page. The page's
-                                    // only content is a horizontal line, and the field is nested
-                                    // inside that line.
-                                    formControls.Content.Add(new FormControl(FormControlType.Separator));
+                                    // In the Profi design each field gets its own page. The page's
+                                    // only content is a group, and the field is nested
+                                    // inside that group.
+                                    formControls.Content.Add(new FormControl(FormControlType.Group));
                                     formControls.Content.First().FormControls.Add(newFormControl);
 
                                     this.mainViewModel.IxtaToModel.Pages.Add(formControls);
@@ -322,6 +322,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 break;
 
                             case Design.Standard:
+                            case Design.Grouped:
                                 if (newFormControl != null && !string.IsNullOrEmpty(newFormControl.InputFieldName))
                                 {
                                     if (this.mainViewModel.IxtaToModel.Pages.Count == 0)
@@ -333,14 +334,14 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                         });
                                     }
 
-                                    // In the predefined design every field goes into one section
-                                    // on the first page, marked by a horizontal line titled
+                                    // In Standard and Grouped every field goes into one section
+                                    // on the first page, a group titled
                                     // "App-Creator". A new marker is added only when the first
                                     // page is empty or its last section is not that marker, so
                                     // repeated runs reuse it while it stays last.
                                     if (this.mainViewModel.IxtaToModel.Pages.First().Content.Count == 0 || this.mainViewModel.IxtaToModel.Pages.First().Content.Last().Title != "App-Creator")
                                     {
-                                        this.mainViewModel.IxtaToModel.Pages.First().Content.Add(new FormControl(FormControlType.Separator)
+                                        this.mainViewModel.IxtaToModel.Pages.First().Content.Add(new FormControl(FormControlType.Group)
                                         {
                                             Title = "App-Creator",
                                             Id = Guid.NewGuid(),
@@ -348,16 +349,16 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                         });
                                     }
 
-                                    // If the first page starts with an untitled, empty horizontal
-                                    // line, it is marked deleted by setting DeletedAt rather than
+                                    // If the first page starts with an untitled, empty group, it
+                                    // is marked deleted by setting DeletedAt rather than
                                     // being removed, so the page keeps no empty leading section.
-                                    if (this.mainViewModel.IxtaToModel.Pages.First().Content.First().Title != "App-Creator" && this.mainViewModel.IxtaToModel.Pages.First().Content.First().Type == FormControlType.Separator && this.mainViewModel.IxtaToModel.Pages.First().Content.First().FormControls.Count == 0)
+                                    if (this.mainViewModel.IxtaToModel.Pages.First().Content.First().Title != "App-Creator" && this.mainViewModel.IxtaToModel.Pages.First().Content.First().Type == FormControlType.Group && this.mainViewModel.IxtaToModel.Pages.First().Content.First().FormControls.Count == 0)
                                     {
                                         this.mainViewModel.IxtaToModel.Pages.First().Content.First().DeletedAt = DateTimeOffset.Now;
                                     }
 
                                     // The field is appended to the last section, which the step
-                                    // above guarantees is an "App-Creator" line.
+                                    // above guarantees is an "App-Creator" group.
                                     this.mainViewModel.IxtaToModel.Pages.First().Content.Last().FormControls.Add(newFormControl);
                                 }
                                 break;

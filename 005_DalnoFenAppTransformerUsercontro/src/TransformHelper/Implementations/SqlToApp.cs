@@ -611,9 +611,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
 
                         switch (mainViewModel.IxtaToModel.Layout.PredefinedDesign)
                         {
-                            // With no predefined design, each field gets its own page, titled
+                            // In the Profi design each field gets its own page, titled
                             // after the field and holding one section with that single control.
-                            case Design.None:
+                            case Design.Profi:
                                 // The control is only placed on a page when it has an input field
                                 // name. A type the switch does not handle leaves the previous
                                 // item's control in formControl.
@@ -623,7 +623,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                     page.Id = Guid.NewGuid();
                                     page.ReferenceId = Guid.Parse("99999999-9999-9999-9999-999999999999");
                                     page.Title = transformerItem.FormControlName;
-                                    var section = new FormControl(FormControlType.Separator);
+                                    var section = new FormControl(FormControlType.Group);
                                     section.Id = Guid.NewGuid();
                                     section.ReferenceId = Guid.Parse("99999999-9999-9999-9999-999999999999");
                                     page.Content.Add(section);
@@ -633,10 +633,10 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 }
                                 break;
                             case Design.Standard:
-                            case Design.Profi:
+                            case Design.Grouped:
                                 if (formControl != null && !string.IsNullOrEmpty(formControl.InputFieldName))
                                 {
-                                    // OnePage and MenuSearch put every field on a single first
+                                    // Standard and Grouped put every field on a single first
                                     // page, which is created on demand when the app has no pages
                                     // yet.
                                     if (mainViewModel.IxtaToModel.Pages.Count == 0)
@@ -650,7 +650,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                     // than creating one section per field.
                                     if (mainViewModel.IxtaToModel.Pages.First().Content.Count == 0 || mainViewModel.IxtaToModel.Pages.First().Content.Last().Title != "App-Creator")
                                     {
-                                        mainViewModel.IxtaToModel.Pages.First().Content.Add(new FormControl(FormControlType.Separator)
+                                        mainViewModel.IxtaToModel.Pages.First().Content.Add(new FormControl(FormControlType.Group)
                                         {
                                             Title = "App-Creator",
                                             Id = Guid.NewGuid(),
@@ -662,7 +662,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                     // marked deleted through ISyncable.DeletedAt rather than
                                     // removed from the list. It is skipped when that first section
                                     // is the "App-Creator" section itself.
-                                    if (mainViewModel.IxtaToModel.Pages.First().Content.First().Title != "App-Creator" && (mainViewModel.IxtaToModel.Pages.First().Content.First().Type == FormControlType.Separator && mainViewModel.IxtaToModel.Pages.First().Content.First().FormControls.Count == 0))
+                                    if (mainViewModel.IxtaToModel.Pages.First().Content.First().Title != "App-Creator" && (mainViewModel.IxtaToModel.Pages.First().Content.First().Type == FormControlType.Group && mainViewModel.IxtaToModel.Pages.First().Content.First().FormControls.Count == 0))
                                     {
                                         ((ISyncable)mainViewModel.IxtaToModel.Pages.First().Content.First()).DeletedAt = DateTimeOffset.Now;
                                     }
