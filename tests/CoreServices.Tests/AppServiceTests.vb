@@ -49,64 +49,43 @@ Public Class AppServiceTests
         Else
             app = NewApp(appDesign, NewGroup("Person", name, sum), NewGroup("Auswahl", hint, choice))
         End If
+        ' Duplicated as the page lists do: Profi puts the copy on a page of its own.
+        Dim copy = choice.Clone()
+        AppService.SetUniqueInputFieldName(app, copy)
+        If appDesign = Design.Profi Then
+            app.Pages.Add(New PageDesigner() With {.Id = Guid.NewGuid()})
+            app.Pages.Last().Content.Add(NewGroup(copy.InputFieldName, copy))
+        Else
+            app.Pages.First().Content.Last().FormControls.Add(copy)
+        End If
         Dim service As New AppService()
 
         Dim json = service.ToJson(app)
         Dim back = service.LoadAppFromJson(json)
 
         ' Saved, each group of a Grouped app is a page of its own; loaded, they are one page again.
-        Assert.Equal(If(appDesign = Design.Standard, 1, If(appDesign = Design.Grouped, 2, 4)),
+        Assert.Equal(If(appDesign = Design.Standard, 1, If(appDesign = Design.Grouped, 2, 5)),
                      service.JsonService.Deserialize(Of DalnoFen.Interfaces.BriteNex.ICApp)(json).Pages.Count)
         Assert.Equal("Prüfung", back.Name)
         If appDesign <> Design.Profi Then
             Assert.Equal({"Person", "Auswahl"}, Assert.Single(back.Pages).Content.Select(Function(c) c.Title))
         End If
         Dim controls = back.Pages.SelectMany(Function(p) p.Content).SelectMany(Function(c) c.FormControls).Cast(Of FormControlDesigner)().ToList()
-        Assert.Equal({"name", "summe", "hinweis", "wahl"}, controls.Select(Function(c) c.InputFieldName))
+        Assert.Equal({"name", "summe", "hinweis", "wahl", "wahl_1"}, controls.Select(Function(c) c.InputFieldName))
         Assert.Equal(FormControlType.Textbox, controls(0).Type)
         Assert.Equal("Max", controls(0).Content)
         Assert.Equal("[a]+1", controls(1).Content)
         Assert.Equal("Hallo", Assert.Single(controls(2).Values).Content)
-        Assert.Equal("ja", Assert.Single(controls(3).Values).Content)
-        Dim backCondition = Assert.Single(controls(3).VisibilityCondition.Conditions)
-        Assert.Equal("name", backCondition.Source)
-        Assert.Equal(OperatorTypeEnum.EQUALS, backCondition.[Operator])
-        Assert.Equal("x", backCondition.Value)
+        For Each c In controls.Skip(3)
+            Assert.Equal("ja", Assert.Single(c.Values).Content)
+            Dim backCondition = Assert.IsType(Of Condition)(Assert.Single(c.VisibilityCondition.Conditions))
+            Assert.Equal("name", backCondition.Source)
+            Assert.Equal(OperatorTypeEnum.EQUALS, backCondition.[Operator])
+            Assert.Equal("x", backCondition.Value)
+        Next
         Assert.False(back.HasUnsavedChanges)
-    End Sub
-
-    <Theory>
-    <InlineData(Design.Standard)>
-    <InlineData(Design.Profi)>
-    Public Sub NewAppWithADuplicatedControlUnderARuleSavesToAFileAndOpensAgain(design As Design)
-        ' Made as NewAppControl makes it (without its default images, which need WPF): one page
-        ' holding one group.
-        Dim app As New WorkflowAppDesigner() With {.Name = "Neu"}
-        app.Layout.PredefinedDesign = design
-        app.Pages.Add(New PageDesigner())
-        app.Pages.First().Content.Add(New GroupFormControl With {.Id = Guid.NewGuid(), .Title = "Person"})
-        Dim mail As New TextBoxFormControl With {.Id = Guid.NewGuid(), .InputFieldName = "mail", .Content = "a@b.de", .VisibilityCondition = New VisibilityCondition}
-        mail.VisibilityCondition.Conditions.Add(New Condition() With {.Source = "name", .[Operator] = OperatorTypeEnum.EQUALS, .Value = "x"})
-        Dim group = app.Pages.First().Content.First()
-        group.FormControls.Add(mail)
-        Dim duplicate = mail.Clone()
-        AppService.SetUniqueInputFieldName(app, duplicate)
-        group.FormControls.Add(duplicate)
-        Dim service As New AppService()
-        Dim saved = Path.GetTempFileName()
-
-        File.WriteAllText(saved, service.ToJson(app))
-        Dim back = service.LoadAppFromJson(File.ReadAllText(saved))
-        File.Delete(saved)
-
-        Dim backGroup = back.Pages.Single().Content.Single()
-        Assert.Equal("Person", backGroup.Title)
-        Assert.All(backGroup.FormControls, Sub(c)
-                                               Assert.Equal("a@b.de", Assert.IsType(Of TextBoxFormControl)(c).Content)
-                                               Assert.Equal("name", Assert.IsType(Of Condition)(c.VisibilityCondition.Conditions.Single()).Source)
-                                           End Sub)
-        Assert.Equal({"mail", "mail_1"}, backGroup.FormControls.Select(Function(c) c.InputFieldName))
-        Assert.Equal("Neu", service.CloneIxtaTo(back).Name)
+        ' An own app serves as template for a new one.
+        Assert.Equal("Prüfung", service.CloneIxtaTo(back).Name)
     End Sub
 
     <Fact>
