@@ -542,6 +542,8 @@ Partial Public Class MainWindow
                                                          Me.Mapping.ModifiedAt = Mapping2.ModifiedAt
 
                                                          Me.settingsMappingControl.Init(Account, Me.Mapping)
+                                                         ' The editor keeps the same object, so it is told to load it again.
+                                                         Me.mappingControl.SetMappingObject((Me.Mapping), Me.mappingControl.CCAccountUserNames)
                                                      End Sub))
         End If
     End Sub

@@ -127,7 +127,6 @@ Partial Public Class MainWindow
                                                  If loadedMapping Is Nothing Then
                                                      App.Mappings.Remove(Me.Mapping)
                                                      Me.Mapping = Nothing
-                                                     Return
 
                                                  Else
                                                      Dim dest = App.Mappings.Where(Function(f) f.Id = Me.Mapping.Id).FirstOrDefault

@@ -479,7 +479,7 @@ Partial Public Class MainWindow
 
         ' Names are compared without regard to case, so the input field "kunde" matches a map item
         ' "KUNDE".
-        Return Mapping.MapItems.Where(Function(m) m.SourceName.ToUpper = input_field_name.ToUpper).Any
+        Return Mapping.MapItems.Where(Function(m) m.SourceName?.ToUpper = input_field_name.ToUpper).Any
     End Function
 
     Private Sub _app_HasChanged() Handles _app.HasChanged

@@ -11,8 +11,8 @@ using Xunit;
 namespace DalnoFenPortal.Tests
 {
     // Starts the built portal stand-in (stubs/PortalStandIn) on a free port of 127.0.0.1 and points
-    // RestService at it. RestService reads its base address once, so every test of this assembly that
-    // uses RestService joins this one collection.
+    // RestService and 002 TelvoliaService at it (MapGUI.Tests links this file). Both read their base
+    // address once, so every test of an assembly that uses them joins this one collection.
     public sealed class PortalStandInFixture : IDisposable
     {
         public const string Domain = "test", Password = "secret", Token = "token-1";
@@ -32,6 +32,7 @@ namespace DalnoFenPortal.Tests
             };
             _process = Process.Start(start);
             Environment.SetEnvironmentVariable("DALNOFEN_PORTAL_BASE_URI", $"http://127.0.0.1:{port}/v2/v1/");
+            Environment.SetEnvironmentVariable("TELVOLIA_PORTAL_BASE_URI", $"http://127.0.0.1:{port}/v2");
             using (var http = new HttpClient())
             {
                 for (var i = 0; ; i++)

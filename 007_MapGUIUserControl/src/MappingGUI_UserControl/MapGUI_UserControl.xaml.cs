@@ -216,7 +216,12 @@ namespace MappingGUI_UserControl
             // Unlike the CCAccountUserNames property setter, this path does not sort the list.
             // The users are set first, because loading the mapping matches its user entries to them.
             MapGUI_UserControl_ViewModel_Instance.CCAccountUserNames = cCAccountUserNames;
-            MapGUI_UserControl_ViewModel_Instance.PRIS_Mapping = (Mapping)pRIS_Mapping;
+            // The setter loads only another object; the same one, refilled from the server copy,
+            // is loaded again here.
+            if (ReferenceEquals(MapGUI_UserControl_ViewModel_Instance.PRIS_Mapping, pRIS_Mapping))
+                MapGUI_UserControl_ViewModel_Instance.CommonHelper.OnMappingLoaded();
+            else
+                MapGUI_UserControl_ViewModel_Instance.PRIS_Mapping = (Mapping)pRIS_Mapping;
         }
 
         /// <summary>

@@ -10,7 +10,7 @@ namespace DalnoFen.Models.Pris
 {
     /// <inheritdoc
     ///     cref="IMapItem" />
-    public class MapItem : NotifyBase, IMapItem
+    public class MapItem : NotifyBase, IMapItem, IDataErrorInfo
     {
         #region Properties
 
