@@ -233,7 +233,7 @@ Partial Public Class MainWindow
     ''' The grouped preview's chevrons show the group before or after the shown one on page 1.
     ''' </summary>
     Private Sub SelectNeighbourGroup(offset As Integer)
-        Dim groups As IList(Of IFormControl) = App.Pages.First.Content
+        Dim groups As IList(Of Interfaces.BriteNex.IFormControl) = App.Pages.First.Content
         Dim index As Integer = groups.IndexOf(previewControl3.Group)
         If index >= 0 AndAlso index + offset >= 0 AndAlso index + offset < groups.Count Then
             pListViewControl_ElementSelected(groups(index + offset))
