@@ -50,6 +50,10 @@ namespace DalnoFen.AppTransformer.Usercontrol.Commands
                 {
                     dataGridListItems.CancelEdit();
                 }
+                else if (dataGridListItems.IsAddingNew)
+                {
+                    dataGridListItems.CommitNew();
+                }
                 else
                 {
                     dataGridListItems.CommitEdit();
