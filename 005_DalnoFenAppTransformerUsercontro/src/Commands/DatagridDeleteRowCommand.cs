@@ -41,7 +41,11 @@ namespace DalnoFen.AppTransformer.Usercontrol.Commands
                 IEditableCollectionView dataGridListItems = dataGrid.Items;
                 // A pending edit is ended first because Remove on an IEditableCollectionView
                 // throws while an edit or add is still open.
-                if (dataGridListItems.CanCancelEdit)
+                if (dataGridListItems.IsAddingNew)
+                {
+                    dataGridListItems.CancelNew();
+                }
+                else if (dataGridListItems.CanCancelEdit)
                 {
                     dataGridListItems.CancelEdit();
                 }
