@@ -84,11 +84,14 @@ namespace DalnoFen.AppTransformer.Usercontrol.Commands
                         // The sanitized mapping's items replace the current items, so the grid
                         // shows the field names as they will be created.
                         mapping.TransformerItems = transformerViewModel.MainViewModel.TransformerHelper.SanitizeSqlFieldNames(mapping).TransformerItems;
-                        // Only these four types carry a length, so only they enable the
+                        // Only these types carry a length, so only they enable the
                         // maximum-length ComboBox.
                         if (transFormerItem.FieldDataType == System.Data.SqlDbType.Text ||
                             transFormerItem.FieldDataType == System.Data.SqlDbType.VarChar ||
                             transFormerItem.FieldDataType == System.Data.SqlDbType.NVarChar ||
+                            transFormerItem.FieldDataType == System.Data.SqlDbType.Char ||
+                            transFormerItem.FieldDataType == System.Data.SqlDbType.NChar ||
+                            transFormerItem.FieldDataType == System.Data.SqlDbType.Binary ||
                             transFormerItem.FieldDataType == System.Data.SqlDbType.VarBinary)
                         {
                             transformerViewModel.IsTransformFieldDataCharacterMaximumLengthCmbBoxEnabled = true;
