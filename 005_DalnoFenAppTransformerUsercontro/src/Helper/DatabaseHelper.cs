@@ -38,7 +38,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
                 try
                 {
                     // The decrypted text is kept in the view model, so a parse failure below still
-                    // leaves it there until the FormatException branch blanks it.
+                    // leaves it there until the parse-error branch blanks it.
                     mainViewModel.DatabaseViewModel.SqlConnectionString = EncryptionHelper.Decrypt(mainViewModel.PRIS_Mapping.Database.ConnectionString);
                     SqlConnectionStringBuilder sqlConnectionStringBuilder = new SqlConnectionStringBuilder();
                     sqlConnectionStringBuilder.ConnectionString = mainViewModel.DatabaseViewModel.SqlConnectionString;
@@ -70,7 +70,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
                     }
                     mainViewModel.PRIS_Mapping.Database.Parameter = string.Join(";", additionalKeyValues);
                 }
-                catch (FormatException ex)
+                catch (Exception ex) when (ex is FormatException || ex is ArgumentException)
                 {
                     // A string the builder cannot parse is replaced by an encrypted empty string,
                     // so the same error does not come back on the next load.
@@ -98,6 +98,10 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
             try
             {
                 SqlConnectionStringBuilder sqlConnectionStringBuilder = new SqlConnectionStringBuilder();
+                if (mainViewModel.PRIS_Mapping.Database == null)
+                {
+                    mainViewModel.PRIS_Mapping.Database = new Database();
+                }
                 if (mainViewModel.PRIS_Mapping.Database.ServerName != null)
                 {
                     sqlConnectionStringBuilder.DataSource = mainViewModel.PRIS_Mapping.Database.ServerName;
