@@ -393,7 +393,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
             // the main table has to be added that is the only table in all the map items and all rels exists
             if
             (mainViewModel.PRIS_Mapping.Tables.Count() == 1
-             && !mainViewModel.PRIS_Mapping.Tables.Any(t => t.Name == ixtaToName_MainTableName)
+             && !mainViewModel.PRIS_Mapping.Relations.Any(r => r.MasterTable == ixtaToName_MainTableName)
             )
                 mainViewModel.PRIS_Mapping.Relations.Add(new Relation
                 {
@@ -421,7 +421,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
             var pRISMapping_MapItems = pRISMapping.MapItems;
 
             // check main table
-            if (pRISMapping.Tables.FirstOrDefault().Name != ixtaToName_MainTableName)
+            if (pRISMapping.Tables.FirstOrDefault()?.Name != ixtaToName_MainTableName)
             {
                 // The remaining checks still run; the result is only reported as a single flag.
                 isValid = false;
