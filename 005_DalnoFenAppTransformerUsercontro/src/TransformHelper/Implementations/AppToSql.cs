@@ -422,9 +422,13 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                     int.TryParse(row["NUMERIC_SCALE"].ToString(), out int c3); // Total count of decimals - ignored.
                     int.TryParse(row["DATETIME_PRECISION"].ToString(), out int c4); // Time and date length - ignored.
                     // DATA_TYPE holds lower-case names such as "nvarchar" or "uniqueidentifier",
-                    // so it is parsed case-insensitively onto SqlDbType. Enum.Parse throws for any
-                    // type name that has no SqlDbType member of the same name.
-                    var sqlDbType = (SqlDbType)Enum.Parse(typeof(SqlDbType), row["DATA_TYPE"].ToString(), true); // Datatype. Parse enum type for database datatype.
+                    // so it is parsed case-insensitively onto SqlDbType. A type name that has no
+                    // SqlDbType member of the same name is read as Decimal for "numeric" and as
+                    // Variant otherwise.
+                    if (!Enum.TryParse(row["DATA_TYPE"].ToString(), true, out SqlDbType sqlDbType)) // Datatype. Parse enum type for database datatype.
+                    {
+                        sqlDbType = row["DATA_TYPE"].ToString() == "numeric" ? SqlDbType.Decimal : SqlDbType.Variant;
+                    }
 
                     // Add info object.
                     result.Add(new SqlTableInfo(tableName, columnName, sqlDbType, maxLength));
@@ -724,7 +728,10 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
 
                 // If the count of elements in finalTableNameslist is the same as the count of elements in tableNames, tableNames will be replaced with finalTableNameslist.
                 if (finalTableNameslist.Count() == tableNames.Count())
-                    tableNames = finalTableNameslist;
+                {
+                    tableNames.Clear();
+                    tableNames.AddRange(finalTableNameslist);
+                }
             }
         }
 
@@ -839,7 +846,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                     table.PrimaryKeyField = "ID";
                     if (table.Name != mainViewModel.PRIS_Mapping.Tables.First().Name) // Detail tables get a foreign key field.
                     {
-                        table.ForeignKeyField = string.Format("{0}_ID", mainViewModel.PRIS_Mapping.Tables.First().Name);
+                        table.ForeignKeyField = string.Format("{0}_ID", mainViewModel.PRIS_Mapping.Relations.FirstOrDefault(r => r.DetailTable == table.Name)?.MasterTable ?? mainViewModel.PRIS_Mapping.Tables.First().Name);
                     }
                 }
                 // Existing identity fields are kept; only empty ones are filled.
@@ -1008,7 +1015,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                 {
                     if (string.IsNullOrEmpty(table.ForeignKeyField))
                     {
-                        table.ForeignKeyField = string.Format("{0}_ID", mainViewModel.PRIS_Mapping.Tables.First().Name);
+                        table.ForeignKeyField = string.Format("{0}_ID", mainViewModel.PRIS_Mapping.Relations.FirstOrDefault(r => r.DetailTable == table.Name)?.MasterTable ?? mainViewModel.PRIS_Mapping.Tables.First().Name);
                     }
                 }
                 if (mainViewModel.PRIS_Mapping.Database.IsDatabaseOrganice) // Add database organize features
@@ -1212,7 +1219,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                 // WriteMappingToTarget.
                 pRISMapping.TaskMapping.Table = pRISMapping.Tables.First().Name;
                 pRISMapping.TaskMapping.TaskIdField = "TaskGUID";
-                pRISMapping.TaskMapping.AppNameField = "TaskType ";
+                pRISMapping.TaskMapping.AppNameField = "TaskType";
                 pRISMapping.TaskMapping.AppNameValue = pRISMapping.AppName;
 
                 pRISMapping.TaskMapping.TaskProperties.Add(new TaskProperty
@@ -1224,14 +1231,14 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
             
                 pRISMapping.TaskMapping.TaskProperties.Add(new TaskProperty
                 {
-                    Field = "TaskDeadline ",
+                    Field = "TaskDeadline",
                     Name = TaskPropertiesEnum.DeadLine
                 });
          
       
                 pRISMapping.TaskMapping.TaskProperties.Add(new TaskProperty
                 {
-                    Field = "TaskUser ",
+                    Field = "TaskUser",
                     Name = TaskPropertiesEnum.User
                 });
           
