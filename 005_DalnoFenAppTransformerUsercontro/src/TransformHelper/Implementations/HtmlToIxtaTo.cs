@@ -3,6 +3,7 @@ using DalnoFen.AppTransformer.Usercontrol.ViewModels;
 using DalnoFen.Models.BriteNex;
 using System;
 using System.Collections.ObjectModel;
+using System.Globalization;
 using System.Linq;
 using System.Text.RegularExpressions;
 using DalnoFen.Types;
@@ -126,10 +127,11 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 // either is missing, the whole Int32 range is used.
                                 if (!string.IsNullOrEmpty(transformerItem.HtmlControlNode.GetAttributeValue("min", string.Empty)) && !string.IsNullOrEmpty(transformerItem.HtmlControlNode.GetAttributeValue("max", string.Empty)))
                                 {
-                                    // Convert.ToInt32 throws a FormatException for text that is
-                                    // not a whole number.
-                                    newFormControl.Minimum = Convert.ToInt32(transformerItem.HtmlControlNode.GetAttributeValue("min", string.Empty));
-                                    newFormControl.Maximum = Convert.ToInt32(transformerItem.HtmlControlNode.GetAttributeValue("max", string.Empty));
+                                    // The bounds may be fractional and are rounded inward to
+                                    // whole numbers. Text that is not a number throws a
+                                    // FormatException.
+                                    newFormControl.Minimum = Convert.ToInt32(Math.Ceiling(double.Parse(transformerItem.HtmlControlNode.GetAttributeValue("min", string.Empty), NumberStyles.Float, CultureInfo.InvariantCulture)));
+                                    newFormControl.Maximum = Convert.ToInt32(Math.Floor(double.Parse(transformerItem.HtmlControlNode.GetAttributeValue("max", string.Empty), NumberStyles.Float, CultureInfo.InvariantCulture)));
                                 }
                                 else
                                 {
@@ -151,8 +153,8 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 // The same range rule as for whole numbers applies.
                                 if (!string.IsNullOrEmpty(transformerItem.HtmlControlNode.GetAttributeValue("min", string.Empty)) && !string.IsNullOrEmpty(transformerItem.HtmlControlNode.GetAttributeValue("max", string.Empty)))
                                 {
-                                    newFormControl.Minimum = Convert.ToInt32(transformerItem.HtmlControlNode.GetAttributeValue("min", string.Empty));
-                                    newFormControl.Maximum = Convert.ToInt32(transformerItem.HtmlControlNode.GetAttributeValue("max", string.Empty));
+                                    newFormControl.Minimum = Convert.ToInt32(Math.Ceiling(double.Parse(transformerItem.HtmlControlNode.GetAttributeValue("min", string.Empty), NumberStyles.Float, CultureInfo.InvariantCulture)));
+                                    newFormControl.Maximum = Convert.ToInt32(Math.Floor(double.Parse(transformerItem.HtmlControlNode.GetAttributeValue("max", string.Empty), NumberStyles.Float, CultureInfo.InvariantCulture)));
                                 }
                                 else
                                 {
