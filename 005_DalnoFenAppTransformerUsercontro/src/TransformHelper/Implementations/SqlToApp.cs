@@ -177,9 +177,12 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
 
                     // INFORMATION_SCHEMA reports DATA_TYPE in lower case ("nvarchar",
                     // "datetime2"), which is why the parse ignores case. A type name with no
-                    // SqlDbType member of the same name makes Enum.Parse throw, and that aborts
-                    // the whole mapping.
-                    SqlDbType fieldDataType = (SqlDbType)Enum.Parse(typeof(SqlDbType), tableRow["DATA_TYPE"].ToString(), true);
+                    // SqlDbType member of the same name is read as Decimal for "numeric" and as
+                    // Variant otherwise, which the switch below leaves a single-line text field.
+                    if (!Enum.TryParse(tableRow["DATA_TYPE"].ToString(), true, out SqlDbType fieldDataType))
+                    {
+                        fieldDataType = tableRow["DATA_TYPE"].ToString() == "numeric" ? SqlDbType.Decimal : SqlDbType.Variant;
+                    }
 
                     switch (fieldDataType)
                     {
@@ -231,7 +234,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                             break;
                         case SqlDbType.UniqueIdentifier:
                             formControlTypesExtended = Enumerations.Enumerations.FormControlTypesExtended.Textfeld_einzeilig;
-                            fieldDataCharacterMaximumLength = 16;
+                            fieldDataCharacterMaximumLength = 36;
                             break;
                         case SqlDbType.Binary:
                         case SqlDbType.VarBinary:
