@@ -52,8 +52,8 @@ namespace DalnoFen.AppTransformer.Usercontrol.ViewModels
                         PreselectMapping();
                         IsPrisMappingSelectorCmbBoxEnabled = true;
                         // If no mapping exists, PreselectMapping sets SelectedPrisMapping to null
-                        // and reading CreationType here throws.
-                        switch (SelectedPrisMapping.CreationType)
+                        // and the switch below leaves the manual check box as it is.
+                        switch (SelectedPrisMapping?.CreationType)
                         {
                             case CreationTypes.Manually:
                                 IsCreateManualMappingChkBoxEnabled = false;
@@ -85,7 +85,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.ViewModels
 
                     if (!IsCreateNewMappingChkBoxChecked && _isCreateManualMappingChkBoxChecked)
                     {
-                        switch (SelectedPrisMapping.CreationType)
+                        switch (SelectedPrisMapping?.CreationType)
                         {
                             case CreationTypes.Manually:
                                 SelectedPrisMapping.CreationType = CreationTypes.Manually;
