@@ -267,7 +267,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.ViewModels
 
         /// <summary>
         /// Every change refreshes the view at once. If no mapping has been loaded,
-        /// TransformerItemsView is null and Refresh throws.
+        /// TransformerItemsView is null and there is nothing to refresh.
         /// </summary>
         public string TransformerItemsCollectionViewFilterString
         {
@@ -280,7 +280,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.ViewModels
                 _transformerItemsCollectionViewFilterString = value;
                 OnPropertyChanged("TransformerItemsView");
                 OnPropertyChanged("TransformerItemsCollectionViewFilterString");
-                TransformerItemsView.Refresh();
+                TransformerItemsView?.Refresh();
             }
         }
 
@@ -298,8 +298,8 @@ namespace DalnoFen.AppTransformer.Usercontrol.ViewModels
         }
         /// <summary>
         /// Changing the property clears the old sort and, unless the value is "None", sorts
-        /// ascending by the newly chosen property. As with the filter text, this needs a loaded
-        /// view or it throws.
+        /// ascending by the newly chosen property. As with the filter text, without a loaded
+        /// view only the value is stored.
         /// </summary>
         public string SelectedTransformerItemFilterProperty
         {
@@ -314,10 +314,10 @@ namespace DalnoFen.AppTransformer.Usercontrol.ViewModels
                     _selectedTransformerItemFilterProperty = value;
                     OnPropertyChanged("TransformerItemsView");
                     OnPropertyChanged("SelectedTransformerItemFilterProperty");
-                    TransformerItemsView.SortDescriptions.Clear();
+                    TransformerItemsView?.SortDescriptions.Clear();
                     if (_selectedTransformerItemFilterProperty != "None")
                     {
-                        TransformerItemsView.SortDescriptions.Add(new SortDescription(SelectedTransformerItemFilterProperty, ListSortDirection.Ascending));
+                        TransformerItemsView?.SortDescriptions.Add(new SortDescription(SelectedTransformerItemFilterProperty, ListSortDirection.Ascending));
                     }
                 }
             }
