@@ -39,12 +39,12 @@ namespace MapGUI_UserControl.Commands
                 // column list stays.
                 if (viewModel.ConnectionStringIsValid)
                 {
-                    // ConfigureAwait(false) means the index list updates below may run on a pool
-                    // thread, not the UI thread.
+                    // The await resumes on the captured context, so the index list updates below
+                    // run on the UI thread.
                     viewModel.FieldFieldNames = await Task.Run(() =>
                     {
                         return viewModel.CommonHelper.GetSqlFieldNames(field.Table);
-                    }).ConfigureAwait(false);
+                    });
                 }
 
                 // A field whose source name matches no form control gets only the empty
