@@ -272,7 +272,7 @@ namespace MapGUI_UserControl.Helper
                     {
                         // Get the list of SQL table names in a background thread
                         this.viewModel.TableNames =
-                            await Task.Run(() => this.viewModel.CommonHelper.GetSqlTableNames()).ConfigureAwait(false);
+                            await Task.Run(() => this.viewModel.CommonHelper.GetSqlTableNames());
                     }
 
                     this.viewModel.RelationMasterTableNames =
@@ -322,7 +322,7 @@ namespace MapGUI_UserControl.Helper
                     {
                         // Get the list of SQL table names in a background thread
                         this.viewModel.DataListTableNames =
-                            await Task.Run(() => this.viewModel.CommonHelper.GetSqlTableNames()).ConfigureAwait(false);
+                            await Task.Run(() => this.viewModel.CommonHelper.GetSqlTableNames());
                     }
                 }
 
