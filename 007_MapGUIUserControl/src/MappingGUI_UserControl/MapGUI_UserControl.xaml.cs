@@ -189,7 +189,7 @@ namespace MappingGUI_UserControl
                 ContentPresenter cellContentPresenter = (ContentPresenter)dataGridCell.Content;
                 // Only the first visual child of the presenter is looked at; if that child is not
                 // a Control, the cell stays in edit mode without focus moving into it.
-                if (cellContentPresenter != null)
+                if (cellContentPresenter != null && VisualTreeHelper.GetChildrenCount(cellContentPresenter) > 0)
                 {
                     System.Windows.Controls.Control editingControl = VisualTreeHelper.GetChild(cellContentPresenter, 0) as System.Windows.Controls.Control;
                     if (editingControl != null)
