@@ -17,11 +17,11 @@ namespace DalnoFen.Models
         {
             JToken token = JToken.Load(reader);
             var obj = Create(objectType, token);
-            var type = obj.GetType();
+            var type = obj?.GetType();
 
             // Only reference types other than string can be filled in place; value types come back
             // fully built from Create.
-            if (type.IsClass && type != typeof(string))
+            if (type != null && type.IsClass && type != typeof(string) && token is JContainer)
             {
                 serializer.Populate(token.CreateReader(), obj);
             }
