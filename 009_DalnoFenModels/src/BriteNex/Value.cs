@@ -203,6 +203,7 @@ namespace DalnoFen.Models.BriteNex
                     CustomData == other.CustomData &&
                     Goto == other.Goto &&
                     IsDefault == other.IsDefault &&
+                    Target == other.Target &&
                     Text == other.Text &&
                     IsSearch == other.IsSearch &&
                     IsPreview == other.IsPreview &&
