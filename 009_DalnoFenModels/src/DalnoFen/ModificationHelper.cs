@@ -2,6 +2,7 @@ using System;
 using System.Collections.Specialized;
 using DalnoFen.Interfaces;
 using System.ComponentModel;
+using System.Runtime.CompilerServices;
 using DalnoFen.Interfaces.Pris;
 
 namespace DalnoFen
@@ -12,6 +13,9 @@ namespace DalnoFen
     /// </summary>
     public static class ModificationHelper
     {
+        // One handler per child and parent, so that the same delegate can be unsubscribed later.
+        private static readonly ConditionalWeakTable<INotifyPropertyChanged, ConditionalWeakTable<ISyncable, PropertyChangedEventHandler>> Handlers =
+            new ConditionalWeakTable<INotifyPropertyChanged, ConditionalWeakTable<ISyncable, PropertyChangedEventHandler>>();
         public static void CollectionChanged(object sender, NotifyCollectionChangedEventArgs e, ISyncable parent)
         {
             if (e.NewItems != null)
@@ -19,9 +23,10 @@ namespace DalnoFen
                 // The cast throws if an added item does not implement INotifyPropertyChanged.
                 foreach (INotifyPropertyChanged item in e.NewItems)
                 {
-                    item.PropertyChanged += (itemsender, args) => {
-                        ProofModification(itemsender, args, parent);
-                    };
+                    item.PropertyChanged += Handlers.GetOrCreateValue(item).GetValue(parent, p =>
+                        new PropertyChangedEventHandler((itemsender, args) => {
+                            ProofModification(itemsender, args, p);
+                        }));
 
                     if (item is IParentable)
                     {
@@ -34,9 +39,12 @@ namespace DalnoFen
             {
                 foreach (INotifyPropertyChanged item in e.OldItems)
                 {
-                    item.PropertyChanged -= (itemsender, args) => {
-                        ProofModification(itemsender, args, parent);
-                    };
+                    ConditionalWeakTable<ISyncable, PropertyChangedEventHandler> byParent;
+                    PropertyChangedEventHandler handler;
+                    if (Handlers.TryGetValue(item, out byParent) && byParent.TryGetValue(parent, out handler))
+                    {
+                        item.PropertyChanged -= handler;
+                    }
                 }
             }
 
