@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.ComponentModel;
+using System.Runtime.Serialization;
 using DalnoFen.Interfaces.BriteNex;
 using DalnoFen.Interfaces.Designer;
 using DalnoFen.Models.BriteNex;
@@ -18,6 +19,7 @@ namespace DalnoFen.Models.Designer
         private Guid? Backing_Id;
         private string Backing_Name;
         private string Backing_HashValue;
+        private bool Backing_IsDeserializing;
 
         public DateTimeOffset CreatedAt
         {
@@ -120,10 +122,14 @@ namespace DalnoFen.Models.Designer
             ModifiedAt = CreatedAt;
             PropertyChanged += ProofIsChanged;
             // Json.NET fills this get-only list in place, so items read from JSON also raise
-            // CollectionChanged.
+            // CollectionChanged; while deserializing, the stored ModifiedAt is kept.
             if (Items is ObservableCollection<IValue> items)
                 items.CollectionChanged += (sender, args) =>
+                {
+                    var modifiedAt = ModifiedAt;
                     ModificationHelper.CollectionChanged(sender, args, this);
+                    if (Backing_IsDeserializing) ModifiedAt = modifiedAt;
+                };
         }
 
         public bool Equals(DataList other)
@@ -138,12 +144,19 @@ namespace DalnoFen.Models.Designer
             return equal;
         }
 
-        public static bool operator ==(DataList obj1, DataList obj2) => EqualityComparer<DataList>.Default.Equals(obj1, obj2);
+        public static bool operator ==(DataList obj1, DataList obj2) => ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
 
         public static bool operator !=(DataList obj1, DataList obj2) => !(obj1 == obj2);
 
+        [OnDeserializing]
+        private void OnDeserializing(StreamingContext context) => Backing_IsDeserializing = true;
+
+        [OnDeserialized]
+        private void OnDeserialized(StreamingContext context) => Backing_IsDeserializing = false;
+
         private void ProofIsChanged(object sender, PropertyChangedEventArgs e)
         {
+            if (Backing_IsDeserializing) return;
             switch (e.PropertyName)
             {
                 // Only DeletedAt or Name bumps ModifiedAt. Id, ReferenceId and HashValue changes
