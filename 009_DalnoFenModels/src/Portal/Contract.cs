@@ -100,7 +100,7 @@ namespace DalnoFen.Models.Portal
             }
         }
 
-        public IList<string> Features { get; }
+        public IList<string> Features { get; } = new List<string>();
         public Guid? Id
         {
             get { return m_Id; }
