@@ -600,6 +600,8 @@ namespace DalnoFen.Models.Portal
 
 			return IsEnabled == other.IsEnabled
 				&& Name == other.Name
+				&& MarginTop == other.MarginTop
+				&& MarginTopSecond == other.MarginTopSecond
 				&& MarginBottom == other.MarginBottom
 				&& Header == other.Header
 				&& EqualityComparer<Color?>.Default.Equals(Color, other.Color)
@@ -666,6 +668,8 @@ namespace DalnoFen.Models.Portal
 			{
 				case nameof(IsEnabled):
 				case nameof(Name):
+				case nameof(MarginTop):
+				case nameof(MarginTopSecond):
 				case nameof(MarginBottom):
 				case nameof(Header):
 				case nameof(Color):
