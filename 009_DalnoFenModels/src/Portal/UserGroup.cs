@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.ComponentModel;
+using System.Runtime.Serialization;
 using DalnoFen.Interfaces.BriteNex;
 using DalnoFen.Interfaces.Portal;
 using DalnoFen.Models.BriteNex;
@@ -18,6 +19,7 @@ namespace DalnoFen.Models.Portal
         private Guid? Backing_Id;
         private string Backing_Description;
         private string Backing_Name;
+        private bool Backing_IsDeserializing;
 
         public DateTimeOffset CreatedAt
         {
@@ -108,18 +110,25 @@ namespace DalnoFen.Models.Portal
             // which starts equal to CreatedAt.
             CreatedAt = DateTimeOffset.Now;
             ModifiedAt = CreatedAt;
-            // Once attached, setters run during JSON deserialization also reach ProofIsChanged, so
-            // a listed property read after ModifiedAt replaces the stored ModifiedAt with the
-            // current time.
+            // Once attached, setters run during JSON deserialization also reach ProofIsChanged,
+            // which ignores them while deserializing so the stored ModifiedAt is kept.
             PropertyChanged += ProofIsChanged;
             // Json.NET fills get-only lists in place, so items added while deserializing also
-            // raise CollectionChanged.
+            // raise CollectionChanged; the stored ModifiedAt is kept then too.
             if (Users is ObservableCollection<IDomainUser> users)
                 users.CollectionChanged += (sender, args) =>
+                {
+                    var modifiedAt = ModifiedAt;
                     ModificationHelper.CollectionChanged(sender, args, this);
+                    if (Backing_IsDeserializing) ModifiedAt = modifiedAt;
+                };
             if (BriteNex is ObservableCollection<ICApp> briteNex)
                 briteNex.CollectionChanged += (sender, args) =>
+                {
+                    var modifiedAt = ModifiedAt;
                     ModificationHelper.CollectionChanged(sender, args, this);
+                    if (Backing_IsDeserializing) ModifiedAt = modifiedAt;
+                };
         }
 
         public bool Equals(UserGroup other)
@@ -145,8 +154,15 @@ namespace DalnoFen.Models.Portal
 
         public static bool operator !=(UserGroup obj1, UserGroup obj2) => !(obj1 == obj2);
 
+        [OnDeserializing]
+        private void OnDeserializingMethod(StreamingContext context) => Backing_IsDeserializing = true;
+
+        [OnDeserialized]
+        private void OnDeserializedMethod(StreamingContext context) => Backing_IsDeserializing = false;
+
         private void ProofIsChanged(object sender, PropertyChangedEventArgs e)
         {
+            if (Backing_IsDeserializing) return;
             // Only these names bump ModifiedAt. ModifiedAt is not listed, so its own assignment
             // re-enters this handler without looping. Id, ReferenceId and CreatedAt changes leave
             // it untouched.
