@@ -129,7 +129,7 @@ namespace DalnoFen.Models.Pris
 
         public static bool operator ==(DoneItem obj1, DoneItem obj2)
         {
-            return EqualityComparer<DoneItem>.Default.Equals(obj1, obj2);
+            return ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
         }
 
         public static bool operator !=(DoneItem obj1, DoneItem obj2)
