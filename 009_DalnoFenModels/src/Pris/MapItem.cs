@@ -220,7 +220,7 @@ namespace DalnoFen.Models.Pris
 
         public static bool operator ==(MapItem obj1, MapItem obj2)
         {
-            return EqualityComparer<MapItem>.Default.Equals(obj1, obj2);
+            return ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
         }
 
         public static bool operator !=(MapItem obj1, MapItem obj2)
