@@ -319,7 +319,7 @@ namespace DalnoFen.Models.Pris
         /// <returns>TRUE, wenn die Obejkte gleich sind, ansonsten FALSE.</returns>
         public static bool operator ==(Table? obj1, Table? obj2)
         {
-            return (EqualityComparer<Table>.Default.Equals(obj1, obj2));
+            return (ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2)));
         }
 
         /// <summary>
