@@ -263,8 +263,8 @@ namespace DalnoFen.Models.Result
             if (Items is ObservableCollection<IItem> items)
             {
                 // These handlers are bound to the collections created by the field initializers. A
-                // list assigned later through Items or Values, as the copy constructor does, gets
-                // no handler from here.
+                // list assigned later through Items or Values gets no handler from here; the copy
+                // constructor attaches its own.
                 items.CollectionChanged += (sender, args) =>
                 {
                     ModificationHelper.CollectionChanged(sender, args, this);
@@ -303,15 +303,19 @@ namespace DalnoFen.Models.Result
             // element is wrapped through new Item(item) into a new collection.
             if (input.Items != null)
             {
-                Items = new ObservableCollection<IItem>();
+                var items = new ObservableCollection<IItem>();
+                Items = items;
                 foreach (IItem item in input.Items)
                     Items.Add(new Item(item));
+                items.CollectionChanged += (sender, args) => ModificationHelper.CollectionChanged(sender, args, this);
             }
 
             if (input.Values != null)
             {
-                Values = new ObservableCollection<IResultValue>();
+                var values = new ObservableCollection<IResultValue>();
+                Values = values;
                 foreach (IResultValue value in input.Values) Values.Add(new ResultValue(value));
+                values.CollectionChanged += (sender, args) => ModificationHelper.CollectionChanged(sender, args, this);
             }
         }
 
@@ -354,9 +358,9 @@ namespace DalnoFen.Models.Result
         /// <param name="obj2">Input control.</param>
         public static bool operator ==(InputControl obj1, InputControl obj2)
         {
-            // EqualityComparer.Default settles null operands without calling this operator again.
+            // ReferenceEquals settles null operands without calling this operator again.
             // Two nulls are equal and one null is unequal.
-            return EqualityComparer<InputControl>.Default.Equals(obj1, obj2);
+            return ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
         }
 
         /// <summary>
