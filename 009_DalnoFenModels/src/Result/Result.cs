@@ -459,7 +459,7 @@ namespace DalnoFen.Models.Result
         {
             // Two nulls are equal and null against a result is unequal, without calling any
             // Equals.
-            return EqualityComparer<Result>.Default.Equals(obj1, obj2);
+            return ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
         }
 
         public static bool operator !=(Result obj1, Result obj2)
