@@ -411,7 +411,7 @@ namespace DalnoFen.Models.Result
             // Id, DataType, FileFormat and FormControlId are ignored, so results of different
             // controls with the same content compare equal. The string comparisons are ordinal,
             // and two null values count as equal. "other != null" goes through the overloaded
-            // operator, whose default comparer checks for null before calling Equals, so it does
+            // operator, which checks for null before calling Equals, so it does
             // not recurse.
             return other != null
                    && this.Content == other.Content
@@ -429,7 +429,7 @@ namespace DalnoFen.Models.Result
         public static bool operator ==(ResultValue obj1, ResultValue obj2)
         {
             // Both operands null gives true, and exactly one null gives false.
-            return EqualityComparer<ResultValue>.Default.Equals(obj1, obj2);
+            return ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
         }
 
         /// <summary>
