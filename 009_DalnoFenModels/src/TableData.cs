@@ -136,7 +136,7 @@ namespace DalnoFen.Models
         /// Two nulls compare equal and one null compares unequal, without calling Equals.
         /// </summary>
         public static bool operator ==(TableData obj1, TableData obj2)
-            => EqualityComparer<TableData>.Default.Equals(obj1, obj2);
+            => ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
 
         public static bool operator !=(TableData obj1, TableData obj2)
             => !(obj1 == obj2);
