@@ -280,7 +280,7 @@ namespace DalnoFen.Models.Tasks
         /// Two nulls compare equal and one null compares unequal, without calling Equals.
         /// </summary>
         public static bool operator ==(DataEntry obj1, DataEntry obj2)
-            => EqualityComparer<DataEntry>.Default.Equals(obj1, obj2);
+            => ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
 
         public static bool operator !=(DataEntry obj1, DataEntry obj2)
             => !(obj1 == obj2);
