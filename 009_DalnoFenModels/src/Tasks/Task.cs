@@ -237,7 +237,9 @@ namespace DalnoFen.Models.Tasks
                 // Static Equals returns early when either side is null and otherwise calls the
                 // stored instance's own Equals. Type's setter below works the same way.
                 if (Equals(location, value)) return;
+                if (location != null) location.PropertyChanged -= ProofNestedModification;
                 location = value;
+                if (location != null) location.PropertyChanged += ProofNestedModification;
                 IsChanged = true;
                 OnPropertyChanged(nameof(Location));
             }
@@ -323,7 +325,9 @@ namespace DalnoFen.Models.Tasks
             set
             {
                 if (Equals(type, value)) return;
+                if (type != null) type.PropertyChanged -= ProofNestedModification;
                 type = value;
+                if (type != null) type.PropertyChanged += ProofNestedModification;
                 IsChanged = true;
                 OnPropertyChanged(nameof(Type));
             }
@@ -458,20 +462,25 @@ namespace DalnoFen.Models.Tasks
                 AllowCancelation == other.AllowCancelation &&
                 AppIcon == other.AppIcon &&
                 AppTitle == other.AppTitle &&
+                AppId == other.AppId &&
                 // CreatedAt is QM only
                 DeadLine == other.DeadLine &&
+                FileName == other.FileName &&
                 //DeletedAt           is QM only
                 ForeignKey == other.ForeignKey &&
                 Info == other.Info &&
                 // IsChanged is not provable (is always unequal)
                 IsOpenProcess == other.IsOpenProcess &&
                 Location == other.Location &&
+                Name == other.Name &&
                 // ModifiedAt is QM only
                 ParentId == other.ParentId &&
                 Priority == other.Priority &&
                 Status == other.Status &&
                 // TimeStamp is QM only
                 User == other.User &&
+                Type == other.Type &&
+                Version == other.Version &&
                 AllowTaskReAssign == other.AllowTaskReAssign &&
                 LastPosition == other.LastPosition &&
                 SyncId == other.SyncId &&
@@ -503,6 +512,11 @@ namespace DalnoFen.Models.Tasks
         public static bool operator !=(Task obj1, Task obj2)
         {
             return !(obj1 == obj2);
+        }
+
+        private void ProofNestedModification(object sender, System.ComponentModel.PropertyChangedEventArgs args)
+        {
+            ModificationHelper.ProofModification(sender, args, this);
         }
 
         /// <summary>
