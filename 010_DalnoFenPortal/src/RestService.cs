@@ -991,7 +991,7 @@ namespace DalnoFen.Portal
             // With an empty user list, Join gives an empty string, so the path ends in a slash.
             var strUserIds = string.Join(",", userIds);
 
-            await RequestToPortalWithoutResponse($"{_tasks}/{_recall}/{appId}/{strUserIds}");
+            await RequestToPortalWithoutResponse($"{_britenex}/{_recall}/{appId}/{strUserIds}");
         }
 
         public async Task PublishIxtaTo(Guid appId, IList<IDomainUser> users)
@@ -1001,7 +1001,7 @@ namespace DalnoFen.Portal
 
             var strUserIds = string.Join(",", userIds);
 
-            await RequestToPortalWithoutResponse($"{_tasks}/{_publish}/{appId}/{strUserIds}");
+            await RequestToPortalWithoutResponse($"{_britenex}/{_publish}/{appId}/{strUserIds}");
         }
 
         public async Task<IList<T>> GetIxtaToHistory<T>(Guid appId)
