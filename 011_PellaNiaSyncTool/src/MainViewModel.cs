@@ -794,10 +794,11 @@ namespace PellaNia.SyncTool
 						break;
 
 					case "password":
-						CCSecurePassword = new SecureString();
+						var ccPassword = new SecureString();
 						if (value != null)
 							foreach (var ch in value)
-								CCSecurePassword.AppendChar(ch);
+								ccPassword.AppendChar(ch);
+						CCSecurePassword = ccPassword;
 						break;
 
 					case "checkperiod":
@@ -856,10 +857,11 @@ namespace PellaNia.SyncTool
 						break;
 
 					case "encryptionpassword":
-						EncryptionPassword = new SecureString();
+						var encPassword = new SecureString();
 						if (value != null)
 							foreach (var ch in value)
-								EncryptionPassword.AppendChar(ch);
+								encPassword.AppendChar(ch);
+						EncryptionPassword = encPassword;
 						break;
 
 					// Only "debug" changes the level; any other value leaves it as it is.
@@ -910,7 +912,7 @@ namespace PellaNia.SyncTool
 			}
 			catch (Exception ex)
 			{
-				AddLogInfo(ex.Message, LogLevelEnum.Error);
+				_uiContext?.Send(x => LogEntries.Add($"{DateTime.Now} {LogLevelEnum.Error}: {ex.Message}"), null);
 			}
 		}
 		/// <summary>
