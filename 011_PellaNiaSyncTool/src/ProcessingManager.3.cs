@@ -220,20 +220,20 @@ namespace PellaNia.SyncTool {
 					else if (inputField.DataType == ResultDataTypeEnum.Base64Binary)
 					{
 						// This yields one item per value and mapping pair. Most properties read
-						// the first value, so only the empty-ValueProperty case takes each value's
-						// own file format.
+						// the first value; the empty-ValueProperty case takes each value's own file
+						// format and the content case each value's own content.
 						linkedResults.AddRange(inputField.Values.ToList().SelectMany(value => mappedItems.Where(x => x.SourceName == inputField.InputName), (value, mappedItem) => new MappedItem(mappedItem) {
 							Value = string.IsNullOrEmpty(mappedItem.ValueProperty) ? value.FileFormat : mappedItem.ValueProperty.ToLower() switch {
 								"timestamp" => inputField.Values.FirstOrDefault()?.TimeStamp.ToString("s") ?? DateTime.MinValue.ToString("s"),
 								"guid" => inputField.Id.ToString(),
 								"description" => inputField.Values.First().CustomData switch {
 									null or { Length: 0 } => string.Empty,
-									{} cd => JsonConvert.DeserializeObject<Dictionary<string, string>>(cd)?["Description"] ?? cd
+									{} cd => JsonConvert.DeserializeObject<Dictionary<string, string>>(cd) is {} d && d.TryGetValue("Description", out var desc) ? desc ?? cd : cd
 								},
 								"fileformat" => inputField.Values.First().FileFormat,
 								"filename" => SqlDatabaseProvider.GetFileName(mappedItem.SourceName, resultId),
 								"controlname" => inputField.InputName,
-								_ => inputField.Values.FirstOrDefault()?.Content
+								_ => value.Content
 							},
 							FileFormat = inputField.Values.First().FileFormat,
 							ReferenceId = inputField.Values.FirstOrDefault()?.ReferenceId ?? Guid.Empty
@@ -274,7 +274,7 @@ namespace PellaNia.SyncTool {
 									value = string.Empty;
 									// The description stays empty when there is no custom data or
 									// it has no "Description" key.
-									if (string.IsNullOrWhiteSpace(inputField.Values.First().CustomData))
+									if (string.IsNullOrWhiteSpace(inputField.Values.FirstOrDefault()?.CustomData))
 										break;
 									var customDate = JsonConvert.DeserializeObject<Dictionary<string, string>>(inputField.Values.First().CustomData);
 									if (customDate == null || !customDate.ContainsKey("Description"))
@@ -283,7 +283,7 @@ namespace PellaNia.SyncTool {
 									break;
 
 								case "fileformat":
-									value = inputField.Values.First().FileFormat;
+									value = inputField.Values.FirstOrDefault()?.FileFormat;
 									break;
 
 								case "controlname":
@@ -375,7 +375,7 @@ namespace PellaNia.SyncTool {
 					var defaultFields = defaultValues.Where(x => curlistDetailTable.table.Contains(x.Table));
 					foreach (var dv in defaultFields.Select(x => new MappedItem(x)))
 					{
-						if (!linkedResults.Any(x => x.Table == dv.Table))
+						if (!linkedResults.Any(x => x.Table == dv.Table && x.Field == dv.Field))
 						{
 							linkedResults.Add(dv);
 						}
