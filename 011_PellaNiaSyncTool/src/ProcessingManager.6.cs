@@ -91,14 +91,6 @@ namespace PellaNia.SyncTool
 
                                 var primaryKeyValue = taskDataUpdated.TaskProperties.FirstOrDefault(p => String.Equals(p.Name, primaryKeyField, StringComparison.CurrentCultureIgnoreCase))?.Value;
 
-                                // An unchanged hash is passed as null, and Guid.Empty is passed as
-                                // the reference id. This call happens before the decision below,
-                                // so it runs even for records that are then skipped.
-                                var successful = await dbHandler.MarkCreatedTaskAsync(mapping,
-                                    primaryKeyValue, Guid.Empty,
-                                    newMetaHash == taskData.MetaHash ? null : newMetaHash,
-                                    newDetailsHash == taskData.DetailHash ? null : newDetailsHash);
-
                                 // The task is skipped only when neither hash changed. A null new
                                 // hash counts as unchanged here.
                                 if (newMetaHash == null || newMetaHash == taskData.MetaHash)
@@ -131,6 +123,13 @@ namespace PellaNia.SyncTool
 
                                 _summary.CreatedTaskCount++;
                                 createdTasks.Add(task);
+
+                                // An unchanged hash is passed as null, and Guid.Empty is passed as
+                                // the reference id. This call happens only once the task exists.
+                                var successful = await dbHandler.MarkCreatedTaskAsync(mapping,
+                                    primaryKeyValue, Guid.Empty,
+                                    newMetaHash == taskData.MetaHash ? null : newMetaHash,
+                                    newDetailsHash == taskData.DetailHash ? null : newDetailsHash);
                             }
                         }
                     }
@@ -281,8 +280,9 @@ namespace PellaNia.SyncTool
                             if (await ProcessResultAsync(result, result.InputFields.ToList(), mapping, tableMapping, _mainViewModel))
                             {
                                 // Complete only marks the transaction. The commit happens when the
-                                // scope is disposed, which is after the file moves below.
+                                // scope is disposed, which is before the file moves below.
                                 scope.Complete();
+                                scope.Dispose();
                                 _summary.SuccessfulProcessedResultCount++;
 
                                 // move result file to archive
