@@ -89,9 +89,12 @@ namespace PellaNia.SyncTool
                         }
                         catch (Exception ex)
                         {
-                            // On an exception the counters are not restored and no count is
-                            // incremented. The scope is still not completed, so the writes are
+                            // On an exception the counters are restored and the result is counted
+                            // as unsuccessful. The scope is still not completed, so the writes are
                             // rolled back.
+                            _summary.InsertedRecordCount = oldInsertedRecordCount;
+                            _summary.UpdatedRecordCount = oldUpdatedRecordCount;
+                            _summary.UnsuccessfulProcessedResultCount++;
                             mainViewModel?.AddLogInfo(ex.Message, LogLevelEnum.Error, false, false);
                         }
                     }
