@@ -368,11 +368,11 @@ namespace PellaNia.SyncTool
                                     _mainViewModel.AddLogInfo("Processing result...", LogLevelEnum.Info, true);
                                     await ProcessResultsAsync(new List<Result>() { r }, mappings);
                                     _mainViewModel.AddLogInfo(string.Format("Processing result with Id {0} finished.", resultId), LogLevelEnum.Info, true);
-                                    // The DateTime part of the offset is compared, so the offset
-                                    // itself is ignored against the stored local value.
-                                    if (r.TimeStamp.DateTime > newSyncTime)
+                                    // The timestamp is converted to local time so it matches
+                                    // the stored local value.
+                                    if (r.TimeStamp.LocalDateTime > newSyncTime)
                                     {
-                                        newSyncTime = r.TimeStamp.DateTime;
+                                        newSyncTime = r.TimeStamp.LocalDateTime;
                                     }
                                 }
                                 catch (Exception ex)
