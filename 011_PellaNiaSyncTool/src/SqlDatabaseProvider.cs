@@ -487,9 +487,9 @@ namespace PellaNia.SyncTool
                                 if (!string.IsNullOrEmpty(mapping.DataListMapping.DefaultValueColumn))
                                 {
                                     // The default-value column must be bit; GetBoolean throws for
-                                    // other types. It is read from index 2, which is correct only
-                                    // when DisplayMemberColumn is also set.
-                                    item.IsDefault = reader.GetBoolean(2);
+                                    // other types. It is read from index 2 when DisplayMemberColumn
+                                    // is set, otherwise from index 1.
+                                    item.IsDefault = reader.GetBoolean(string.IsNullOrEmpty(mapping.DataListMapping.DisplayMemberColumn) ? 1 : 2);
                                 }
 
                                 items.Add(item);
@@ -1024,8 +1024,8 @@ namespace PellaNia.SyncTool
 
                     if (mappedTableItems.Count == 0) continue;
 
-                    string primaryKeyFieldName = mapping.Tables.ToList().FirstOrDefault(t => t.Name == masterRelation.MasterTable)?.PrimaryKeyField;
-                    string identityFieldName = mapping.Tables.ToList().FirstOrDefault(t => t.Name == masterRelation.MasterTable)?.IdentityField;
+                    string primaryKeyFieldName = mapping.Tables.ToList().FirstOrDefault(t => t.Name == tableName)?.PrimaryKeyField;
+                    string identityFieldName = mapping.Tables.ToList().FirstOrDefault(t => t.Name == tableName)?.IdentityField;
                     if (string.IsNullOrWhiteSpace(identityFieldName))
                     {
                         identityFieldName = primaryKeyFieldName;
@@ -1126,7 +1126,7 @@ namespace PellaNia.SyncTool
                         insertedId = command.ExecuteScalar().ToString();
 
                         _mainViewModel?.AddLogInfo(
-                            $"Record inserted to table: {tableName}. {mapping.Tables.ToList().FirstOrDefault(t => t.Name == masterRelation.MasterTable)?.PrimaryKeyField}:{insertedId}");
+                            $"Record inserted to table: {tableName}. {primaryKeyFieldName}:{insertedId}");
                         _insertedRecords++;
                     }
                     catch (Exception e)
@@ -1263,9 +1263,9 @@ namespace PellaNia.SyncTool
                     }
                     else
                     {
-                        // Any text that is not "true" or "false" is stored as true unless it is
-                        // exactly "0". A null value throws here.
-                        command.Parameters.Add(new SqlParameter("@" + columnName + "Parameter", SqlDbType.Bit) { Value = value.Equals("0") ? false : true });
+                        // Empty or missing text is stored as NULL. Any other text that is not
+                        // "true" or "false" is stored as true unless it is exactly "0".
+                        command.Parameters.Add(new SqlParameter("@" + columnName + "Parameter", SqlDbType.Bit) { Value = string.IsNullOrEmpty(value) ? (object)DBNull.Value : !value.Equals("0") });
                     }
                     break;
                 case DataType.DateTime:
@@ -1748,7 +1748,7 @@ namespace PellaNia.SyncTool
             byte[] insBytes = null;
             string insPath = null;
             // DocType 3 marks data stored in DocData and 1 marks a file path in DocLink.
-            // GetOrgAniceDocumentAsBase64StringAsync reads only type 1 back from disk.
+            // GetOrgAniceDocumentAsBase64StringAsync reads type 1 back from disk and type 3 from DocData.
             byte insDocType = 3;
 
             if (string.IsNullOrEmpty(fileName))
@@ -1841,15 +1841,20 @@ namespace PellaNia.SyncTool
                         while (await reader.ReadAsync())
                         {
                             // With SequentialAccess, columns must be read in order, so DocData is
-                            // stepped over before DocLink and DocType are read.
-                            _ = reader[0];
+                            // read before DocLink and DocType.
+                            byte[] data = reader[0] as byte[];
 
                             string link = reader.GetValue(1).ToString();
+                            byte docType = reader.GetByte(2);
                             // Get file from disk
-                            if (reader.GetByte(2) == 1 && !string.IsNullOrEmpty(link) && File.Exists(link))
+                            if (docType == 1 && !string.IsNullOrEmpty(link) && File.Exists(link))
                             {
                                 string tempBase64 = Convert.ToBase64String(File.ReadAllBytes(link));
                                 fileBase64String = new KeyValuePair<string, string>(link, tempBase64);
+                            }
+                            else if (docType == 3 && data != null && data.Length > 0)
+                            {
+                                fileBase64String = new KeyValuePair<string, string>(link, Convert.ToBase64String(data));
                             }
                         }
                     }
