@@ -179,8 +179,8 @@ namespace PellaNia.SyncTool
                         // The sync time advances only after the result reached the delete step. If
                         // saving throws, the catch leaves the time unchanged, so the result is
                         // retried next run.
-                        if (result.TimeStamp.DateTime > newSyncTime)
-                            newSyncTime = result.TimeStamp.DateTime;
+                        if (result.TimeStamp.LocalDateTime > newSyncTime)
+                            newSyncTime = result.TimeStamp.LocalDateTime;
                     }
                     catch (Exception ex)
                     {
