@@ -106,6 +106,24 @@ namespace SyncTool.Tests
 		}
 
 		[Fact]
+		public void EachPictureOfAFieldIsLinkedWithItsOwnContent()
+		{
+			var mapItems = new List<IMapItem>
+			{
+				new MapItem { Field = "Photo", SourceName = "Photos", Table = "Pictures", ValueProperty = "Content" },
+				new MapItem { Field = "Caption", SourceName = "Photos", Table = "Pictures", ValueProperty = "Description" },
+			};
+			var photos = Field("Photos", ResultDataTypeEnum.Base64Binary, "AAA=", "BBB=");
+			photos.Values.First().CustomData = "{\"Author\":\"Anna\"}";
+
+			var linked = LinkResults(new List<IInputControl> { photos }, mapItems, new List<MappedResult>());
+
+			Assert.Equal(new[] { "AAA=", "BBB=" }, linked.Where(i => i.Field == "Photo" && i.Value != null).Select(i => i.Value));
+			// Custom data without a description is taken as it is.
+			Assert.Equal("{\"Author\":\"Anna\"}", linked.First(i => i.Field == "Caption").Value);
+		}
+
+		[Fact]
 		public void RepeatResultIsLinkedOnceForEachOfItsItems()
 		{
 			var mapItems = new List<IMapItem> { new MapItem { Field = "PartName", SourceName = "Part", Table = "Parts" } };
@@ -213,13 +231,15 @@ namespace SyncTool.Tests
 			try
 			{
 				typeof(MainViewModel).GetMethod("HandleArguments", BindingFlags.NonPublic | BindingFlags.Instance)
-					.Invoke(viewModel, new object[] { new[] { "-syncwithdatabase=1", "/checkperiod=x", "/workfolder=" + folder, "/worklocally=true", "loglevel=debug" } });
+					.Invoke(viewModel, new object[] { new[] { "-syncwithdatabase=1", "/checkperiod=x", "/workfolder=" + folder, "/worklocally=true", "loglevel=debug", "/password=secret" } });
 
 				Assert.Equal(folder, viewModel.WorkFolder);
 				Assert.True(viewModel.SyncWithDatabase);
 				Assert.True(viewModel.WorkLocally);
 				Assert.Equal(10, viewModel.CheckPeriod);
 				Assert.Equal(LogLevelEnum.Debug, viewModel.LogLevel);
+				// The password is stored only once all its characters are in.
+				Assert.Equal("secret", new System.Net.NetworkCredential(string.Empty, EncryptionHelper.DecryptPassword(PellaNia.SyncTool.Properties.Settings.Default.CCPwd)).Password);
 			}
 			finally
 			{
