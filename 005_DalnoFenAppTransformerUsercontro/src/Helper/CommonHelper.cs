@@ -386,7 +386,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
                 // After BeginEdit the content must be a ContentPresenter, or the cast throws. Its
                 // first visual child gets focus, so a single click is enough to edit.
                 var contentPresenter = (ContentPresenter)dataGridCell.Content;
-                if (contentPresenter != null)
+                if (contentPresenter != null && System.Windows.Media.VisualTreeHelper.GetChildrenCount(contentPresenter) > 0)
                 {
                     if (System.Windows.Media.VisualTreeHelper.GetChild(contentPresenter, 0) is Control control)
                     {
