@@ -46,7 +46,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.Commands
             // reapplied only where its grid is visible.
             if (transformerViewModel.MainViewModel.DisplayViewModel is TransformerViewModel)
             {
-                transformerViewModel.TransformerItemsView.Refresh();
+                transformerViewModel.TransformerItemsView?.Refresh();
             }
         }
         #endregion
