@@ -66,7 +66,7 @@ namespace MapGUI_UserControl.Helper
 
                     viewModel.PRIS_Mapping.Database.Parameter = string.Join(";", parsedParams);
                 }
-                catch (FormatException exFormatException)
+                catch (Exception exFormatException) when (exFormatException is FormatException || exFormatException is ArgumentException)
                 {
                     MessageBox.Show($"Fehler: {exFormatException.Message}\n\nDie fehlerhafte Zeichenfolge wird entfernt.",
                         $"Auftrennen der SQL Verbindungszeichenkette - {exFormatException.Source}",
