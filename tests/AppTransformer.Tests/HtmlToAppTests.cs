@@ -21,6 +21,7 @@ namespace AppTransformer.Tests
   <textarea name='notiz'></textarea>
   <input type='password' id='kennwort' />
   <input id='ohnetyp' />
+  <input type='number' name='menge' min='0.5' max='9.5' />
 </form></body></html>";
 
         private readonly string file = Path.Combine(Path.GetTempPath(), $"form-{Guid.NewGuid()}.html");
@@ -80,6 +81,8 @@ namespace AppTransformer.Tests
             Assert.Equal(new[] { "DE", "AT" }, controls[2].Values.Select(v => v.Text));
             Assert.Equal(new[] { "Herr", "Frau" }, controls[3].Values.Select(v => v.Text));
             Assert.Equal(TextboxMode.IsMultiLine, controls[5].TextMode);
+            // Fractional bounds are rounded inward.
+            Assert.Equal((1, 9), (controls[6].Minimum, controls[6].Maximum));
             Assert.All(controls, c => Assert.Equal(Guid.Parse("99999999-9999-9999-9999-999999999999"), c.ReferenceId));
         }
 
@@ -90,7 +93,7 @@ namespace AppTransformer.Tests
         public void HtmlPageAndSqlTableAddTheirFieldsInEveryDesign(Design design)
         {
             // password and untyped inputs are left out; the radio group is one control.
-            AssertFieldsAdded(Transform(design), design, "vorname", "mail", "land", "anrede", "agb", "notiz");
+            AssertFieldsAdded(Transform(design), design, "vorname", "mail", "land", "anrede", "agb", "notiz", "menge");
             AssertFieldsAdded(FromSqlTable(design), design, "Anzahl", "Datum");
         }
 

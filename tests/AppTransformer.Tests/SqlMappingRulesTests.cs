@@ -92,6 +92,28 @@ namespace AppTransformer.Tests
             Assert.Equal(nameof(FormControlValuePropertyTypes.Description), mapping.MapItems.Single(m => m.Field == "Foto_Beschreibung").ValueProperty);
             Assert.Equal("Auftrag", mapping.TaskMapping.Table);
             Assert.Equal("TaskGUID", mapping.TaskMapping.TaskIdField);
+            // The task fields name the task columns added to the master table.
+            Assert.Equal("TaskType", mapping.TaskMapping.AppNameField);
+            Assert.Equal(new[] { "TaskSubject", "TaskDeadline", "TaskUser" }, mapping.TaskMapping.TaskProperties.Select(p => p.Field));
+        }
+
+        [Fact]
+        public void ExtendedMappingKeysADetailOfADetailTableToItsOwnMaster()
+        {
+            // As the created column is named: "<master>_ID" of the table's relation.
+            IxtaTo app = WizardModel.App("Auftrag", Design.Standard);
+            var mapping = new Mapping { Database = new Database() };
+            foreach (string name in new[] { "Auftrag", "Auftrag_Posten", "Auftrag_Posten_Einheit" })
+            {
+                mapping.Tables.Add(new Table { Name = name });
+            }
+            mapping.Relations.Add(new Relation { MasterTable = "Auftrag", DetailTable = "Auftrag_Posten" });
+            mapping.Relations.Add(new Relation { MasterTable = "Auftrag_Posten", DetailTable = "Auftrag_Posten_Einheit" });
+
+            WizardModel.Create(app, mapping).TransformFactory.GetInstance(TransformDataModeTypes.IxtaTo_To_SqlTable)
+                .CreateFinalPrisMapping(new TransformerMapping(), app, mapping, MappingTypes.Result);
+
+            Assert.Equal(new string[] { null, "Auftrag_ID", "Auftrag_Posten_ID" }, mapping.Tables.Select(t => t.ForeignKeyField));
         }
     }
 }

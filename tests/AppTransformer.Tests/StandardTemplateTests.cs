@@ -65,6 +65,7 @@ namespace AppTransformer.Tests
         [InlineData("list table without the master's key")]
         [InlineData("section table without relation")]
         [InlineData("field of a section in the main table")]
+        [InlineData("no table")]
         public void MappingBreakingATemplateRuleIsNotStandard(string rule)
         {
             Mapping mapping = StandardMapping();
@@ -84,6 +85,9 @@ namespace AppTransformer.Tests
                     break;
                 case "field of a section in the main table":
                     mapping.MapItems.First(m => m.SourceName == "Menge").Table = "_2024_Bau_Auftrag";
+                    break;
+                case "no table":
+                    mapping.Tables.Clear();
                     break;
             }
 
