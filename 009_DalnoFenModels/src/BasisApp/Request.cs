@@ -298,11 +298,11 @@ namespace DalnoFen.Models.BasisApp
 		}
 		
 		/// <summary>
-		/// EqualityComparer handles null on either side: two nulls are equal, and one null is not.
+		/// Handles null on either side: two nulls are equal, and one null is not.
 		/// </summary>
 		public static bool operator ==(Request obj1, Request obj2)
 		{
-			return EqualityComparer<Request>.Default.Equals (obj1, obj2);
+			return ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
 		}
 
 		public static bool operator !=(Request obj1, Request obj2)
