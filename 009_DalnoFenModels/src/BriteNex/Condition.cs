@@ -227,7 +227,7 @@ public class Condition :
     /// Two nulls are equal and one null is unequal. Two records with different Ids can still be
     /// equal.
     /// </summary>
-    public static bool operator ==(Condition? obj1, Condition? obj2) => EqualityComparer<Condition>.Default.Equals(obj1, obj2);
+    public static bool operator ==(Condition? obj1, Condition? obj2) => ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
 
     public static bool operator !=(Condition? obj1, Condition? obj2) => !(obj1 == obj2);
 
