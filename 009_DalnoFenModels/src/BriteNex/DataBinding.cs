@@ -150,7 +150,7 @@ public class DataBinding :
     /// Two nulls are equal and one null is unequal. Id, ReferenceId and the timestamps take no
     /// part.
     /// </summary>
-    public static bool operator ==(DataBinding? obj1, DataBinding? obj2) => EqualityComparer<DataBinding>.Default.Equals(obj1, obj2);
+    public static bool operator ==(DataBinding? obj1, DataBinding? obj2) => ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
 
     public static bool operator !=(DataBinding? obj1, DataBinding? obj2) => !(obj1 == obj2);
 
