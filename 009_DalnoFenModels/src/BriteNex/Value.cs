@@ -212,7 +212,7 @@ namespace DalnoFen.Models.BriteNex
 
         public static bool operator ==(Value obj1, Value obj2)
         {
-            return EqualityComparer<Value>.Default.Equals(obj1, obj2);
+            return ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
         }
 
         public static bool operator !=(Value obj1, Value obj2)
@@ -395,7 +395,7 @@ namespace DalnoFen.Models.BriteNex
 
         public static bool operator ==(VisibilityCondition obj1, VisibilityCondition obj2)
         {
-            return EqualityComparer<VisibilityCondition>.Default.Equals(obj1, obj2);
+            return ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
         }
 
         public static bool operator !=(VisibilityCondition obj1, VisibilityCondition obj2)
