@@ -434,7 +434,7 @@ namespace DalnoFen.Models.Portal
 
         public static bool operator ==(DomainUser obj1, DomainUser obj2)
         {
-            return EqualityComparer<DomainUser>.Default.Equals(obj1, obj2);
+            return ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
         }
 
         public static bool operator !=(DomainUser obj1, DomainUser obj2)
