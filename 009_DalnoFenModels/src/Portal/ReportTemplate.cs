@@ -641,13 +641,13 @@ namespace DalnoFen.Models.Portal
 
 		/// <summary>
 		/// ReferenceEquals returns true for the same instance and for two nulls without reaching
-		/// the comparer. The default comparer returns false when exactly one side is null.
+		/// Equals. Exactly one null side returns false.
 		/// </summary>
 		public static bool operator ==(ReportTemplate obj1, ReportTemplate obj2)
 		{
 			if (ReferenceEquals(obj1, obj2)) { return true; }
 
-			return EqualityComparer<ReportTemplate>.Default.Equals(obj1, obj2);
+			return obj1 is { } && obj2 is { } && obj1.Equals(obj2);
 		}
 
 		public static bool operator !=(ReportTemplate obj1, ReportTemplate obj2)
