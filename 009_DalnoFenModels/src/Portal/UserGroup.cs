@@ -148,9 +148,9 @@ namespace DalnoFen.Models.Portal
         }
 
         /// <summary>
-        /// EqualityComparer gives true for two nulls and false when only one side is null.
+        /// Gives true for two nulls and false when only one side is null.
         /// </summary>
-        public static bool operator ==(UserGroup obj1, UserGroup obj2) => EqualityComparer<UserGroup>.Default.Equals(obj1, obj2);
+        public static bool operator ==(UserGroup obj1, UserGroup obj2) => ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
 
         public static bool operator !=(UserGroup obj1, UserGroup obj2) => !(obj1 == obj2);
 
