@@ -142,7 +142,7 @@ namespace DalnoFen.Models.Pris
 
         public static bool operator ==(DataListMapping obj1, DataListMapping obj2)
         {
-            return EqualityComparer<DataListMapping>.Default.Equals(obj1, obj2);
+            return ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
         }
 
         public static bool operator !=(DataListMapping obj1, DataListMapping obj2)
