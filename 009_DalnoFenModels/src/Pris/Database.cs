@@ -312,7 +312,7 @@ namespace DalnoFen.Models.Pris
         public static bool operator ==(Database obj1, Database obj2)
         {
             // Both operands null gives true, and exactly one null gives false.
-            return EqualityComparer<Database>.Default.Equals(obj1, obj2);
+            return ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
         }
 
         /// <summary>
