@@ -152,7 +152,7 @@ namespace DalnoFen.Models.Pris
 
         public static bool operator ==(Relation obj1, Relation obj2)
         {
-            return EqualityComparer<Relation>.Default.Equals(obj1, obj2);
+            return ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
         }
 
         public static bool operator !=(Relation obj1, Relation obj2)
