@@ -165,8 +165,8 @@ namespace DalnoFen.Models.Pris
         {
             // Only Name and Value decide equality; timestamps, Id, ReferenceId and Parent are
             // ignored, so two mappings with different ids but the same name and value are equal.
-            // The null check goes through the overloaded operator, which passes the null to
-            // EqualityComparer and returns without calling back into this method.
+            // The null check goes through the overloaded operator, which settles the null
+            // and returns without calling back into this method.
             return (other != null
                 && Name == other.Name
                 && Value == other.Value);
@@ -180,7 +180,7 @@ namespace DalnoFen.Models.Pris
         /// <returns>TRUE, wenn die Obejkte gleich sind, ansonsten FALSE.</returns>
         public static bool operator ==(StateMapping? obj1, StateMapping? obj2)
         {
-            return (EqualityComparer<StateMapping>.Default.Equals(obj1, obj2));
+            return (ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2)));
         }
 
         /// <summary>
