@@ -353,7 +353,7 @@ namespace DalnoFen.Models.Result
 
         public static bool operator ==(Item obj1, Item obj2)
         {
-            return EqualityComparer<Item>.Default.Equals(obj1, obj2);
+            return ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
         }
 
         public static bool operator !=(Item obj1, Item obj2)
