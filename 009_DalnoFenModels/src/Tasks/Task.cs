@@ -455,7 +455,7 @@ namespace DalnoFen.Models.Tasks
 
         public bool Equals(Task other)
         {
-            // `other != null` goes through operator != and the default comparer, which settles
+            // `other != null` goes through operator !=, which settles
             // null without calling this method. The count check keeps the indexing in the loop
             // below within other.Data.
             var check = other != null &&
@@ -504,9 +504,9 @@ namespace DalnoFen.Models.Tasks
 
         public static bool operator ==(Task obj1, Task obj2)
         {
-            // The default comparer returns true for two nulls and false for one null without
-            // calling Equals. It never uses this operator, so there is no recursion.
-            return EqualityComparer<Task>.Default.Equals(obj1, obj2);
+            // Two nulls give true and one null gives false without calling Equals, so there is
+            // no recursion.
+            return ReferenceEquals(obj1, obj2) || (obj1 is { } && obj2 is { } && obj1.Equals(obj2));
         }
 
         public static bool operator !=(Task obj1, Task obj2)
