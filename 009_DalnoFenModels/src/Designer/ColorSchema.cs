@@ -8,207 +8,207 @@ namespace DalnoFen.Models.Designer
 {
     public class ColorSchema : NotifyBase, IColorSchema
     {
-        private DateTimeOffset Backing_CreatedAt;
-        private DateTimeOffset? Backing_DeletedAt;
-        private DateTimeOffset Backing_ModifiedAt;
-        private Guid Backing_ReferenceId;
-        private Guid? Backing_Id;
-        private Color Backing_ErrorColor;
-        private Color Backing_NavigationFontColor;
-        private Color Backing_SchemaColor1;
-        private Color Backing_SchemaColor2;
-        private Color Backing_SchemaColor3;
-        private Color Backing_SchemaFontColor1;
-        private Color Backing_SchemaFontColor2;
-        private Color Backing_SchemaFontColor3;
-        private double Backing_StandardColorVariation;
-        private string Backing_Title;
-        private Color Backing_ValidationColorFail;
-        private Color Backing_ValidationColorSuccess;
+        private DateTimeOffset _createdAt;
+        private DateTimeOffset? _deletedAt;
+        private DateTimeOffset _modifiedAt;
+        private Guid _referenceId;
+        private Guid? _id;
+        private Color _errorColor;
+        private Color _navigationFontColor;
+        private Color _schemaColor1;
+        private Color _schemaColor2;
+        private Color _schemaColor3;
+        private Color _schemaFontColor1;
+        private Color _schemaFontColor2;
+        private Color _schemaFontColor3;
+        private double _standardColorVariation;
+        private string _title;
+        private Color _validationColorFail;
+        private Color _validationColorSuccess;
 
         #region interface parts
 
         public DateTimeOffset CreatedAt
         {
-            get => Backing_CreatedAt;
+            get => _createdAt;
             set
             {
                 // DateTimeOffset.Equals compares the instant, so 12:00 +00:00 and 14:00 +02:00 are
                 // equal and switching only the offset raises no event.
-                if (DateTimeOffset.Equals(Backing_CreatedAt, value)) return;
-                Backing_CreatedAt = value;
+                if (DateTimeOffset.Equals(_createdAt, value)) return;
+                _createdAt = value;
                 OnPropertyChanged();
             }
         }
         public DateTimeOffset? DeletedAt
         {
-            get => Backing_DeletedAt;
+            get => _deletedAt;
             set
             {
                 // Nullable.Equals treats two nulls as equal, so clearing an already cleared
                 // DeletedAt raises nothing.
-                if (Nullable.Equals(Backing_DeletedAt, value)) return;
-                Backing_DeletedAt = value;
+                if (Nullable.Equals(_deletedAt, value)) return;
+                _deletedAt = value;
                 OnPropertyChanged();
             }
         }
         public DateTimeOffset ModifiedAt
         {
-            get => Backing_ModifiedAt;
+            get => _modifiedAt;
             set
             {
-                if (DateTimeOffset.Equals(Backing_ModifiedAt, value)) return;
-                Backing_ModifiedAt = value;
+                if (DateTimeOffset.Equals(_modifiedAt, value)) return;
+                _modifiedAt = value;
                 OnPropertyChanged();
             }
         }
         public Guid ReferenceId
         {
-            get => Backing_ReferenceId;
+            get => _referenceId;
             set
             {
-                if (Backing_ReferenceId == value) return;
-                Backing_ReferenceId = value;
+                if (_referenceId == value) return;
+                _referenceId = value;
                 OnPropertyChanged();
             }
         }
 
         public Guid? Id
         {
-            get => Backing_Id;
+            get => _id;
             set
             {
-                if (Nullable.Equals(Backing_Id, value)) return;
-                Backing_Id = value;
+                if (Nullable.Equals(_id, value)) return;
+                _id = value;
                 OnPropertyChanged();
             }
         }
 
         public Color ErrorColor
         {
-            get => Backing_ErrorColor;
+            get => _errorColor;
             set
             {
                 // Color equality also compares name and known-colour state, so replacing Color.Red
                 // with Color.FromArgb(255, 255, 0, 0) counts as a change and bumps ModifiedAt
                 // although the ARGB value is the same.
-                if (Backing_ErrorColor == value) return;
-                Backing_ErrorColor = value;
+                if (_errorColor == value) return;
+                _errorColor = value;
                 OnPropertyChanged();
             }
         }
         public Color NavigationFontColor
         {
-            get => Backing_NavigationFontColor;
+            get => _navigationFontColor;
             set
             {
-                if (Backing_NavigationFontColor == value) return;
-                Backing_NavigationFontColor = value;
+                if (_navigationFontColor == value) return;
+                _navigationFontColor = value;
                 OnPropertyChanged();
             }
         }
         public Color SchemaColor1
         {
-            get => Backing_SchemaColor1;
+            get => _schemaColor1;
             set
             {
-                if (Backing_SchemaColor1 == value) return;
-                Backing_SchemaColor1 = value;
+                if (_schemaColor1 == value) return;
+                _schemaColor1 = value;
                 OnPropertyChanged();
             }
         }
         public Color SchemaColor2
         {
-            get => Backing_SchemaColor2;
+            get => _schemaColor2;
             set
             {
-                if (Backing_SchemaColor2 == value) return;
-                Backing_SchemaColor2 = value;
+                if (_schemaColor2 == value) return;
+                _schemaColor2 = value;
                 OnPropertyChanged();
             }
         }
         public Color SchemaColor3
         {
-            get => Backing_SchemaColor3;
+            get => _schemaColor3;
             set
             {
-                if (Backing_SchemaColor3 == value) return;
-                Backing_SchemaColor3 = value;
+                if (_schemaColor3 == value) return;
+                _schemaColor3 = value;
                 OnPropertyChanged();
             }
         }
         public Color SchemaFontColor1
         {
-            get => Backing_SchemaFontColor1;
+            get => _schemaFontColor1;
             set
             {
-                if (Backing_SchemaFontColor1 == value) return;
-                Backing_SchemaFontColor1 = value;
+                if (_schemaFontColor1 == value) return;
+                _schemaFontColor1 = value;
                 OnPropertyChanged();
             }
         }
         public Color SchemaFontColor2
         {
-            get => Backing_SchemaFontColor2;
+            get => _schemaFontColor2;
             set
             {
-                if (Backing_SchemaFontColor2 == value) return;
-                Backing_SchemaFontColor2 = value;
+                if (_schemaFontColor2 == value) return;
+                _schemaFontColor2 = value;
                 OnPropertyChanged();
             }
         }
         public Color SchemaFontColor3
         {
-            get => Backing_SchemaFontColor3;
+            get => _schemaFontColor3;
             set
             {
-                if (Backing_SchemaFontColor3 == value) return;
-                Backing_SchemaFontColor3 = value;
+                if (_schemaFontColor3 == value) return;
+                _schemaFontColor3 = value;
                 OnPropertyChanged();
             }
         }
         public double StandardColorVariation
         {
-            get => Backing_StandardColorVariation;
+            get => _standardColorVariation;
             set
             {
                 // NaN never equals itself, so assigning NaN again always raises the event and
                 // bumps ModifiedAt. 0.0 and -0.0 compare equal, so switching between them is
                 // dropped.
-                if (Backing_StandardColorVariation == value) return;
-                Backing_StandardColorVariation = value;
+                if (_standardColorVariation == value) return;
+                _standardColorVariation = value;
                 OnPropertyChanged();
             }
         }
         public string Title
         {
-            get => Backing_Title;
+            get => _title;
             set
             {
                 // Ordinal and case-sensitive: "Blue" to "blue" is a change, and null and ""
                 // differ.
-                if (string.Equals(Backing_Title, value)) return;
-                Backing_Title = value;
+                if (string.Equals(_title, value)) return;
+                _title = value;
                 OnPropertyChanged();
             }
         }
         public Color ValidationColorFail
         {
-            get => Backing_ValidationColorFail;
+            get => _validationColorFail;
             set
             {
-                if (Backing_ValidationColorFail == value) return;
-                Backing_ValidationColorFail = value;
+                if (_validationColorFail == value) return;
+                _validationColorFail = value;
                 OnPropertyChanged();
             }
         }
         public Color ValidationColorSuccess
         {
-            get => Backing_ValidationColorSuccess;
+            get => _validationColorSuccess;
             set
             {
-                if (Backing_ValidationColorSuccess == value) return;
-                Backing_ValidationColorSuccess = value;
+                if (_validationColorSuccess == value) return;
+                _validationColorSuccess = value;
                 OnPropertyChanged();
             }
         }

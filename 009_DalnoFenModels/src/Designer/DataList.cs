@@ -12,66 +12,66 @@ namespace DalnoFen.Models.Designer
 {
     public class DataList : NotifyBase, IDataList
     {
-        private DateTimeOffset Backing_CreatedAt;
-        private DateTimeOffset? Backing_DeletedAt;
-        private DateTimeOffset Backing_ModifiedAt;
-        private Guid Backing_ReferenceId;
-        private Guid? Backing_Id;
-        private string Backing_Name;
-        private string Backing_HashValue;
-        private bool Backing_IsDeserializing;
+        private DateTimeOffset _createdAt;
+        private DateTimeOffset? _deletedAt;
+        private DateTimeOffset _modifiedAt;
+        private Guid _referenceId;
+        private Guid? _id;
+        private string _name;
+        private string _hashValue;
+        private bool _isDeserializing;
 
         public DateTimeOffset CreatedAt
         {
-            get => Backing_CreatedAt;
+            get => _createdAt;
             set
             {
-                if (DateTimeOffset.Equals(Backing_CreatedAt, value)) return;
-                Backing_CreatedAt = value;
+                if (DateTimeOffset.Equals(_createdAt, value)) return;
+                _createdAt = value;
                 OnPropertyChanged();
             }
         }
 
         public DateTimeOffset? DeletedAt
         {
-            get => Backing_DeletedAt;
+            get => _deletedAt;
             set
             {
-                if (Nullable.Equals(Backing_DeletedAt, value)) return;
-                Backing_DeletedAt = value;
+                if (Nullable.Equals(_deletedAt, value)) return;
+                _deletedAt = value;
                 OnPropertyChanged();
             }
         }
 
         public DateTimeOffset ModifiedAt
         {
-            get => Backing_ModifiedAt;
+            get => _modifiedAt;
             set
             {
-                if (DateTimeOffset.Equals(Backing_ModifiedAt, value)) return;
-                Backing_ModifiedAt = value;
+                if (DateTimeOffset.Equals(_modifiedAt, value)) return;
+                _modifiedAt = value;
                 OnPropertyChanged();
             }
         }
 
         public Guid ReferenceId
         {
-            get => Backing_ReferenceId;
+            get => _referenceId;
             set
             {
-                if (Backing_ReferenceId == value) return;
-                Backing_ReferenceId = value;
+                if (_referenceId == value) return;
+                _referenceId = value;
                 OnPropertyChanged();
             }
         }
 
         public Guid? Id
         {
-            get => Backing_Id;
+            get => _id;
             set
             {
-                if (Nullable.Equals(Backing_Id, value)) return;
-                Backing_Id = value;
+                if (Nullable.Equals(_id, value)) return;
+                _id = value;
                 OnPropertyChanged();
             }
         }
@@ -79,11 +79,11 @@ namespace DalnoFen.Models.Designer
 
         public string Name
         {
-            get => Backing_Name;
+            get => _name;
             set
             {
-                if (string.Equals(Backing_Name, value)) return;
-                Backing_Name = value;
+                if (string.Equals(_name, value)) return;
+                _name = value;
                 OnPropertyChanged();
             }
         }
@@ -93,11 +93,11 @@ namespace DalnoFen.Models.Designer
         /// </summary>
         public string HashValue
         {
-            get => Backing_HashValue;
+            get => _hashValue;
             set
             {
-                if (string.Equals(Backing_HashValue, value)) return;
-                Backing_HashValue = value;
+                if (string.Equals(_hashValue, value)) return;
+                _hashValue = value;
                 OnPropertyChanged();
             }
         }
@@ -128,7 +128,7 @@ namespace DalnoFen.Models.Designer
                 {
                     var modifiedAt = ModifiedAt;
                     ModificationHelper.CollectionChanged(sender, args, this);
-                    if (Backing_IsDeserializing) ModifiedAt = modifiedAt;
+                    if (_isDeserializing) ModifiedAt = modifiedAt;
                 };
         }
 
@@ -149,14 +149,14 @@ namespace DalnoFen.Models.Designer
         public static bool operator !=(DataList obj1, DataList obj2) => !(obj1 == obj2);
 
         [OnDeserializing]
-        private void OnDeserializing(StreamingContext context) => Backing_IsDeserializing = true;
+        private void OnDeserializing(StreamingContext context) => _isDeserializing = true;
 
         [OnDeserialized]
-        private void OnDeserialized(StreamingContext context) => Backing_IsDeserializing = false;
+        private void OnDeserialized(StreamingContext context) => _isDeserializing = false;
 
         private void ProofIsChanged(object sender, PropertyChangedEventArgs e)
         {
-            if (Backing_IsDeserializing) return;
+            if (_isDeserializing) return;
             switch (e.PropertyName)
             {
                 // Only DeletedAt or Name bumps ModifiedAt. Id, ReferenceId and HashValue changes

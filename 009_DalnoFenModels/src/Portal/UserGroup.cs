@@ -12,88 +12,88 @@ namespace DalnoFen.Models.Portal
 {
     public class UserGroup : NotifyBase, IUserGroup
     {
-        private DateTimeOffset Backing_CreatedAt;
-        private DateTimeOffset? Backing_DeletedAt;
-        private DateTimeOffset Backing_ModifiedAt;
-        private Guid Backing_ReferenceId;
-        private Guid? Backing_Id;
-        private string Backing_Description;
-        private string Backing_Name;
-        private bool Backing_IsDeserializing;
+        private DateTimeOffset _createdAt;
+        private DateTimeOffset? _deletedAt;
+        private DateTimeOffset _modifiedAt;
+        private Guid _referenceId;
+        private Guid? _id;
+        private string _description;
+        private string _name;
+        private bool _isDeserializing;
 
         public DateTimeOffset CreatedAt
         {
-            get => Backing_CreatedAt;
+            get => _createdAt;
             set
             {
-                if (DateTimeOffset.Equals(Backing_CreatedAt, value)) return;
-                Backing_CreatedAt = value;
+                if (DateTimeOffset.Equals(_createdAt, value)) return;
+                _createdAt = value;
                 OnPropertyChanged();
             }
         }
 
         public DateTimeOffset? DeletedAt
         {
-            get => Backing_DeletedAt;
+            get => _deletedAt;
             set
             {
-                if (Nullable.Equals(Backing_DeletedAt, value)) return;
-                Backing_DeletedAt = value;
+                if (Nullable.Equals(_deletedAt, value)) return;
+                _deletedAt = value;
                 OnPropertyChanged();
             }
         }
 
         public DateTimeOffset ModifiedAt
         {
-            get => Backing_ModifiedAt;
+            get => _modifiedAt;
             set
             {
-                if (DateTimeOffset.Equals(Backing_ModifiedAt, value)) return;
-                Backing_ModifiedAt = value;
+                if (DateTimeOffset.Equals(_modifiedAt, value)) return;
+                _modifiedAt = value;
                 OnPropertyChanged();
             }
         }
 
         public Guid ReferenceId
         {
-            get => Backing_ReferenceId;
+            get => _referenceId;
             set
             {
-                if (Backing_ReferenceId == value) return;
-                Backing_ReferenceId = value;
+                if (_referenceId == value) return;
+                _referenceId = value;
                 OnPropertyChanged();
             }
         }
 
         public Guid? Id
         {
-            get => Backing_Id;
+            get => _id;
             set
             {
-                if (Nullable.Equals(Backing_Id, value)) return;
-                Backing_Id = value;
+                if (Nullable.Equals(_id, value)) return;
+                _id = value;
                 OnPropertyChanged();
             }
         }
 
         public string Description
         {
-            get => Backing_Description;
+            get => _description;
             set
             {
-                if (string.Equals(Backing_Description, value)) return;
-                Backing_Description = value;
+                if (string.Equals(_description, value)) return;
+                _description = value;
                 OnPropertyChanged();
             }
         }
 
         public string Name
         {
-            get => Backing_Name;
+            get => _name;
             set
             {
-                if (string.Equals(Backing_Name, value)) return;
-                Backing_Name = value;
+                if (string.Equals(_name, value)) return;
+                _name = value;
                 OnPropertyChanged();
             }
         }
@@ -120,14 +120,14 @@ namespace DalnoFen.Models.Portal
                 {
                     var modifiedAt = ModifiedAt;
                     ModificationHelper.CollectionChanged(sender, args, this);
-                    if (Backing_IsDeserializing) ModifiedAt = modifiedAt;
+                    if (_isDeserializing) ModifiedAt = modifiedAt;
                 };
             if (BriteNex is ObservableCollection<ICApp> briteNex)
                 briteNex.CollectionChanged += (sender, args) =>
                 {
                     var modifiedAt = ModifiedAt;
                     ModificationHelper.CollectionChanged(sender, args, this);
-                    if (Backing_IsDeserializing) ModifiedAt = modifiedAt;
+                    if (_isDeserializing) ModifiedAt = modifiedAt;
                 };
         }
 
@@ -155,14 +155,14 @@ namespace DalnoFen.Models.Portal
         public static bool operator !=(UserGroup obj1, UserGroup obj2) => !(obj1 == obj2);
 
         [OnDeserializing]
-        private void OnDeserializingMethod(StreamingContext context) => Backing_IsDeserializing = true;
+        private void OnDeserializingMethod(StreamingContext context) => _isDeserializing = true;
 
         [OnDeserialized]
-        private void OnDeserializedMethod(StreamingContext context) => Backing_IsDeserializing = false;
+        private void OnDeserializedMethod(StreamingContext context) => _isDeserializing = false;
 
         private void ProofIsChanged(object sender, PropertyChangedEventArgs e)
         {
-            if (Backing_IsDeserializing) return;
+            if (_isDeserializing) return;
             // Only these names bump ModifiedAt. ModifiedAt is not listed, so its own assignment
             // re-enters this handler without looping. Id, ReferenceId and CreatedAt changes leave
             // it untouched.
