@@ -29,13 +29,13 @@ namespace PellaNia.SyncTool
                 foreach (var mResult in resultsWhichCanBeSynchronized)
                 {
                     // The task mapping the result answers (its TaskMappingId), looked up across
-                    // all mappings. If no mapping matches, numberedMapping stays null and is still
+                    // all mappings. If no mapping matches, taskMapping stays null and is still
                     // passed on to ProcessResultAsync.
-                    var numberedMapping = mappings.FirstOrDefault(m => m.Id == mResult.TaskMappingId);
+                    var taskMapping = mappings.FirstOrDefault(m => m.Id == mResult.TaskMappingId);
 
-                    if (numberedMapping != null)
+                    if (taskMapping != null)
                     {
-                        var tableToUpdate = numberedMapping.Tables
+                        var tableToUpdate = taskMapping.Tables
                             .Where(t => !string.IsNullOrWhiteSpace(t.TaskIdField));
 
                         foreach (var taskMappingTable in tableToUpdate)
@@ -66,7 +66,7 @@ namespace PellaNia.SyncTool
                             if (!await ProcessResultAsync(mResult,
                                 mResult.InputFields.ToList(),
                                 mapping,
-                                numberedMapping,
+                                taskMapping,
                                 mainViewModel))
                             {
                                 _summary.InsertedRecordCount = oldInsertedRecordCount;
