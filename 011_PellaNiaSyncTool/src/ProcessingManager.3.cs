@@ -244,12 +244,12 @@ namespace PellaNia.SyncTool {
 						var controlTableMapping = mappedItems.Where(mappedItem => mappedItem.SourceName == inputField.InputName).ToList();
 						foreach (var item in controlTableMapping)
 						{
-							var fileForamt = string.Empty;
+							var fileFormat = string.Empty;
 							// The file format is only passed on when the mapping has no value
 							// property; otherwise it stays empty.
 							if (string.IsNullOrEmpty(item.ValueProperty))
 							{
-								fileForamt = inputField.Values.FirstOrDefault()?.FileFormat;
+								fileFormat = inputField.Values.FirstOrDefault()?.FileFormat;
 							}
 
 							string value;
@@ -276,10 +276,10 @@ namespace PellaNia.SyncTool {
 									// it has no "Description" key.
 									if (string.IsNullOrWhiteSpace(inputField.Values.FirstOrDefault()?.CustomData))
 										break;
-									var customDate = JsonConvert.DeserializeObject<Dictionary<string, string>>(inputField.Values.First().CustomData);
-									if (customDate == null || !customDate.ContainsKey("Description"))
+									var customData = JsonConvert.DeserializeObject<Dictionary<string, string>>(inputField.Values.First().CustomData);
+									if (customData == null || !customData.ContainsKey("Description"))
 										break;
-									value = customDate["Description"];
+									value = customData["Description"];
 									break;
 
 								case "fileformat":
@@ -297,7 +297,7 @@ namespace PellaNia.SyncTool {
 
 							linkedResults.Add(new MappedItem(item) {
 								Value = value,
-								FileFormat = fileForamt,
+								FileFormat = fileFormat,
 								ReferenceId = inputField.Values.FirstOrDefault()?.ReferenceId ?? Guid.Empty
 							});
 						}
