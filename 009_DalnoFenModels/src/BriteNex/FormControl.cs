@@ -1552,15 +1552,15 @@ namespace DalnoFen.Models.BriteNex
                                 {
                                     // build the preview text from the columns marked as preview
                                     var columns = ic.Parent.Values.Where(v => v.Target == "Columns");
-                                    var previewFiled = new List<int>();
+                                    var previewColumnIndexes = new List<int>();
                                     // Row content is a JSON array of strings in column order. Each
                                     // preview column's position indexes into it.
-                                    var columnsDef = JsonConvert.DeserializeObject<List<string>>(selected_preview_row.Content);
+                                    var rowCells = JsonConvert.DeserializeObject<List<string>>(selected_preview_row.Content);
                                     int i1 = 0;
                                     foreach (var column in columns)
                                     {
                                         if(column.IsPreview==true) {
-                                            previewFiled.Add(i1);
+                                            previewColumnIndexes.Add(i1);
                                         }
                                         i1++;
                                     }
@@ -1569,13 +1569,13 @@ namespace DalnoFen.Models.BriteNex
                                     // ["x","y","z"] -> "y z".
                                     var preview = new StringBuilder();
                                     int i2 = 0;
-                                    foreach(var p in previewFiled)
+                                    foreach(var p in previewColumnIndexes)
                                     {
                                         if (i2 > 0)
                                         {
                                             preview.Append(" ");
                                         }
-                                        preview.Append(columnsDef[p]);
+                                        preview.Append(rowCells[p]);
                                         i2++;
                                     }
                                     resultVal4 = preview.ToString();
