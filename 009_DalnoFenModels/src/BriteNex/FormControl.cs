@@ -1710,10 +1710,9 @@ namespace DalnoFen.Models.BriteNex
                         conditions_result.Add(result6);
                         break;
                     case FormControlType.RatingScale:
-                        // Scale conditions must implement ICustomData; otherwise the cast throws
-                        // and is caught by HandleVisibilityCondition. CustomData names the scale
-                        // row to read.
-                        var row = ((ICustomData)cond).CustomData;
+                        // CustomData (every ICondition is an ICustomData) names the scale row to
+                        // read.
+                        var row = cond.CustomData;
                         var condVal7 =  cond.Value;
                         // The first value tagged with that row is compared; no match behaves like
                         // an empty entry.
