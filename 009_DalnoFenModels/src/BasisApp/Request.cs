@@ -390,9 +390,9 @@ namespace DalnoFen.Models.BasisApp
 					return 0;
 
 				// With Size 0 the division gives infinity, so any positive Position reports 100.
-				var temp = 100d / Size * Position;
+				var percent = 100d / Size * Position;
 
-				return temp > 100 ? 100 : (long) Math.Ceiling(temp);
+				return percent > 100 ? 100 : (long) Math.Ceiling(percent);
 			}
 		}
 
