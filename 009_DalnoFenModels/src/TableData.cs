@@ -29,10 +29,10 @@ namespace DalnoFen.Models
             PropertyChanged += ProofIsChanged;
             // Property initialisers have already run, so both collections exist here. Each one
             // reports its changes to the helper together with this record.
-            if (Columns is ObservableCollection<IValue> oc)
-                oc.CollectionChanged += (sender, args) => ModificationHelper.CollectionChanged(sender, args, this);
-            if (Rows is ObservableCollection<IValue> oc2)
-                oc2.CollectionChanged += (sender, args) => ModificationHelper.CollectionChanged(sender, args, this);
+            if (Columns is ObservableCollection<IValue> columns)
+                columns.CollectionChanged += (sender, args) => ModificationHelper.CollectionChanged(sender, args, this);
+            if (Rows is ObservableCollection<IValue> rows)
+                rows.CollectionChanged += (sender, args) => ModificationHelper.CollectionChanged(sender, args, this);
         }
 
         [JsonProperty(ItemConverterType = typeof(JsonInterfaceConverter<IValue, Value>))]
