@@ -27,7 +27,7 @@ namespace MapGUI.Tests
             var sync = new RestService(new DomainUser(account.Domain, account.Password), "PRIS-test");
             var back = (await sync.GetAllMappings<Mapping>(DateTimeOffset.MinValue)).Single(m => m.Id == mapping.Id);
 
-            // The sync tool's lookup for the user who did a result (011 ProcessingManager.2.cs).
+            // The sync tool's lookup for the user who did a result (011 ProcessingManager.Synchronization.cs).
             Assert.Equal("mueller", back.UserMappings.FirstOrDefault(u => u.CcUser?.ToLower().Trim() == "1001")?.DbUser);
         }
     }
