@@ -66,10 +66,10 @@ namespace MapGUI_UserControl.Helper
 
                     viewModel.PRIS_Mapping.Database.Parameter = string.Join(";", parsedParams);
                 }
-                catch (Exception exFormatException) when (exFormatException is FormatException || exFormatException is ArgumentException)
+                catch (Exception parseException) when (parseException is FormatException || parseException is ArgumentException)
                 {
-                    MessageBox.Show($"Fehler: {exFormatException.Message}\n\nDie fehlerhafte Zeichenfolge wird entfernt.",
-                        $"Auftrennen der SQL Verbindungszeichenkette - {exFormatException.Source}",
+                    MessageBox.Show($"Fehler: {parseException.Message}\n\nDie fehlerhafte Zeichenfolge wird entfernt.",
+                        $"Auftrennen der SQL Verbindungszeichenkette - {parseException.Source}",
                         MessageBoxButton.OK, MessageBoxImage.Hand);
 
                     // A string that cannot be parsed is replaced with an encrypted empty string,
