@@ -76,7 +76,6 @@ namespace MapGUI_UserControl.Helper
 										(this.viewModel.PRIS_Mapping.MappingType == Types.MappingTypes.WorkflowAndCaseExport &&
 										formControl.Type != Types.FormControlType.Image))
 									{
-										// MN-239 FCT: Agreed solution for accordions
 										// handle accordion form controls by setting the used input field names
 										if (formControl.Type == Types.FormControlType.Repeat)
 										{
