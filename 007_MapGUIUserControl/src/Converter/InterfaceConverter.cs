@@ -33,7 +33,7 @@ namespace MapGUI_UserControl.Converter
                 {
                     string classFullName = originValueList.GetType().GenericTypeArguments[0].FullName;
                     string[] classFullNameArray = classFullName.Split('.');
-                    string baseAssembly = "DalnoFen.Models";
+                    string modelTypeName = "DalnoFen.Models";
                     // The model type name is derived from the interface name. The first two
                     // namespace parts are replaced by "DalnoFen.Models", and the leading letter of
                     // the type name is dropped. For example, A.B.Pris.ITable becomes
@@ -42,10 +42,10 @@ namespace MapGUI_UserControl.Converter
                     {
                         if (i == classFullNameArray.Length - 1)
                             classFullNameArray[i] = classFullNameArray[i].Substring(1);
-                        baseAssembly += "." + classFullNameArray[i];
+                        modelTypeName += "." + classFullNameArray[i];
                     }
 
-                    var type = System.Reflection.Assembly.Load("DalnoFen.Models").GetType(baseAssembly);
+                    var type = System.Reflection.Assembly.Load("DalnoFen.Models").GetType(modelTypeName);
                     var collection = Activator.CreateInstance(typeof(ObservableCollection<>).MakeGenericType(type));
 
                     if (collection is IList convertedValueList)
