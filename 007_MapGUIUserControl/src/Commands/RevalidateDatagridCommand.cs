@@ -37,10 +37,10 @@ namespace MapGUI_UserControl.Commands
 
             if (datagrid.CurrentItem != CollectionView.NewItemPlaceholder)
             {
-                var lastItemRow = datagrid.ItemContainerGenerator.ContainerFromItem(datagrid.CurrentItem) as DataGridRow;
-                if (lastItemRow != null)
+                var currentItemRow = datagrid.ItemContainerGenerator.ContainerFromItem(datagrid.CurrentItem) as DataGridRow;
+                if (currentItemRow != null)
                 {
-                    var isNewItem = lastItemRow.IsNewItem;
+                    var isNewItem = currentItemRow.IsNewItem;
                 }
 
             }
