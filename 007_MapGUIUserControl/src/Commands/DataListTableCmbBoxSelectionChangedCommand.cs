@@ -30,13 +30,13 @@ namespace MapGUI_UserControl.Commands
 
         public async void Execute(object parameter)
         {
-            if (parameter is string taskTable && viewModel.ConnectionStringIsValid)
+            if (parameter is string dataListTable && viewModel.ConnectionStringIsValid)
             {
                 // After ConfigureAwait(false) the remaining assignments may run on a pool thread,
                 // not the UI thread.
                 viewModel.DataListValueColumnNames = await Task.Run(() =>
                 {
-                    return viewModel.CommonHelper.GetSqlFieldNames(taskTable);
+                    return viewModel.CommonHelper.GetSqlFieldNames(dataListTable);
                 }).ConfigureAwait(false);
                 // All four column pickers share one list instance, so they always offer the same
                 // column names.
