@@ -21,7 +21,7 @@ namespace MapGUI_UserControl.Converter
             // This is reset on every call so a text left over from an earlier lookup is never
             // returned.
             ControlDescriptionText = null;
-            var text = parameter as string;
+            var resourceKey = parameter as string;
 
             if (Application.Current.MainWindow != null)
             {
@@ -35,13 +35,13 @@ namespace MapGUI_UserControl.Converter
                         switch (viewModel.PRIS_Mapping.MappingType)
                         {
                             case MappingTypes.Result:
-                                ControlDescriptionText = ResultMappingTexts.ResourceManager.GetString(text);
+                                ControlDescriptionText = ResultMappingTexts.ResourceManager.GetString(resourceKey);
                                 break;
                             case MappingTypes.Task:
-                                ControlDescriptionText = TaskMappingTexts.ResourceManager.GetString(text);
+                                ControlDescriptionText = TaskMappingTexts.ResourceManager.GetString(resourceKey);
                                 break;
                             case MappingTypes.DataList:
-                                ControlDescriptionText = DataListMappingTexts.ResourceManager.GetString(text);
+                                ControlDescriptionText = DataListMappingTexts.ResourceManager.GetString(resourceKey);
                                 break;
                         }
 
