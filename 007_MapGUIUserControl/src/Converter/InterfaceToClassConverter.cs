@@ -36,9 +36,9 @@ namespace MapGUI_UserControl.Converter
 
         public object ConvertBack(object value, Type targetType, object parameter, CultureInfo culture)
         {
-            if (value is ObservableCollection<Table> interfaceCollection)
+            if (value is ObservableCollection<Table> classCollection)
             {
-                var clearCollection = interfaceCollection.Cast<ITable>().ToList();
+                var clearCollection = classCollection.Cast<ITable>().ToList();
                 return clearCollection;
             }
             return new ObservableCollection<ITable>();
