@@ -27,8 +27,7 @@ namespace MapGUI_UserControl.Converter
             {
                 // Cast throws if any item is not a Table, so every element must be the model
                 // class.
-                ObservableCollection<Table> clearCollection = new ObservableCollection<Table>(interfaceCollection.Cast<Table>().ToList());
-                return clearCollection;
+                return new ObservableCollection<Table>(interfaceCollection.Cast<Table>().ToList());
             }
             // Anything that is not an ITable collection is bound as an empty collection.
             return new ObservableCollection<ITable>();    
@@ -38,8 +37,7 @@ namespace MapGUI_UserControl.Converter
         {
             if (value is ObservableCollection<Table> classCollection)
             {
-                var clearCollection = classCollection.Cast<ITable>().ToList();
-                return clearCollection;
+                return classCollection.Cast<ITable>().ToList();
             }
             return new ObservableCollection<ITable>();
         }
