@@ -306,20 +306,20 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                 // design.
                                 if (newFormControl != null && !string.IsNullOrEmpty(newFormControl.InputFieldName))
                                 {
-                                    Page formControls = new Page
+                                    Page page = new Page
                                     {
                                         Id = Guid.NewGuid(),
                                         ReferenceId = Guid.Parse("99999999-9999-9999-9999-999999999999")
                                     };
 
-                                    formControls.Title = transformerItem.FormControlName;
+                                    page.Title = transformerItem.FormControlName;
                                     // In the Profi design each field gets its own page. The page's
                                     // only content is a group, and the field is nested
                                     // inside that group.
-                                    formControls.Content.Add(new FormControl(FormControlType.Group));
-                                    formControls.Content.First().FormControls.Add(newFormControl);
+                                    page.Content.Add(new FormControl(FormControlType.Group));
+                                    page.Content.First().FormControls.Add(newFormControl);
 
-                                    this.mainViewModel.IxtaToModel.Pages.Add(formControls);
+                                    this.mainViewModel.IxtaToModel.Pages.Add(page);
                                 }
                                 break;
 
