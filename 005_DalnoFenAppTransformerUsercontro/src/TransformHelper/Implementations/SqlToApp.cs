@@ -667,7 +667,7 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                                     // is the "App-Creator" section itself.
                                     if (mainViewModel.IxtaToModel.Pages.First().Content.First().Title != "App-Creator" && (mainViewModel.IxtaToModel.Pages.First().Content.First().Type == FormControlType.Group && mainViewModel.IxtaToModel.Pages.First().Content.First().FormControls.Count == 0))
                                     {
-                                        ((ISyncable)mainViewModel.IxtaToModel.Pages.First().Content.First()).DeletedAt = DateTimeOffset.Now;
+                                        mainViewModel.IxtaToModel.Pages.First().Content.First().DeletedAt = DateTimeOffset.Now;
                                     }
 
                                     // This relies on the steps above: the first page exists and
