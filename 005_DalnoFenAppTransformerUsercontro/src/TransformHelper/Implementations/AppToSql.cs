@@ -400,12 +400,12 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                 DataTable schema = new DataTable();
 
                 // Query the columns of the table.
-                using (SqlDataAdapter odap = new SqlDataAdapter("SELECT * FROM INFORMATION_SCHEMA.COLUMNS As C WHERE C.TABLE_NAME = @table", connection))
+                using (SqlDataAdapter dataAdapter = new SqlDataAdapter("SELECT * FROM INFORMATION_SCHEMA.COLUMNS As C WHERE C.TABLE_NAME = @table", connection))
                 {
                     // A null table name is sent as an empty string, so the parameter is never null
                     // and the query simply returns no rows.
-                    odap.SelectCommand.Parameters.Add("@table", SqlDbType.NVarChar).Value = tableName ?? string.Empty;
-                    odap.Fill(schema);
+                    dataAdapter.SelectCommand.Parameters.Add("@table", SqlDbType.NVarChar).Value = tableName ?? string.Empty;
+                    dataAdapter.Fill(schema);
                 }
 
                 // Each INFORMATION_SCHEMA row is one column of the table; a table that does not
