@@ -417,10 +417,10 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
                     // yields an empty string, TryParse fails and the value becomes null. Columns
                     // declared as (MAX) report -1, which is kept as -1 here and later turned back
                     // into "(MAX)".
-                    int? maxLength = int.TryParse(row["CHARACTER_MAXIMUM_LENGTH"].ToString(), out int c1) ? c1 : (int?)null; // Maximum character length (for datatypes nvarchar, nchar), max -1.
-                    int.TryParse(row["NUMERIC_PRECISION"].ToString(), out int c2); // Total count of integer - ignored.
-                    int.TryParse(row["NUMERIC_SCALE"].ToString(), out int c3); // Total count of decimals - ignored.
-                    int.TryParse(row["DATETIME_PRECISION"].ToString(), out int c4); // Time and date length - ignored.
+                    int? maxLength = int.TryParse(row["CHARACTER_MAXIMUM_LENGTH"].ToString(), out int characterMaximumLength) ? characterMaximumLength : (int?)null; // Maximum character length (for datatypes nvarchar, nchar), max -1.
+                    int.TryParse(row["NUMERIC_PRECISION"].ToString(), out int numericPrecision); // Total count of integer - ignored.
+                    int.TryParse(row["NUMERIC_SCALE"].ToString(), out int numericScale); // Total count of decimals - ignored.
+                    int.TryParse(row["DATETIME_PRECISION"].ToString(), out int dateTimePrecision); // Time and date length - ignored.
                     // DATA_TYPE holds lower-case names such as "nvarchar" or "uniqueidentifier",
                     // so it is parsed case-insensitively onto SqlDbType. A type name that has no
                     // SqlDbType member of the same name is read as Decimal for "numeric" and as
