@@ -183,9 +183,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.ViewModels
         /// is marked selected and a hidden one is unselected, so every Refresh can rewrite
         /// selections. Items without a FormControl are always kept.
         /// </summary>
-        private bool OnFilterTransformerItemByShowNonInputFields(object _transformerItem)
+        private bool OnFilterTransformerItemByShowNonInputFields(object element)
         {
-            TransformerItem item = _transformerItem as TransformerItem;
+            TransformerItem item = element as TransformerItem;
 
             if (item != null && item.FormControl != null)
             {
