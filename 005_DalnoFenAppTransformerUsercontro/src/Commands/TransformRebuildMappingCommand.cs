@@ -58,9 +58,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.Commands
                 // adding of various TransformerItems after refreshing table mapping.
                 case Enumerations.Enumerations.TransformDataModeTypes.SqlTable_To_IxtaTo:
                     //Removal of TransformerItems
-                    foreach (var transformerItem2 in transformerViewModel.TransformerMapping.TransformerItems.Where(transformerItem2 => definedTableNames.All(defTableName2 => defTableName2 != transformerItem2.TableName)).ToList().Distinct())
+                    foreach (var orphanedTransformerItem in transformerViewModel.TransformerMapping.TransformerItems.Where(transformerItem => definedTableNames.All(definedTableName => definedTableName != transformerItem.TableName)).ToList().Distinct())
                     {
-                        transformerViewModel.TransformerMapping.TransformerItems.Remove(transformerItem2);
+                        transformerViewModel.TransformerMapping.TransformerItems.Remove(orphanedTransformerItem);
                     }
 
                     //Addition of new TransformerItems
@@ -82,9 +82,9 @@ namespace DalnoFen.AppTransformer.Usercontrol.Commands
 
                     // Here items are never removed; any item on a table that no longer exists is
                     // moved to the first defined table, so definedTableNames must not be empty.
-                    foreach (var removedTransformerItem in transformerViewModel.TransformerMapping.TransformerItems.Where(transformerItem2 => definedTableNames.All(defTableName2 => defTableName2 != transformerItem2.TableName)).ToList().Distinct())
+                    foreach (var orphanedTransformerItem in transformerViewModel.TransformerMapping.TransformerItems.Where(transformerItem => definedTableNames.All(definedTableName => definedTableName != transformerItem.TableName)).ToList().Distinct())
                     {
-                        transformerViewModel.TransformerMapping.TransformerItems.First(x => x == removedTransformerItem).TableName = definedTableNames.First();
+                        transformerViewModel.TransformerMapping.TransformerItems.First(x => x == orphanedTransformerItem).TableName = definedTableNames.First();
                     }
 
                     break;
