@@ -390,8 +390,6 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
         /// <returns>List of SqlTableInfos</returns>
         private List<SqlTableInfo> GetSqlTableInfos(string tableName)
         {
-            SqlCommandBuilder cBuilder = new SqlCommandBuilder();
-
             List<SqlTableInfo> result = new List<SqlTableInfo>();
 
             using (SqlConnection connection = new SqlConnection(mainViewModel.DatabaseViewModel.SqlConnectionString))
@@ -747,7 +745,6 @@ namespace DalnoFen.AppTransformer.Usercontrol.TransformHelper.Implementations
 
             // Get master table name and variables.
             var masterTableName = mainViewModel.TransformerViewModel.TransformerTableNames.First(); // Select master table name from form mapping.
-            var tableInfo = mainViewModel.PRIS_Mapping.Tables.FirstOrDefault(x => x.Name == tableName);
 
             // Setup columns.
             StringBuilder stringBuilder = new StringBuilder();
