@@ -72,12 +72,12 @@ namespace DalnoFen.AppTransformer.Usercontrol.Commands
                         // to the mapping's first table, so the mapping must hold at least one
                         // table or First throws.
                         TransformerItem currentItem = dataGrid.Items.CurrentItem as TransformerItem;
-                        TransformerViewModel instance = viewModel as TransformerViewModel;
-                        if (currentItem != null && instance != null)
+                        TransformerViewModel transformerViewModel = viewModel as TransformerViewModel;
+                        if (currentItem != null && transformerViewModel != null)
                         {
                             currentItem.IsItemSelected = true;
                             currentItem.IsItemEditable = true;
-                            currentItem.TableName = instance.MainViewModel.PRIS_Mapping.Tables.First().Name;
+                            currentItem.TableName = transformerViewModel.MainViewModel.PRIS_Mapping.Tables.First().Name;
                         }
                     }
                     dataGridListItems.CommitNew();
