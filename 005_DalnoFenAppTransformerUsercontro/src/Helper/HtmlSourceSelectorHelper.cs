@@ -36,8 +36,8 @@ namespace DalnoFen.AppTransformer.Usercontrol.Helper
                     // document, which has no nodes and leads to the "no input elements" message.
                     if (uri.Scheme == Uri.UriSchemeHttp || uri.Scheme == Uri.UriSchemeHttps)
                     {
-                        var htmlData = new HtmlWeb();
-                        htmlDoc = htmlData.Load(string.Format("{0}", uri.AbsoluteUri));
+                        var htmlWeb = new HtmlWeb();
+                        htmlDoc = htmlWeb.Load(string.Format("{0}", uri.AbsoluteUri));
                     }
                     else if (uri.Scheme == Uri.UriSchemeFile)
                     {
