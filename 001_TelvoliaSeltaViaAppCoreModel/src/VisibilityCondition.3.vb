@@ -5,9 +5,9 @@ Partial Public Class VisibilityCondition
     ''' Only these three condition properties count as a control change. Other property names are
     ''' ignored.
     ''' </summary>
-    Private Sub ac(ss As Object, ee As PropertyChangedEventArgs)
+    Private Sub Condition_PropertyChanged(sender As Object, e As PropertyChangedEventArgs)
 
-        If ee.PropertyName = "Source" OrElse ee.PropertyName = "Value" OrElse ee.PropertyName = "Operator" Then
+        If e.PropertyName = "Source" OrElse e.PropertyName = "Value" OrElse e.PropertyName = "Operator" Then
             RaiseEvent ControlChanged(False)
         End If
     End Sub

@@ -52,7 +52,7 @@ Partial Public Class VisibilityCondition
         ' Only the first new item gets the listener, and it must be a Condition or the cast
         ' throws.
         If e.Action = Specialized.NotifyCollectionChangedAction.Add Then
-            AddHandler CType(e.NewItems(0), Condition).PropertyChanged, AddressOf ac
+            AddHandler CType(e.NewItems(0), Condition).PropertyChanged, AddressOf Condition_PropertyChanged
         End If
     End Sub
 
