@@ -159,8 +159,8 @@ Public Class WorkflowAppDesigner
             ' _mappings_CollectionChanged.
             If value IsNot Nothing AndAlso value.Any Then
                 For Each m In value
-                    AddHandler m.PropertyChanged, Sub(ss As Object, ee As PropertyChangedEventArgs)
-                                                      If ee.PropertyName = NameOf(IMapping.IsEnabled) Then OnPropertyChanged(Me, New PropertyChangedEventArgs(NameOf(MappingsStatus)))
+                    AddHandler m.PropertyChanged, Sub(sender As Object, e As PropertyChangedEventArgs)
+                                                      If e.PropertyName = NameOf(IMapping.IsEnabled) Then OnPropertyChanged(Me, New PropertyChangedEventArgs(NameOf(MappingsStatus)))
                                                   End Sub
                 Next
             End If
@@ -371,8 +371,8 @@ Public Class WorkflowAppDesigner
         If e.Action = NotifyCollectionChangedAction.Add Then
             ' IsEnabled changes alter MappingsStatus, so the status is raised again for each
             ' added mapping.
-            AddHandler CType(e.NewItems.Item(0), IMapping).PropertyChanged, Sub(ss As Object, ee As PropertyChangedEventArgs)
-                                                                                If ee.PropertyName = NameOf(IMapping.IsEnabled) Then OnPropertyChanged(Me, New PropertyChangedEventArgs(NameOf(MappingsStatus)))
+            AddHandler CType(e.NewItems.Item(0), IMapping).PropertyChanged, Sub(mapping As Object, args As PropertyChangedEventArgs)
+                                                                                If args.PropertyName = NameOf(IMapping.IsEnabled) Then OnPropertyChanged(Me, New PropertyChangedEventArgs(NameOf(MappingsStatus)))
                                                                             End Sub
         End If
     End Sub
