@@ -239,23 +239,23 @@ Public Class DalnoFenFormControlConverter
     Public Overrides Function Create(ByVal objectType As Type, jObject As JObject) As IFormControl
         ' The property name lookup is case-sensitive, so a payload without an exact "type" key
         ' skips all defaulting and becomes a plain FormControlDesigner.
-        Dim t As JToken = jObject("type")
-        If t IsNot Nothing Then
-            Dim typex As FormControlType
+        Dim typeToken As JToken = jObject("type")
+        If typeToken IsNot Nothing Then
+            Dim controlType As FormControlType
             ' Enum.TryParse here is case-sensitive. A null or unrecognised name is rewritten to
-            ' TextWriter both in the JSON and in typex, so the control loads as a text box with a
+            ' TextWriter both in the JSON and in controlType, so the control loads as a text box with a
             ' matching type field. A numeric string parses even when no member has that value, and
             ' then falls to Case Else.
-            If System.Enum.TryParse(CType(t, String), typex) = False Then jObject("type") = CType(FormControlType.Textbox, FormControlType).ToString() : typex = FormControlType.Textbox
-            Dim t2 As JToken = jObject("textMode")
-            Dim typex2 As TextboxMode
+            If System.Enum.TryParse(CType(typeToken, String), controlType) = False Then jObject("type") = CType(FormControlType.Textbox, FormControlType).ToString() : controlType = FormControlType.Textbox
+            Dim textModeToken As JToken = jObject("textMode")
+            Dim textMode As TextboxMode
             ' Runs for every control type, not only text boxes: a missing, null or unknown
             ' textMode is replaced with IsSingleLine before population.
-            If System.Enum.TryParse(CType(t2, String), typex2) = False Then jObject("textMode") = "IsSingleLine"
+            If System.Enum.TryParse(CType(textModeToken, String), textMode) = False Then jObject("textMode") = "IsSingleLine"
 
             ' A FormControlType member without a case here loads as the base FormControlDesigner,
             ' so adding a control type needs a matching case.
-            Select Case typex
+            Select Case controlType
                 Case FormControlType.Slider
                     Return New SliderFormControl()
                 Case FormControlType.File
