@@ -246,7 +246,7 @@ Public Class DalnoFenFormControlConverter
             ' TextWriter both in the JSON and in controlType, so the control loads as a text box with a
             ' matching type field. A numeric string parses even when no member has that value, and
             ' then falls to Case Else.
-            If System.Enum.TryParse(CType(typeToken, String), controlType) = False Then jObject("type") = CType(FormControlType.Textbox, FormControlType).ToString() : controlType = FormControlType.Textbox
+            If System.Enum.TryParse(CType(typeToken, String), controlType) = False Then jObject("type") = FormControlType.Textbox.ToString() : controlType = FormControlType.Textbox
             Dim textModeToken As JToken = jObject("textMode")
             Dim textMode As TextboxMode
             ' Runs for every control type, not only text boxes: a missing, null or unknown
