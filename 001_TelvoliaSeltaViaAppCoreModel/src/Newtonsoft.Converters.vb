@@ -243,7 +243,7 @@ Public Class DalnoFenFormControlConverter
         If typeToken IsNot Nothing Then
             Dim controlType As FormControlType
             ' Enum.TryParse here is case-sensitive. A null or unrecognised name is rewritten to
-            ' TextWriter both in the JSON and in controlType, so the control loads as a text box with a
+            ' Textbox both in the JSON and in controlType, so the control loads as a text box with a
             ' matching type field. A numeric string parses even when no member has that value, and
             ' then falls to Case Else.
             If System.Enum.TryParse(CType(typeToken, String), controlType) = False Then jObject("type") = FormControlType.Textbox.ToString() : controlType = FormControlType.Textbox
