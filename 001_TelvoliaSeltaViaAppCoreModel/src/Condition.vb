@@ -150,27 +150,27 @@ Public Class Condition
     ''' including Value, starts at its defaults, and the copy gets a new Id and timestamps.
     ''' </summary>
     Public Function Clone() As Condition
-        Dim _Condition As New Condition
+        Dim copy As New Condition
 
-        _Condition.Id = Guid.NewGuid
+        copy.Id = Guid.NewGuid
 
         ' FormControls and Operators must not be Nothing here, because Any would throw.
         If Me.FormControls.Any Then
             ' ToList gives the copy its own list, but the FormControlDesigner items themselves are
             ' shared with the original.
-            _Condition.FormControls = Me.FormControls.ToList
+            copy.FormControls = Me.FormControls.ToList
         End If
 
-        _Condition.Operator = Me.Operator
+        copy.Operator = Me.Operator
 
         If Me.Operators.Any Then
-            _Condition.Operators = Me.Operators.ToList
+            copy.Operators = Me.Operators.ToList
         End If
 
-        _Condition.Source = Me.Source
-        _Condition.SourceType = Me.SourceType
+        copy.Source = Me.Source
+        copy.SourceType = Me.SourceType
 
-        Return _Condition
+        Return copy
     End Function
 
     Sub New()
