@@ -41,8 +41,7 @@ Public Class RadioButtonItemsSelector
 
         If item Is CollectionView.NewItemPlaceholder Then
             ' an empty data templates ensures that the placeholder will not be shown
-            Dim dataTemplate As New DataTemplate()
-            Return dataTemplate
+            Return New DataTemplate()
         End If
 
         ' Every other item gets the base result.
