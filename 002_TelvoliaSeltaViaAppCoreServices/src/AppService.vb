@@ -559,10 +559,10 @@ Public Class AppService
                 ' This is the inverse of the merge in SetAppFields. Every content after the first
                 ' on the first page becomes its own page, taking its Id and Title from that
                 ' content. The list is a snapshot because Content changes inside the loop. The
-                ' first page must hold at least one content, or pages(0) throws.
-                Dim pages = app_copy.Pages.First().Content.ToList()
-                For pIndex = 1 To pages.Count - 1
-                    Dim cont = pages(pIndex)
+                ' first page must hold at least one content, or contents(0) throws.
+                Dim contents = app_copy.Pages.First().Content.ToList()
+                For contentIndex = 1 To contents.Count - 1
+                    Dim cont = contents(contentIndex)
                     Dim np As New PageDesigner()
                     np.Title = cont.Title
                     np.Id = cont.Id
@@ -571,7 +571,7 @@ Public Class AppService
                     app_copy.Pages.Add(np)
                 Next
 
-                Dim pTitle = pages(0).Title
+                Dim pTitle = contents(0).Title
                 app_copy.Pages.First().Title = pTitle
 
                 ' Load moves each first value into Content, and Save writes it back as the single
