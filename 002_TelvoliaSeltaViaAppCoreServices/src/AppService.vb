@@ -571,8 +571,7 @@ Public Class AppService
                     app_copy.Pages.Add(np)
                 Next
 
-                Dim pTitle = contents(0).Title
-                app_copy.Pages.First().Title = pTitle
+                app_copy.Pages.First().Title = contents(0).Title
 
                 ' Load moves each first value into Content, and Save writes it back as the single
                 ' default value. Date fields therefore end in the "s" pattern yyyy-MM-ddTHH:mm:ss.
