@@ -489,33 +489,33 @@ Public Class AppService
     ''' Nothing ID is also replaced.
     ''' </summary>
     Private Sub FixDuplicateId(ByRef app_copy As WorkflowAppDesigner)
-        Dim dictId As New List(Of Guid?)
+        Dim ids As New List(Of Guid?)
         For Each p In app_copy.Pages
-            If dictId.Contains(p.Id) Then
+            If ids.Contains(p.Id) Then
                 p.Id = Guid.NewGuid()
             Else
-                dictId.Add(p.Id)
+                ids.Add(p.Id)
             End If
 
             For Each c In p.Content
-                If dictId.Contains(c.Id) Then
+                If ids.Contains(c.Id) Then
                     c.Id = Guid.NewGuid()
                 Else
-                    dictId.Add(c.Id)
+                    ids.Add(c.Id)
                 End If
 
                 For Each fi In c.FormControls
-                    If dictId.Contains(fi.Id) Then
+                    If ids.Contains(fi.Id) Then
                         fi.Id = Guid.NewGuid()
                     Else
-                        dictId.Add(fi.Id)
+                        ids.Add(fi.Id)
                     End If
 
                     For Each r_fi In fi.FormControls
-                        If dictId.Contains(r_fi.Id) Then
+                        If ids.Contains(r_fi.Id) Then
                             r_fi.Id = Guid.NewGuid()
                         Else
-                            dictId.Add(r_fi.Id)
+                            ids.Add(r_fi.Id)
                         End If
                     Next
                 Next
