@@ -73,12 +73,12 @@ Public Class MappingService
             ' Freshly loaded mappings are the unchanged baseline. The server timestamp, when
             ' present, becomes ModifiedAt so that HasMappingRaceCondition compares server time
             ' with server time.
-            For Each fc In list
-                fc.IsChanged = False
-                If fc.ServerTimeStamp IsNot Nothing Then
-                    fc.ModifiedAt = fc.ServerTimeStamp
+            For Each mapping In list
+                mapping.IsChanged = False
+                If mapping.ServerTimeStamp IsNot Nothing Then
+                    mapping.ModifiedAt = mapping.ServerTimeStamp
                 End If
-                result.Mappings.Add(fc)
+                result.Mappings.Add(mapping)
             Next
             result.Mappings.ForEach(Sub(f)
                                         f.IsChanged = False
