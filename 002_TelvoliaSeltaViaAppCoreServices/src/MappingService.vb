@@ -222,8 +222,7 @@ Public Class MappingService
         End If
 
         Try
-            Dim response As String
-            response = _cc_service.Value.CreateWebApiGetRequestSync(Of String)(
+            _cc_service.Value.CreateWebApiGetRequestSync(Of String)(
               "/v1/mappings/delete/" & mapping_id,
                account.Domain, "1000", account.Password, HttpMethodEnum.DeleteMethod)
         Catch ex As Exception
