@@ -26,20 +26,20 @@ Public Class UpdateService
         Try
             If My.Computer.Network.Ping(New Uri(UpdateAddress).Host, 1000) Then
 
-                Dim destinationDirectory As String = IO.Path.Combine(IO.Path.GetTempPath(), updateFile)
-                If IO.File.Exists(destinationDirectory) Then
-                    IO.File.Delete(destinationDirectory)
+                Dim destinationFile As String = IO.Path.Combine(IO.Path.GetTempPath(), updateFile)
+                If IO.File.Exists(destinationFile) Then
+                    IO.File.Delete(destinationFile)
                 End If
 
                 My.Computer.Network.DownloadFile(UpdateAddress & updateFile,
-                                                 destinationDirectory)
+                                                 destinationFile)
 
                 Dim appVersion As String = My.Application.Info.Version.ToString()
 
                 Dim xmlDoc As New XmlDocument
                 xmlDoc.XmlResolver = Nothing
 
-                xmlDoc.Load(destinationDirectory)
+                xmlDoc.Load(destinationFile)
 
                 Dim updateVersion As XmlNode = xmlDoc.SelectSingleNode("/AppDesigner/Version")
                 Dim updateRequired As XmlNode = xmlDoc.SelectSingleNode("/AppDesigner/Required")
