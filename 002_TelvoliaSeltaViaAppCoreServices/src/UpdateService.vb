@@ -52,10 +52,10 @@ Public Class UpdateService
                 If Not String.IsNullOrWhiteSpace(updateVersionString) AndAlso
                    Not String.IsNullOrWhiteSpace(appVersion) Then
 
-                    Dim currentVersion As New Version(updateVersionString)
+                    Dim availableVersion As New Version(updateVersionString)
                     Dim runningVersion As New Version(appVersion)
 
-                    If currentVersion.CompareTo(runningVersion) > 0 Then
+                    If availableVersion.CompareTo(runningVersion) > 0 Then
                         _update.Available = True
                         _update.Required = updateRequiredBoolean
                         _update.Version = updateVersionString
