@@ -20,7 +20,7 @@ Public Class UpdateService
     Public Function IsUpdateAvailable(current_version As String, app As String) As Update
         _logger.Debug("Checking for update")
 
-        Dim _update As New Update
+        Dim update As New Update
         Dim updateFile As String = "DalnoFenUpdate2.xml"
 
         Try
@@ -56,14 +56,14 @@ Public Class UpdateService
                     Dim runningVersion As New Version(appVersion)
 
                     If availableVersion.CompareTo(runningVersion) > 0 Then
-                        _update.Available = True
-                        _update.Required = updateRequiredBoolean
-                        _update.Version = updateVersionString
-                        _update.Release = updateReleaseDateTime
-                        _update.Current = appVersion
-                        _update.Size = 0
+                        update.Available = True
+                        update.Required = updateRequiredBoolean
+                        update.Version = updateVersionString
+                        update.Release = updateReleaseDateTime
+                        update.Current = appVersion
+                        update.Size = 0
 
-                        _update.Download = UpdateAddress & "DalnoFenSetup2.exe"
+                        update.Download = UpdateAddress & "DalnoFenSetup2.exe"
                     End If
                 End If
             End If
@@ -71,7 +71,7 @@ Public Class UpdateService
 
         End Try
 
-        Return _update
+        Return update
     End Function
 
     Public Sub DownloadUpdate(execute As Boolean, link As String, Optional path As String = "")
