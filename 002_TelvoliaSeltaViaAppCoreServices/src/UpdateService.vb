@@ -103,7 +103,6 @@ Public Class UpdateService
     Private Sub DownloadCompleted(sender As Object, e As AsyncCompletedEventArgs)
 
         Try
-            Dim batch As String = String.Empty
             Dim outputFile As String = String.Empty
 
             If _execute Then
