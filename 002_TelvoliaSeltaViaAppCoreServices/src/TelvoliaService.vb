@@ -1430,7 +1430,6 @@ Public Class TelvoliaService
     ''' </summary>
     Public Sub HandleDeserializationError(sender As Object, e As Newtonsoft.Json.Serialization.ErrorEventArgs)
 
-        Dim msg As String = e.ErrorContext.Error.Message
         e.ErrorContext.Handled = True
 
     End Sub
