@@ -815,10 +815,10 @@ Public Class TelvoliaService
 
             If create Then
 
-                Dim web_get_result = CreateWebApiPostRequestAsync("/v1/datalists/add", account.Domain, "1000", account.Password, Core.Definitions.HttpMethodEnum.PostMethod, data)
+                Dim new_id = CreateWebApiPostRequestAsync("/v1/datalists/add", account.Domain, "1000", account.Password, Core.Definitions.HttpMethodEnum.PostMethod, data)
 
                 ' The add call returns the new list id as a string.
-                data.Id = New Guid(web_get_result)
+                data.Id = New Guid(new_id)
 
                 Try
 
@@ -889,8 +889,8 @@ Public Class TelvoliaService
                 ' Cleared so the add request carries no client id. The id kept afterwards is the
                 ' one the portal returns.
                 scheme.Id = Guid.Empty
-                Dim web_get_result = CreateWebApiPostRequestAsync("/v1/colorschemes/add", account.Domain, "1000", account.Password, Core.Definitions.HttpMethodEnum.PostMethod, scheme)
-                scheme.Id = New Guid(web_get_result)
+                Dim new_id = CreateWebApiPostRequestAsync("/v1/colorschemes/add", account.Domain, "1000", account.Password, Core.Definitions.HttpMethodEnum.PostMethod, scheme)
+                scheme.Id = New Guid(new_id)
 
             Else
 
@@ -1149,9 +1149,9 @@ Public Class TelvoliaService
             ' The JSON string is posted as it is; the post helper does not serialise strings
             ' again. This call is not wrapped in a Try. A failure reaches the caller, and neither
             ' AppCreated nor AppUpdated is raised.
-            Dim web_get_result = CreateWebApiPostRequestAsync("/v1/britenex/add", account.Domain, "1000", account.Password, Core.Definitions.HttpMethodEnum.PostMethod, json)
+            Dim new_id = CreateWebApiPostRequestAsync("/v1/britenex/add", account.Domain, "1000", account.Password, Core.Definitions.HttpMethodEnum.PostMethod, json)
 
-            app.Id = New Guid(web_get_result)
+            app.Id = New Guid(new_id)
 
             ' The server's own timestamp becomes ModifiedAt, so the next HasAppRaceCondition
             ' compares server time with server time. If it cannot be read, the local clock stands
@@ -1520,9 +1520,9 @@ Public Class TelvoliaService
 
         Try
 
-            Dim web_get_result = CreateWebApiPostRequestAsync("/v1/users/add", account.Domain, "1000", account.Password, Core.Definitions.HttpMethodEnum.PostMethod, user)
+            Dim new_id = CreateWebApiPostRequestAsync("/v1/users/add", account.Domain, "1000", account.Password, Core.Definitions.HttpMethodEnum.PostMethod, user)
 
-            user.Id = New Guid(web_get_result)
+            user.Id = New Guid(new_id)
 
         Catch ex As Exception
 
