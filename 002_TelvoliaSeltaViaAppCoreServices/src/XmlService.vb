@@ -41,9 +41,9 @@ Public Module XmlService
         override.Add(GetType(BriteNex.IFormControl), "Content", attrs)
 
         Dim serializer As XmlSerializer = New XmlSerializer(GetType(t), override)
-        Dim dataSet As Object = serializer.Deserialize(r)
+        Dim result As Object = serializer.Deserialize(r)
         r.Close()
-        Return dataSet
+        Return result
 
     End Function
 End Module
