@@ -98,23 +98,23 @@ Partial Public Class MainWindow
 
 #Region " GeneralEventHandler "
 
-    Private Sub LoadApps(s1 As Object, e1 As DoWorkEventArgs)
+    Private Sub LoadApps(sender As Object, e As DoWorkEventArgs)
         ' Both prompts run before anything is fetched, so cancelling leaves the current apps
         ' and mappings untouched.
         If configControlNew.Apps.Where(Function(f) f.HasUnsavedChanges).Any() AndAlso MsgBox("Sie haben ungespeicherte Apps. Wenn Sie fortfahren werden alle Änderungen verworfen.", MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, ELang.AppDesigner_Title) = MsgBoxResult.Cancel Then
-            e1.Cancel = True
+            e.Cancel = True
             Return
         End If
         If configControlNew.Apps.Where(Function(f) f.Mappings.Where(Function(m) m.IsChanged).Any()).Any() AndAlso MsgBox("Sie haben ungespeicherte Mappings. Wenn Sie fortfahren werden alle Änderungen verworfen.", MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, ELang.AppDesigner_Title) = MsgBoxResult.Cancel Then
-            e1.Cancel = True
+            e.Cancel = True
             Return
         End If
         Busy("Apps werden geladen")
-        e1.Result = CCService.GetApps(Account)
+        e.Result = CCService.GetApps(Account)
         ' Reports are fetched only when the server returned at least one app.
-        If CType(e1.Result.Apps, List(Of WorkflowAppDesigner)).Any() Then
+        If CType(e.Result.Apps, List(Of WorkflowAppDesigner)).Any() Then
             Busy("Reports werden geladen")
-            ReportService.LoadReports(Account, e1.Result.Apps)
+            ReportService.LoadReports(Account, e.Result.Apps)
         End If
         Try
             ' Created with Nothing, so no values are copied; the results are filled in field
@@ -122,7 +122,7 @@ Partial Public Class MainWindow
             Dim merger As New DataListMerger(Nothing)
             merger.Owner = Me
             Busy("Mappings werden geladen")
-            MappingService.LoadMappings(Account, e1.Result.Apps)
+            MappingService.LoadMappings(Account, e.Result.Apps)
             Busy("Wertelisten werden geladen")
             merger.DataLists = CCService.GetDataLists(Account)
             Busy("Standard-Wertelisten werden geladen")
@@ -147,22 +147,22 @@ Partial Public Class MainWindow
         Catch ex As Exception
         End Try
         ' Reached even when the data list or group loading failed.
-        HandleAppCount(e1.Result.Apps.Count)
+        HandleAppCount(e.Result.Apps.Count)
     End Sub
 
-    Private Sub OnLoadAppsCompleted(s2 As Object, e2 As RunWorkerCompletedEventArgs)
-        ' Cancelled and Error are checked before e2.Result is read, because BackgroundWorker
+    Private Sub OnLoadAppsCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
+        ' Cancelled and Error are checked before e.Result is read, because BackgroundWorker
         ' throws when Result is read in either state.
-        If e2.Cancelled Then
+        If e.Cancelled Then
             Busy("")
             Return
         End If
-        If e2.Error IsNot Nothing Then
-            MsgBox("Fehler beim Aktualisieren der Liste." & vbCrLf & e2.Error.Message, MsgBoxStyle.Critical, ELang.AppDesigner_Title)
+        If e.Error IsNot Nothing Then
+            MsgBox("Fehler beim Aktualisieren der Liste." & vbCrLf & e.Error.Message, MsgBoxStyle.Critical, ELang.AppDesigner_Title)
             Busy("")
             Return
         End If
-        Dim loadResult As Result = DirectCast(e2.Result, Result)
+        Dim loadResult As Result = DirectCast(e.Result, Result)
         If Not loadResult.Success Then
             MsgBox("Fehler beim Aktualisieren der Liste." & vbCrLf & loadResult.ErrorString, MsgBoxStyle.Critical, ELang.AppDesigner_Title)
             Busy("")
@@ -176,14 +176,14 @@ Partial Public Class MainWindow
 
 #Region " Main Menu "
 
-    Private Sub PublishApp(ss As Object, ee As DoWorkEventArgs)
+    Private Sub PublishApp(sender As Object, e As DoWorkEventArgs)
         If AppService.AppHasErrors(Me.App) Then
             Dim sb As New StringBuilder()
             sb.AppendLine("Achtung: Die Definitionen einiger Bausteine sind unvollständig bzw. fehlerhaft. Das kann bei den Benutzern der App zu unerwünschten Effekten führen.")
             sb.AppendLine("Bitte überprüfen Sie alle Bausteine, die mit einem Ausrufezeichen versehen sind. Der Grund der Beanstandung wird eingeblendet, wenn Sie mit dem Mauszeiger über dem Ausrufezeichen verweilen.")
             sb.AppendLine("Möchten Sie trotzdem fortfahren?")
             If MsgBox(sb.ToString(), MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, ELang.AppDesigner_Title & " - Publizieren") = MsgBoxResult.No Then
-                ee.Result = False
+                e.Result = False
                 Return
             End If
         End If
@@ -194,12 +194,12 @@ Partial Public Class MainWindow
             isNewApp = True
         End If
         ' The server is checked for a newer version only for existing apps with unsaved
-        ' changes. An existing app without changes is not saved, and ee.Result stays Nothing.
+        ' changes. An existing app without changes is not saved, and e.Result stays Nothing.
         If Me.App.HasUnsavedChanges AndAlso Not isNewApp Then
             Busy(ELang.Busy_CheckUpdate)
             Dim raceResult As Result = CCService.HasAppRaceCondition(Account, Me.App)
             If Not raceResult.Success Then
-                ' Thrown here, this reaches OnPublishCompleted as ee.Error.
+                ' Thrown here, this reaches OnPublishCompleted as e.Error.
                 Throw New Exception(raceResult.ErrorString)
             End If
             ' Answering Yes falls through and overwrites the server copy.
@@ -210,34 +210,34 @@ Partial Public Class MainWindow
                     ReloadApp(Me.App, raceResult)
                     ' A Boolean result tells OnPublishCompleted not to open the publish
                     ' window.
-                    ee.Result = False
+                    e.Result = False
                     Return
                 End If
                 If answer = MsgBoxResult.Cancel Then
-                    ee.Result = False
+                    e.Result = False
                     Return
                 End If
             End If
             Busy("App wird gespeichert")
-            ee.Result = CCService.SaveApp(Account, Me.App, False)
+            e.Result = CCService.SaveApp(Account, Me.App, False)
             ReportService.HandleDefaultReport(Account, Me.App, False)
             Return
         End If
         If isNewApp Then
             Busy("App wird gespeichert")
-            ee.Result = CCService.SaveApp(Account, Me.App, True)
+            e.Result = CCService.SaveApp(Account, Me.App, True)
             ReportService.HandleDefaultReport(Account, Me.App, True)
         End If
     End Sub
 
-    Private Sub OnPublishCompleted(ss As Object, ee As RunWorkerCompletedEventArgs)
+    Private Sub OnPublishCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
         Busy("")
-        If ee.Error IsNot Nothing Then
-            MsgBox(ee.Error.Message, MsgBoxStyle.Critical, ELang.AppDesigner_Title & " - Publizieren fehlgeschlagen")
+        If e.Error IsNot Nothing Then
+            MsgBox(e.Error.Message, MsgBoxStyle.Critical, ELang.AppDesigner_Title & " - Publizieren fehlgeschlagen")
             Return
         End If
-        If ee.Result IsNot Nothing AndAlso TypeOf ee.Result Is Result Then
-            With DirectCast(ee.Result, Result)
+        If e.Result IsNot Nothing AndAlso TypeOf e.Result Is Result Then
+            With DirectCast(e.Result, Result)
                 If Not .Success Then
                     MsgBox(.ErrorString, MsgBoxStyle.Critical, ELang.AppDesigner_Title & " - Publizieren fehlgeschlagen")
                     Return
@@ -250,7 +250,7 @@ Partial Public Class MainWindow
         End If
         ' Only a Boolean result, set when the user stops, keeps the window closed. Nothing or
         ' a successful Result opens it.
-        If Not TypeOf ee.Result Is Boolean Then
+        If Not TypeOf e.Result Is Boolean Then
             publishControl.Reset()
             publishWindow.WindowState = Xceed.Wpf.Toolkit.WindowState.Open
         End If
@@ -276,7 +276,7 @@ Partial Public Class MainWindow
             End If
         End Sub
 
-        Friend Sub OnSaveDoWork(ss As Object, ee As DoWorkEventArgs)
+        Friend Sub OnSaveDoWork(sender As Object, e As DoWorkEventArgs)
             If Global.Telvolia.SeltaVia.App.Core.Services.AppService.AppHasErrors(Owner.App) Then
                 Dim sb As New StringBuilder()
                 sb.AppendLine("Achtung : Die Definitionen einiger Bausteine sind unvollständig bzw. fehlerhaft. Das kann bei den Benutzern der App zu unerwünschten Effekten führen.")
@@ -311,7 +311,7 @@ Partial Public Class MainWindow
                     If answer = MsgBoxResult.No Then
                         Owner.Busy("App wird aktualisiert")
                         Owner.ReloadApp(Owner.App, raceResult)
-                        ' Returning without a result leaves ee.Result as Nothing.
+                        ' Returning without a result leaves e.Result as Nothing.
                         Return
                     End If
                     If answer = MsgBoxResult.Cancel Then
@@ -320,7 +320,7 @@ Partial Public Class MainWindow
                 End If
             End If
             Owner.Busy("App wird gespeichert")
-            ee.Result = Owner.CCService.SaveApp(Owner.Account, Owner.App, IsNewApp)
+            e.Result = Owner.CCService.SaveApp(Owner.Account, Owner.App, IsNewApp)
             Owner.ReportService.HandleDefaultReport(Owner.Account, Owner.App, IsNewApp)
             ' The clone is added to the list only after it has been saved.
             If CloneRequested AndAlso IsNewApp Then
