@@ -331,7 +331,7 @@ Partial Public Class MainWindow
                 End If
                 Busy("App wird validiert")
                 Dim worker = New BackgroundWorker
-                Dim save As New SaveClosure(Nothing) With {.Owner = Me, .IsNewApp = IsNewApp, .CloneRequested = CloneRequested}
+                Dim save As New AppSaver(Nothing) With {.Owner = Me, .IsNewApp = IsNewApp, .CloneRequested = CloneRequested}
                 AddHandler worker.DoWork, Sub(ss, ee)
                                               'App validieren und prüfen ob apps überschrieben werden
                                               _logger.DebugFormat("saving app: {0}", Me.App)

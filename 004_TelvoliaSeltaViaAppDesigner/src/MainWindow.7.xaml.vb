@@ -264,12 +264,12 @@ Partial Public Class MainWindow
     ''' Holds the flags for one save run. Owner must be set separately, because the copy
     ''' constructor does not copy it.
     ''' </summary>
-    Friend NotInheritable Class SaveClosure
+    Friend NotInheritable Class AppSaver
         Public CloneRequested As Boolean
         Public IsNewApp As Boolean
         Public Owner As MainWindow
 
-        Public Sub New(other As SaveClosure)
+        Public Sub New(other As AppSaver)
             If other IsNot Nothing Then
                 CloneRequested = other.CloneRequested
                 IsNewApp = other.IsNewApp
