@@ -42,14 +42,14 @@ Partial Public Class MainWindow
         End Sub
     End Class
 
-    Friend NotInheritable Class AppLoadContext
+    Friend NotInheritable Class AppNameMatcher
         Public TargetApp As WorkflowAppDesigner
 
         ''' <summary>
-        ''' Copies only TargetApp. Passing Nothing gives an empty context, and MatchesName then
+        ''' Copies only TargetApp. Passing Nothing gives an empty matcher, and MatchesName then
         ''' needs TargetApp to be set before it is called.
         ''' </summary>
-        Public Sub New(other As AppLoadContext)
+        Public Sub New(other As AppNameMatcher)
             If other IsNot Nothing Then
                 TargetApp = other.TargetApp
             End If
@@ -125,14 +125,14 @@ Partial Public Class MainWindow
         End Function
     End Class
 
-    Friend NotInheritable Class FormControlClosure
+    Friend NotInheritable Class FormControlIdMatcher
         Public Target As IFormControl
         Public Predicate As Func(Of IFormControl, Boolean)
 
         ''' <summary>
         ''' Copies Target only, not Predicate.
         ''' </summary>
-        Public Sub New(other As FormControlClosure)
+        Public Sub New(other As FormControlIdMatcher)
             If other IsNot Nothing Then
                 Target = other.Target
             End If
@@ -143,10 +143,10 @@ Partial Public Class MainWindow
         End Function
     End Class
 
-    Friend NotInheritable Class DeletedControlClosure
+    Friend NotInheritable Class DeletedControlMatcher
         Public Target As IFormControl
 
-        Public Sub New(other As DeletedControlClosure)
+        Public Sub New(other As DeletedControlMatcher)
             If other IsNot Nothing Then
                 Target = other.Target
             End If
@@ -157,7 +157,7 @@ Partial Public Class MainWindow
         End Function
     End Class
 
-    Friend NotInheritable Class MappingClosure
+    Friend NotInheritable Class MappingIdMatcher
         Public Mapping4 As Mapping
 
         Friend Function HasSameId(f As Mapping) As Boolean
