@@ -332,26 +332,26 @@ Partial Public Class MainWindow
 #End Region
 
     Friend NotInheritable Class NewAppCreator
-        Public App2 As WorkflowAppDesigner
+        Public NewApp As WorkflowAppDesigner
         Public Owner As MainWindow
 
         Friend Sub CreateNewApp()
-            Owner.newAppControl_CreateApp(App2, False)
+            Owner.newAppControl_CreateApp(NewApp, False)
             ' Cleared after creation, so a freshly created app does not trigger the
             ' unsaved-apps prompt in LoadApps.
-            App2.ResetUnsavedChanges()
+            NewApp.ResetUnsavedChanges()
         End Sub
     End Class
 
     Friend NotInheritable Class NewMappingCreator
-        Public Mapping2 As Mapping
+        Public NewMapping As Mapping
         Public Owner As MainWindow
 
         Friend Sub CreateNewMapping()
-            Owner.newMappingControl_CreateMapping(Mapping2)
+            Owner.newMappingControl_CreateMapping(NewMapping)
             ' Cleared for the same reason; LoadApps also warns about mappings whose IsChanged
             ' is set.
-            Mapping2.IsChanged = False
+            NewMapping.IsChanged = False
         End Sub
     End Class
 

@@ -61,21 +61,21 @@ Partial Public Class MainWindow
     End Class
 
     Friend NotInheritable Class MappingAppMatcher
-        Public Mapping3 As Mapping
+        Public TargetMapping As Mapping
         Public Window As MainWindow
 
         ''' <summary>
-        ''' Copies only Mapping3; Window must be set separately before MatchesAppMapping is
+        ''' Copies only TargetMapping; Window must be set separately before MatchesAppMapping is
         ''' called.
         ''' </summary>
         Public Sub New(other As MappingAppMatcher)
             If other IsNot Nothing Then
-                Mapping3 = other.Mapping3
+                TargetMapping = other.TargetMapping
             End If
         End Sub
 
         Friend Function MatchesAppMapping(f As Mapping) As Boolean
-            Return f.Name = Mapping3.Name AndAlso f.AppId = Window.App.Id.Value
+            Return f.Name = TargetMapping.Name AndAlso f.AppId = Window.App.Id.Value
         End Function
     End Class
 
@@ -158,10 +158,10 @@ Partial Public Class MainWindow
     End Class
 
     Friend NotInheritable Class MappingIdMatcher
-        Public Mapping4 As Mapping
+        Public TargetMapping As Mapping
 
         Friend Function HasSameId(f As Mapping) As Boolean
-            Return f.Id = Mapping4.Id
+            Return f.Id = TargetMapping.Id
         End Function
     End Class
 
