@@ -510,14 +510,14 @@ Partial Public Class MainWindow
 
     Public Sub ReloadApp(ByRef app As WorkflowAppDesigner, check As Result)
         ' Takes the first app the save returned. If none came back, Me.App is left as it was.
-        Dim App2 = check.Apps.FirstOrDefault()
-        If (App2 IsNot Nothing) Then
+        Dim serverApp = check.Apps.FirstOrDefault()
+        If (serverApp IsNot Nothing) Then
             Application.Current.Dispatcher.BeginInvoke(New Action(
                                                      Sub()
                                                          ' The app is rebuilt from the server JSON and
                                                          ' timestamps, then compiled and re-selected, before
                                                          ' the list controls are rebound to it.
-                                                         Me.App.SetAppJson(App2.GetAppJson(), True, App2.ModifiedAt, App2.PublicKey, App2.CreatedAt)
+                                                         Me.App.SetAppJson(serverApp.GetAppJson(), True, serverApp.ModifiedAt, serverApp.PublicKey, serverApp.CreatedAt)
                                                          Me.App.Compile()
 
                                                          Me.App.OnAppSelected()
@@ -531,15 +531,15 @@ Partial Public Class MainWindow
     Public Sub RealoadMapping(ByRef mapping As DalnoFen.Interfaces.Pris.IMapping, check As Result)
         ' Only the JSON, the settings and both timestamps are taken from the server copy. The
         ' settings control is then re-initialised with Me.Mapping.
-        Dim Mapping2 = check.Mappings.FirstOrDefault()
-        If (Mapping2 IsNot Nothing) Then
+        Dim serverMapping = check.Mappings.FirstOrDefault()
+        If (serverMapping IsNot Nothing) Then
             Application.Current.Dispatcher.BeginInvoke(New Action(
                                                      Sub()
                                                          'FromJson
-                                                         Me.Mapping.MappingJson = Mapping2.MappingJson
-                                                         Me.Mapping.MappingSettingsBase64 = Mapping2.MappingSettingsBase64
-                                                         Me.Mapping.CreatedAt = Mapping2.CreatedAt
-                                                         Me.Mapping.ModifiedAt = Mapping2.ModifiedAt
+                                                         Me.Mapping.MappingJson = serverMapping.MappingJson
+                                                         Me.Mapping.MappingSettingsBase64 = serverMapping.MappingSettingsBase64
+                                                         Me.Mapping.CreatedAt = serverMapping.CreatedAt
+                                                         Me.Mapping.ModifiedAt = serverMapping.ModifiedAt
 
                                                          Me.settingsMappingControl.Init(Account, Me.Mapping)
                                                          ' The editor keeps the same object, so it is told to load it again.
