@@ -435,7 +435,7 @@ Partial Public Class MainWindow
                                                       If req = MsgBoxResult.No Then
                                                           'Neues Mapping laden
                                                           Busy("Mapping wird aktualisiert")
-                                                          RealoadMapping(mapping_cloud, check)
+                                                          ReloadMapping(mapping_cloud, check)
                                                           Exit Sub
                                                       ElseIf req = MsgBoxResult.Cancel Then
                                                           Exit Sub
@@ -528,7 +528,7 @@ Partial Public Class MainWindow
         End If
     End Sub
 
-    Public Sub RealoadMapping(ByRef mapping As DalnoFen.Interfaces.Pris.IMapping, check As Result)
+    Public Sub ReloadMapping(ByRef mapping As DalnoFen.Interfaces.Pris.IMapping, check As Result)
         ' Only the JSON, the settings and both timestamps are taken from the server copy. The
         ' settings control is then re-initialised with Me.Mapping.
         Dim serverMapping = check.Mappings.FirstOrDefault()
