@@ -399,7 +399,7 @@ Partial Public Class MainWindow
                                               ' value that is not Guid.Empty) is checked against
                                               ' the server copy. A new mapping goes straight to
                                               ' saving.
-                                              Dim chck As Boolean = (mapping_cloud.Id.HasValue AndAlso mapping_cloud.Id <> Guid.Empty)
+                                              Dim hasServerId As Boolean = (mapping_cloud.Id.HasValue AndAlso mapping_cloud.Id <> Guid.Empty)
                                               If mapping_cloud.IsValidatedEnabled AndAlso Not mapping_cloud.IsValidated Then
                                                   Dim messagebuilder As New Text.StringBuilder()
                                                   messagebuilder.AppendLine("Achtung : Die Mapping-Definition ist unvollständig bzw. fehlerhaft. Das kann beim Verarbeiten des Mappings zu unerwünschten Effekten führen." & ChrW(&H200B))
@@ -413,7 +413,7 @@ Partial Public Class MainWindow
                                                   End If
                                               End If
 
-                                              If chck Then
+                                              If hasServerId Then
                                                   Busy(Strings.Busy_CheckUpdate)
                                                   Dim check = MappingService.HasMappingRaceCondition(Account, CType(mapping_cloud, DalnoFen.Models.Pris.Mapping))
                                                   If Not check.Success Then
