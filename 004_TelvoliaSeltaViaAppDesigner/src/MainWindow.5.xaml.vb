@@ -224,11 +224,11 @@ Partial Public Class MainWindow
         Dim aboutbox As New AboutBoxWindow With {.Owner = Window.GetWindow(Me)}
         ' The about box gets the designer's own assembly and the assemblies that contain the
         ' mapping GUI control and the transformer control.
-        Dim assembly As Reflection.Assembly = Reflection.Assembly.GetAssembly(GetType(MappingGUI_UserControl.MapGUI_UserControl))
-        Dim assembly1 As Reflection.Assembly = Reflection.Assembly.GetAssembly(GetType(DalnoFen.AppTransformer.Usercontrol.Control))
+        Dim mapGuiAssembly As Reflection.Assembly = Reflection.Assembly.GetAssembly(GetType(MappingGUI_UserControl.MapGUI_UserControl))
+        Dim transformerAssembly As Reflection.Assembly = Reflection.Assembly.GetAssembly(GetType(DalnoFen.AppTransformer.Usercontrol.Control))
 
         aboutbox.WindowStartupLocation = WindowStartupLocation.CenterOwner
-        aboutbox.Init(System.Reflection.Assembly.GetExecutingAssembly, assembly, assembly1, _theme)
+        aboutbox.Init(System.Reflection.Assembly.GetExecutingAssembly, mapGuiAssembly, transformerAssembly, _theme)
         aboutbox.ShowDialog()
     End Sub
 
