@@ -126,7 +126,7 @@ Partial Public Class MainWindow
             Busy("Wertelisten werden geladen")
             merger.DataLists = CCService.GetDataLists(Account)
             Busy("Standard-Wertelisten werden geladen")
-            merger.SecondaryResult = CCService.GetSpecialPackages(Account, SpecialPackagesTypeEnum.DataLists, False)
+            merger.StandardDataLists = CCService.GetSpecialPackages(Account, SpecialPackagesTypeEnum.DataLists, False)
             Busy("Branchen-Wertelisten werden geladen")
             merger.IndustryPackages = CCService.GetSpecialPackages(Account, SpecialPackagesTypeEnum.DataLists, True)
             ' The merge is queued on the dispatcher and runs after this method returns. If any
@@ -404,7 +404,7 @@ Partial Public Class MainWindow
 
     Partial Friend NotInheritable Class DataListMerger
         Public DataLists As Result
-        Public SecondaryResult As Result
+        Public StandardDataLists As Result
         Public IndustryPackages As Result
         Public Owner As MainWindow
 
@@ -414,7 +414,7 @@ Partial Public Class MainWindow
         Public Sub New(other As DataListMerger)
             If other IsNot Nothing Then
                 DataLists = other.DataLists
-                SecondaryResult = other.SecondaryResult
+                StandardDataLists = other.StandardDataLists
                 IndustryPackages = other.IndustryPackages
             End If
         End Sub

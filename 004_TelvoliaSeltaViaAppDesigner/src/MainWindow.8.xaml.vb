@@ -14,7 +14,7 @@ Partial Public Class MainWindow
 
         ''' <summary>
         ''' Rebuilds Account.DataLists in a fixed order: the account's own lists, then
-        ''' SecondaryResult, then IndustryPackages. Only the account's own lists get a mapping
+        ''' StandardDataLists, then IndustryPackages. Only the account's own lists get a mapping
         ''' attached, and duplicates across the three sources are kept.
         ''' </summary>
         Friend Sub MergeDataLists()
@@ -28,8 +28,8 @@ Partial Public Class MainWindow
                 Next
             End If
 
-            If SecondaryResult.DataLists.Any Then
-                For Each item In SecondaryResult.DataLists
+            If StandardDataLists.DataLists.Any Then
+                For Each item In StandardDataLists.DataLists
                     Owner.Account.DataLists.Add(item)
                 Next
             End If
@@ -275,7 +275,7 @@ Partial Public Class MainWindow
             ' This block is queued to the UI thread and not awaited, so it can run after
             ' configControlNew.Init and HandleAppCount below. The results it reads are
             ' captured locals, so later code here does not change them.
-            Dim merger As New DataListMerger(Nothing) With {.Owner = Window, .DataLists = _analysis_datalists, .SecondaryResult = _analysis_base_datalist, .IndustryPackages = _analysis_base_datalist_template}
+            Dim merger As New DataListMerger(Nothing) With {.Owner = Window, .DataLists = _analysis_datalists, .StandardDataLists = _analysis_base_datalist, .IndustryPackages = _analysis_base_datalist_template}
             Application.Current.Dispatcher.BeginInvoke(New Action(Sub()
                                                            merger.MergeDataLists()
 
