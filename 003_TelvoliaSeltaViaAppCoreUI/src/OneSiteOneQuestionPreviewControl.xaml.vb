@@ -976,7 +976,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
     End Function
 #End Region
 
-    Private Sub bluna() Handles _element.ControlChanged
+    Private Sub _element_ControlChanged() Handles _element.ControlChanged
     End Sub
 
     Private Sub Button_Click(sender As Object, e As RoutedEventArgs)
