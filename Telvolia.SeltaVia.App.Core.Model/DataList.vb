@@ -141,16 +141,26 @@ Public Class DataList
 #Region "Methods"
 
     ''' <summary>
-    ''' Only adds are tracked, and an add alone does not set IsChanged; a later property change
+    ''' Adds and replacements are tracked, and an add alone does not set IsChanged; a later property change
     ''' of that item does. Each added item must be non-null and implement
-    ''' INotifyPropertyChanged, or the cast or AddHandler throws. Removed items keep their
-    ''' handler.
+    ''' INotifyPropertyChanged, or the cast or AddHandler throws. Removed or replaced items lose their
+    ''' handler; items gone after a clear lose it on their next change.
     ''' </summary>
     Private Sub _items_CollectionChanged(sender As Object, e As NotifyCollectionChangedEventArgs) Handles _items.CollectionChanged
-        If e.Action = NotifyCollectionChangedAction.Add Then
-            AddHandler (CType(e.NewItems(0), INotifyPropertyChanged)).PropertyChanged, Sub()
-                                                                                           IsChanged = True
-                                                                                       End Sub
+        If e.Action = NotifyCollectionChangedAction.Remove OrElse e.Action = NotifyCollectionChangedAction.Replace Then
+            Dim oldItem = TryCast(e.OldItems(0), INotifyPropertyChanged)
+            If oldItem IsNot Nothing Then RemoveHandler oldItem.PropertyChanged, AddressOf Item_PropertyChanged
+        End If
+        If e.Action = NotifyCollectionChangedAction.Add OrElse e.Action = NotifyCollectionChangedAction.Replace Then
+            AddHandler (CType(e.NewItems(0), INotifyPropertyChanged)).PropertyChanged, AddressOf Item_PropertyChanged
+        End If
+    End Sub
+
+    Private Sub Item_PropertyChanged(sender As Object, e As PropertyChangedEventArgs)
+        If _items.Contains(TryCast(sender, IValue)) Then
+            IsChanged = True
+        Else
+            RemoveHandler (CType(sender, INotifyPropertyChanged)).PropertyChanged, AddressOf Item_PropertyChanged
         End If
     End Sub
 
