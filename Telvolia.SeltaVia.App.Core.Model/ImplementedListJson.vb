@@ -19,6 +19,7 @@ Public Class ImplementedListJson(Of T)
         End Get
         Set(ByVal value As T)
             _list(index) = value
+            RaiseEvent CollectionChanged(Me, New NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Reset))
         End Set
     End Property
 
