@@ -195,10 +195,12 @@ Public MustInherit Class JsonCreationConverter(Of T)
     ''' <summary>
     ''' Order matters: Create runs before Populate and may edit jsonObject, and the reader for
     ''' Populate is made from that edited object, so any defaults written by Create are what gets
-    ''' loaded. The token must be a JSON object, because a null or array value makes JObject.Load
-    ''' throw instead of yielding Nothing.
+    ''' loaded. A JSON null yields Nothing. Any other token must be a JSON object, because an array
+    ''' value makes JObject.Load throw.
     ''' </summary>
     Public Overrides Function ReadJson(reader As JsonReader, objectType As Type, existingValue As Object, serializer As JsonSerializer) As Object
+
+        If reader.TokenType = JsonToken.Null Then Return Nothing
 
         ' Load JObject from stream
         Dim jsonObject As JObject = Linq.JObject.Load(reader)
