@@ -18,7 +18,11 @@ Public Class PageJson
             Return _content
         End Get
         Set(value As IList(Of IFormControl))
-            _content = value
+            Dim observable = TryCast(value, ObservableCollection(Of IFormControl))
+            If observable Is Nothing AndAlso value IsNot Nothing Then
+                observable = New ObservableCollection(Of IFormControl)(value)
+            End If
+            _content = observable
         End Set
     End Property
 
