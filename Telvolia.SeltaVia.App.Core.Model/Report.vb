@@ -58,6 +58,13 @@ Public Class Report
     Public Property ActionValueDynamic As String Implements IReport.ActionValueDynamic
 
     Private Property IReport_IsDefault As Boolean Implements IReport.IsDefault
+        Get
+            Return _is_default
+        End Get
+        Set
+            _is_default = Value
+        End Set
+    End Property
     Public Property TemplateId As Guid? Implements IReport.TemplateId
 End Class
 
