@@ -51,12 +51,12 @@ Public Class Target
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
     ''' <summary>
-    ''' Equal names give 0, and a null or differently named object gives -1.
+    ''' Equal names give 0, a null object gives -1, and differently named objects are ordered by name.
     ''' </summary>
     Public Function CompareTo(obj As Object) As Integer Implements IComparable.CompareTo
         If obj Is Nothing Then Return -1
         ' obj.Name is late-bound, so an object without a Name member throws at run time.
-        If Name <> obj.Name Then Return -1
+        If Name <> obj.Name Then Return If(Name < obj.Name, -1, 1)
         If Name = obj.Name Then
             Return 0
         End If
