@@ -41,7 +41,7 @@ Public Class User
     <XmlIgnore>
     Public Property IsDisabled As Boolean
         Get
-            Return Not _is_disabled
+            Return _is_disabled
         End Get
         Set(value As Boolean)
             If value <> _is_disabled Then
