@@ -242,7 +242,13 @@ Public Class WorkflowAppDesigner
         For Each p In Pages
             For Each c In p.Content
                 For Each fc As FormControlDesigner In c.FormControls
-                    If String.IsNullOrWhiteSpace(fc.InputFieldName) Then Continue For
+                    If String.IsNullOrWhiteSpace(fc.InputFieldName) Then
+                        fc.HasDuplicateInputFieldName = False
+                        fc.HasInvalidVisibilityCondition = False
+                        fc.HasInvalidReportVisibilityCondition = False
+                        fc.HasInvalidReportItemVisibilityCondition = False
+                        Continue For
+                    End If
 
                     ' Keys are trimmed and lower-cased, so "Name " and "name" count as
                     ' duplicates of each other.

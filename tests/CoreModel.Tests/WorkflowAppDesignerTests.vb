@@ -45,6 +45,9 @@ Public Class WorkflowAppDesignerTests
 
         Assert.False(first.HasDuplicateInputFieldName)
         Assert.False(second.HasDuplicateInputFieldName)
+        second.InputFieldName = "name"
+        second.InputFieldName = ""
+        Assert.False(second.HasDuplicateInputFieldName)
     End Sub
 
     <Fact>
