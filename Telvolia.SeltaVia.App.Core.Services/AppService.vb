@@ -438,6 +438,15 @@ Public Class AppService
             For Each g_fi As FormControlDesigner In el.FormControls
                 Dim g_fic = GetFormControlCopy(g_fi)
                 HandleFormControlToJson(g_fi, g_fic)
+                If IsElementWithContent(g_fic) Then
+                    Dim gfc = (From c In copy.FormControls Where c.Id = g_fi.Id).FirstOrDefault()
+                    If gfc IsNot Nothing Then
+                        gfc.Values.Clear()
+                        For Each v In g_fic.Values
+                            gfc.Values.Add(v)
+                        Next
+                    End If
+                End If
                 If g_fi.Type = FormControlType.Repeat Then
                     For Each r_fi As FormControlDesigner In g_fi.FormControls
                         Dim r_fic = GetFormControlCopy(r_fi)

@@ -89,6 +89,15 @@ Public Class AppServiceTests
     End Sub
 
     <Fact>
+    Public Sub CopiedGroupCarriesTheContentOfItsControls()
+        Dim group = NewGroup("Eins", New TextBoxFormControl() With {.Id = Guid.NewGuid(), .InputFieldName = "name", .Content = "Max"})
+
+        Dim copy = New JsonService().Deserialize(Of FormControlDesigner)(New AppService().FormControlToJson(group))
+
+        Assert.Equal("Max", Assert.Single(Assert.Single(copy.FormControls).Values).Content)
+    End Sub
+
+    <Fact>
     Public Sub ValidateAppRejectsDuplicateFieldNames()
         Dim app = NewApp(Design.Profi, NewGroup("Eins", New TextBoxFormControl() With {.Id = Guid.NewGuid(), .InputFieldName = "name"}),
                          NewGroup("Zwei", New TextBoxFormControl() With {.Id = Guid.NewGuid(), .InputFieldName = "name"}))
