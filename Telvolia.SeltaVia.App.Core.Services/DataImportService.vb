@@ -15,7 +15,7 @@ Public Class DataImportService
             Dim number_of_columns = worksheet.Dimension.End.Column
             Dim number_of_rows = worksheet.Dimension.End.Row
 
-            For col = worksheet.Dimension.Start.Column To number_of_columns
+            For col = 1 To number_of_columns
                 datatable_results.Columns.Add(IIf(hasHeaders, worksheet.Cells(1, col).Text, $"Spalte {col}"))
             Next
 

@@ -48,6 +48,25 @@ Public Class ImportAndStorageTests
     End Sub
 
     <Fact>
+    Public Sub ExcelSheetStartingRightOfColumnAKeepsEachCellInItsColumn()
+        Dim file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".xlsx")
+        Using package As New ExcelPackage(New FileInfo(file))
+            Dim sheet = package.Workbook.Worksheets.Add("Daten")
+            sheet.Cells(1, 2).Value = "Name"
+            sheet.Cells(1, 3).Value = "Ort"
+            sheet.Cells(2, 2).Value = "Meier"
+            sheet.Cells(2, 3).Value = "Bonn"
+            package.Save()
+        End Using
+
+        Dim table = New DataImportService().ExcelToDataTable(file, True)
+
+        Assert.Equal("Name", table.Columns(1).ColumnName)
+        Assert.Equal("Bonn", CStr(Assert.Single(table.Rows.Cast(Of DataRow))("Ort")))
+        IO.File.Delete(file)
+    End Sub
+
+    <Fact>
     Public Sub DatabaseKeepsAppsPerUserAndClearEmptiesOnlyThatUser()
         ' On Linux the application data folder follows XDG_CONFIG_HOME (when the folder exists), so
         ' the database file lands in a temporary folder.
