@@ -40,7 +40,7 @@ Public Class DatabaseService
             If currentVersion < _version Then
                 GetConnection.DropTableAsync(Of DbApp)().GetAwaiter().GetResult()
                 GetConnection.DeleteAllAsync(Of DbVersion)().GetAwaiter().GetResult()
-                GetConnection.InsertOrReplaceAsync(New DbVersion() With {.Version = _version})
+                GetConnection.InsertOrReplaceAsync(New DbVersion() With {.Version = _version}).GetAwaiter().GetResult()
             End If
 
             GetConnection.CreateTableAsync(Of DbApp)().GetAwaiter().GetResult()
