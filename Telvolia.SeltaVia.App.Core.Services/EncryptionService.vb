@@ -30,7 +30,7 @@ Public Module EncryptionService
 
             Encrypt = Convert.ToBase64String(stream.ToArray)
         Catch ex As Exception
-            Return strText
+            Throw
         End Try
     End Function
 
