@@ -190,16 +190,21 @@ Public Class MappingService
         ' A null or empty Id means the mapping is new and is added; any other Id is updated.
         If mapping.Id IsNot Nothing AndAlso mapping.Id <> Guid.Empty Then
             _cc_service.Value.CreateWebApiPostRequestAsync("/v1/mappings/update", account.Domain, "1000", account.Password, HttpMethodEnum.PostMethod, json)
-            ' ModifiedAt is set from the local clock, so a later race check compares the
-            ' server stamp against this save time.
-            mapping.ModifiedAt = DateTime.Now
         Else
             Dim mapping_id As String = _cc_service.Value.CreateWebApiPostRequestAsync("/v1/mappings/add", account.Domain, "1000", account.Password, HttpMethodEnum.PostMethod, json)
             ' The add endpoint returns the new id as text. New Guid throws if that text is not
             ' in GUID format.
             mapping.Id = New Guid(mapping_id)
-            mapping.ModifiedAt = mapping.CreatedAt
         End If
+        ' ModifiedAt is taken from the server stamp, so a later race check compares server time
+        ' with server time. If it cannot be read, the local clock stands in.
+        Try
+            mapping.ModifiedAt = _cc_service.Value.CreateWebApiGetRequestSync(Of DateTimeOffset)(
+              "/v1/mappings/timestamp/" & mapping.Id.ToString(),
+              account.Domain, "1000", account.Password)
+        Catch ex As Exception
+            mapping.ModifiedAt = DateTimeOffset.Now
+        End Try
         ' The changed flag is reset only after the request has returned without an exception.
         mapping.IsChanged = False
 

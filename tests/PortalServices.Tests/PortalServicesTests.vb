@@ -78,11 +78,13 @@ Public Class PortalServicesTests
     Public Sub SavedMappingLoadsBack()
         Dim account = LoggedIn()
         Dim service As New MappingService()
-        Dim mapping As New DalnoFen.Models.Pris.Mapping() With {.Name = "Aufträge", .AppId = Guid.NewGuid(), .MappingType = MappingTypes.Result}
+        Dim mapping As New DalnoFen.Models.Pris.Mapping() With {.Name = "Aufträge", .AppId = Guid.NewGuid(), .MappingType = MappingTypes.Result, .CreatedAt = DateTimeOffset.Now.AddHours(-1)}
 
         Assert.True(service.SaveMapping(account, mapping).Success)
 
         Assert.Equal("Aufträge", service.GetMappings(account).Mappings.Single(Function(m) m.Id = mapping.Id).Name)
+        ' Saved just now, so the server holds no newer change.
+        Assert.False(service.HasMappingRaceCondition(account, mapping).MappingChanged)
     End Sub
 
     <Fact>
