@@ -20,11 +20,17 @@ Public Class SettingsService
 
     Public Shared Sub SaveSettings(settings As Settings, app As String)
 
+        Dim plainPassword As String = settings.Password
         If Not String.IsNullOrWhiteSpace(settings.Password) Then
             settings.Password = EncryptionService.Encrypt(settings.Password, "")
         End If
 
-        Dim serialized As String = XmlService.XMLSerialize(settings)
+        Dim serialized As String = Nothing
+        Try
+            serialized = XmlService.XMLSerialize(settings)
+        Finally
+            settings.Password = plainPassword
+        End Try
 
         My.Computer.Registry.SetValue(RegistryName & app, "Settings", serialized,
                                       Microsoft.Win32.RegistryValueKind.String)
@@ -44,7 +50,7 @@ Public Class SettingsService
                 End If
 
             Catch ex As Exception
-
+                _logger.Error("Failed to load settings for " & app, ex)
             End Try
         End If
 
