@@ -1405,9 +1405,9 @@ Public Class TelvoliaService
 
         Dim c = response.Content.ReadAsStringAsync.Result
 
-        ' An empty body, or one that fails to deserialise, yields Nothing for reference types and
-        ' the default value otherwise. For a timestamp that default is DateTimeOffset.MinValue.
-        ' Callers cannot tell this apart from a real answer.
+        ' An empty body yields Nothing for reference types and the default value otherwise. For a
+        ' timestamp that default is DateTimeOffset.MinValue. Callers cannot tell this apart from a
+        ' real answer. A body that fails to deserialise is logged and the exception is rethrown.
         If Not String.IsNullOrWhiteSpace(c) Then
 
             Try
@@ -1415,6 +1415,9 @@ Public Class TelvoliaService
                 Return JsonService.Deserialize(Of T)(c)
 
             Catch ex As Exception
+
+                _logger.Error("Exception", ex)
+                Throw
 
             End Try
 
