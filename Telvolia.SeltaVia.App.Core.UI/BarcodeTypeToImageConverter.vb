@@ -16,8 +16,8 @@ Public NotInheritable Class BarcodeTypeToImageConverter
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
         Dim imgSrc = New BitmapImage()
         imgSrc.BeginInit()
-        ' Only these three members set UriSource. For any other member, EndInit runs with no
-        ' source set.
+        ' Only these three members set UriSource. For any other member, no image is
+        ' returned.
         Select Case [Enum].Parse(GetType(DalnoFen.Types.BarcodeTypesEnum), CStr(value))
             Case BarcodeTypesEnum.QrCode
                 imgSrc.UriSource = New Uri("pack://application:,,,/Telvolia.App.Core.UI;component/Images/qrcode.gif")
@@ -25,6 +25,8 @@ Public NotInheritable Class BarcodeTypeToImageConverter
                 imgSrc.UriSource = New Uri("pack://application:,,,/Telvolia.App.Core.UI;component/Images/dm.gif")
             Case BarcodeTypesEnum.Code128
                 imgSrc.UriSource = New Uri("pack://application:,,,/Telvolia.App.Core.UI;component/Images/barcode.gif")
+            Case Else
+                Return Nothing
         End Select
         imgSrc.EndInit()
 
