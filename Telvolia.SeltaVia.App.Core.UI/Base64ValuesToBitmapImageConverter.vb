@@ -21,7 +21,7 @@ Public NotInheritable Class Base64ValuesToBitmapImageConverter
         End If
 
         'Bild konvertieren
-        If _values.Any AndAlso Not String.IsNullOrWhiteSpace(_values.First.Content) Then
+        If _values IsNot Nothing AndAlso _values.Any AndAlso Not String.IsNullOrWhiteSpace(_values.First.Content) Then
             Return AppService.StringToByte(_values.First.Content)
         Else
             'Platzhalter Bild
