@@ -253,7 +253,9 @@ Partial Public Class DataSetLoadExternalFileWindow
                 AddHandler ImportService.Processing, AddressOf HandleImportProcessing
 
                 'clear previous data and columns
-                ImportSource.Columns.Clear()
+                SyncLock _itemsLock
+                    ImportSource.Columns.Clear()
+                End SyncLock
                 ' The previous table is dropped before reading, so a failed load leaves no stale
                 ' data or columns behind.
                 ImportSource.DataTable = Nothing
@@ -286,12 +288,14 @@ Partial Public Class DataSetLoadExternalFileWindow
                         End If
                         'Add newly created ImportSourceColumn
                         If (Me.HasUsers AndAlso i > 0) OrElse (Not Me.HasUsers) Then
-                            ImportSource.Columns.Add(New ImportSourceColumn With {
-                                     .Column = col.ColumnName,
-                                     .Index = i,
-                                     .Preview = preview,
-                                     .Selected = True}
-                                    )
+                            SyncLock _itemsLock
+                                ImportSource.Columns.Add(New ImportSourceColumn With {
+                                         .Column = col.ColumnName,
+                                         .Index = i,
+                                         .Preview = preview,
+                                         .Selected = True}
+                                        )
+                            End SyncLock
                         End If
                         ' Counts every DataTable column, including a skipped user column, so Index
                         ' always equals the column's position in ImportSource.DataTable.
