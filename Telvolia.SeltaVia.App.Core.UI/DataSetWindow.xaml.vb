@@ -280,6 +280,7 @@ Partial Public Class DataSetWindow
                         If Integer.TryParse(cellIndex, tmpIndex) Then
                             If Not cellIndexes.Contains(tmpIndex) Then
                                 tmpl3.DisplayIndex = tmpIndex
+                                cellIndexes.Add(tmpIndex)
                             End If
                         End If
                     End If
@@ -377,7 +378,7 @@ Partial Public Class DataSetWindow
     End Sub
 
     Private Sub SaveToElement(element As IFormControl, dg As DataGrid)
-        SyncLock element.Values
+        SyncLock _itemsLock
             element.Values.Clear()
         End SyncLock
 
@@ -401,7 +402,7 @@ Partial Public Class DataSetWindow
 
             If value IsNot Nothing Then
                 value.Target = "Columns"
-                SyncLock element.Values
+                SyncLock _itemsLock
                     element.Values.Add(value)
                 End SyncLock
             End If
@@ -438,7 +439,7 @@ Partial Public Class DataSetWindow
             ' reads it back into columns 2, 3, … in the same order.
             value.Content = JsonConvert.SerializeObject(users)
 
-            SyncLock element.Values
+            SyncLock _itemsLock
                 element.Values.Add(value)
             End SyncLock
         Next
@@ -518,7 +519,7 @@ Partial Public Class DataSetWindow
                 Dim vj As ValueJson = dgDataSet.Columns.Item(col).Header
 
                 If vj?.Id <> value.Id Then
-                    If vj IsNot Nothing AndAlso vj.Target = newItem Then
+                    If vj IsNot Nothing AndAlso vj.Content = newItem Then
                         control_changed = True
                         Exit For
                     End If
@@ -531,7 +532,7 @@ Partial Public Class DataSetWindow
                 MsgBox("Der gewählte Zielbaustein ist bereits in einer anderen Spalte gewählt!", MsgBoxStyle.Critical, "Datensatzauswahlverwaltung")
                 ' _ignore_change stops the revert from running this check again.
                 _ignore_change = True
-                value.Target = oldItem
+                value.Content = oldItem
                 _ignore_change = False
             End If
 
