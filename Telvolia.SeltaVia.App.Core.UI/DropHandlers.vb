@@ -46,12 +46,16 @@ Public Class MyDataTableDropHandler
             ' The values are copied before the original row is removed, because the dragged item
             ' wraps that row.
             newSourceDataRow.ItemArray = sourceData.Row.ItemArray
+            Dim insertIndex As Integer = dropInfo.UnfilteredInsertIndex
+            If sourceDataTable.Rows.IndexOf(sourceData.Row) < insertIndex Then
+                insertIndex -= 1
+            End If
             sourceDataTable.Rows.Remove(sourceData.Row)
-            sourceDataTable.Rows.InsertAt(newSourceDataRow, dropInfo.UnfilteredInsertIndex - 1)
+            sourceDataTable.Rows.InsertAt(newSourceDataRow, insertIndex)
             ' Rebuilds the displayed items so the row shows at its new position.
             dg.Items.Refresh()
         Catch ex As Exception
-
+            MsgBox(ex.Message, vbCritical)
         End Try
 
     End Sub
