@@ -256,31 +256,35 @@ Public Class GroupBoxWithListView
         GetChildren(FindParent(Me), list)
         ' Set the flag to true before unselecting
         Me._ignore_change = True
-        Dim listViews As IEnumerable(Of ListView) = list.OfType(Of ListView)()
-        Dim listBoxes As IEnumerable(Of ListBox) = list.OfType(Of ListBox)()
-        Dim listBoxItems As IEnumerable(Of ListBoxItem) = list.OfType(Of ListBoxItem)()
+        Try
+            Dim listViews As IEnumerable(Of ListView) = list.OfType(Of ListView)()
+            Dim listBoxes As IEnumerable(Of ListBox) = list.OfType(Of ListBox)()
+            Dim listBoxItems As IEnumerable(Of ListBoxItem) = list.OfType(Of ListBoxItem)()
 
-        For Each lv As ListView In list.OfType(Of ListView)
-            lv.UnselectAll()
-        Next
+            For Each lv As ListView In list.OfType(Of ListView)
+                lv.UnselectAll()
+            Next
 
-        If e.AddedItems.Count > 0 Then
-            ' Re-selects the new item after clearing, so exactly one item is selected across all
-            ' lists.
-            CType(sender, ListView).SelectedItem = e.AddedItems(0)
+            If e.AddedItems.Count > 0 Then
+                ' Re-selects the new item after clearing, so exactly one item is selected across all
+                ' lists.
+                CType(sender, ListView).SelectedItem = e.AddedItems(0)
 
-            If TypeOf e.AddedItems(0) Is FormControlDesigner Then
-                RaiseEvent ElementSelected(e.AddedItems(0))
+                If TypeOf e.AddedItems(0) Is FormControlDesigner Then
+                    RaiseEvent ElementSelected(e.AddedItems(0))
+                Else
+                    ' Any item that is not a FormControlDesigner is taken as an IPage. The first
+                    ' control of its first content entry is reported, or Nothing when the page
+                    ' has none.
+                    RaiseEvent ElementSelected(DirectCast(e.AddedItems(0), IPage).Content.FirstOrDefault?.FormControls.FirstOrDefault)
+                End If
             Else
-                ' Any item that is not a FormControlDesigner is taken as an IPage. The first
-                ' control of its first content entry is reported.
-                RaiseEvent ElementSelected(DirectCast(e.AddedItems(0), IPage).Content.First.FormControls.First)
+                RaiseEvent ElementSelected(Nothing)
             End If
-        Else
-            RaiseEvent ElementSelected(Nothing)
-        End If
-        ' Set the flag back to false
-        Me._ignore_change = False
+        Finally
+            ' Set the flag back to false
+            Me._ignore_change = False
+        End Try
         e.Handled = True
     End Sub
 
@@ -385,7 +389,7 @@ Public Class GroupBoxWithListView
         ' The copy needs its own Id, because name uniqueness checks skip controls that share the
         ' element's Id.
         item.Id = Guid.NewGuid()
-        item.CreatedAt = item.CreatedAt
+        item.CreatedAt = DateTime.Now
 
         If AppService.IsElementWithContent(item) AndAlso item.Values.Any Then AppService.HandleElementWithContent(item)
 
@@ -439,12 +443,13 @@ Public Class GroupBoxWithListView
                 If AppService.IsElementWithContent(childControl) AndAlso childControl.Values.Any Then
                     AppService.HandleElementWithContent(childControl)
                 End If
-                ' A child without values skips the rest of this iteration, including the Repeat
+                ' A child without values skips only the value handling, not the Repeat
                 ' handling below.
-                If Not childControl.Values.Any Then Continue For
-                childControl.Values.ToList.ForEach(Sub(f)
-                                                      f.Id = Guid.NewGuid()
-                                                  End Sub)
+                If childControl.Values.Any Then
+                    childControl.Values.ToList.ForEach(Sub(f)
+                                                          f.Id = Guid.NewGuid()
+                                                      End Sub)
+                End If
 
                 If childControl.Type = FormControlType.Repeat Then
                     For Each frmCtrl As IFormControl In childControl.FormControls
