@@ -178,8 +178,8 @@ Public Class GroupBoxWithListViewProfi
 
         If Me.GroupElements.Any Then
             ' Restores the old index if it is still in range; otherwise falls back to 0. For
-            ' example, index 3 with 2 group elements selects 0.
-            If selected_index <= Me.GroupElements.Count() - 1 Then
+            ' example, index 3 with 2 list rows selects 0.
+            If selected_index <= Me.mainListView.Items.Count - 1 Then
                 Me.mainListView.SelectedIndex = selected_index
             Else
                 Me.mainListView.SelectedIndex = 0
