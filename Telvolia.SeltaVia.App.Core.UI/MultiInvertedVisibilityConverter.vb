@@ -13,6 +13,9 @@ Public NotInheritable Class MultiInvertedVisibilityConverter
         End If
 
         ' values(0) must convert to Byte. 0 means collapsed and any other value means visible.
+        If values(0) Is DependencyProperty.UnsetValue Then
+            Return DependencyProperty.UnsetValue
+        End If
         Dim enabled = CType(values(0), Byte)
 
         If enabled = 0 Then
