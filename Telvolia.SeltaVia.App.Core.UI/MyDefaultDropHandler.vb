@@ -65,8 +65,8 @@ Public Class MyDefaultDropHandler
                 End If
                 If TypeOf dropInfo.DragInfo.Data Is PageDesigner Then
                     Dim page As PageDesigner = CType(dropInfo.DragInfo.Data, PageDesigner)
-                    ' This assumes the page has a group with at least one control.
-                    If TypeOf page.Content.First.FormControls.First Is FormControlDesigner AndAlso CType(page.Content.First.FormControls.First, FormControlDesigner).Type = DalnoFen.Types.FormControlType.Repeat Then
+                    ' This assumes the page has a group.
+                    If TypeOf page.Content.First.FormControls.FirstOrDefault Is FormControlDesigner AndAlso CType(page.Content.First.FormControls.First, FormControlDesigner).Type = DalnoFen.Types.FormControlType.Repeat Then
                         dropInfo.Effects = DragDropEffects.None
                     End If
                 End If
@@ -90,9 +90,11 @@ Public Class MyDefaultDropHandler
 
         ' Verschieben von form Designer vom Foerm Editor in leere Fläche vom Lauf Editor
         If target.Name = "mainListView" And TypeOf dropInfo.DragInfo.Data Is PageDesigner Then
-            ' The page is unwrapped into its first control. This requires the page to have a group
-            ' with at least one control. DragInfo.Data now points at the control.
-            dropInfo.DragInfo.Data = CType(dropInfo.DragInfo.Data, PageDesigner).Content.First.FormControls.First
+            ' The page is unwrapped into its first control. A page without a group or without
+            ' controls is not dropped. DragInfo.Data now points at the control.
+            Dim pageGroup As IFormControl = CType(dropInfo.DragInfo.Data, PageDesigner).Content.FirstOrDefault
+            If pageGroup Is Nothing OrElse Not pageGroup.FormControls.Any Then Exit Sub
+            dropInfo.DragInfo.Data = pageGroup.FormControls.First
             CType(target.ItemsSource, ObservableCollection(Of IFormControl)).Insert(dropInfo.InsertIndex, dropInfo.DragInfo.Data)
             Dim sourceListView As ListView = CType(dropInfo.DragInfo.VisualSource, ListView)
             If sourceListView.Name <> "lvPageElements" Then
@@ -422,7 +424,7 @@ Public Class MyDefaultDropHandler
                             ' inserted it, so moving down a list shifts the new position by one.
                             ' For example, an item taken from index 2 and dropped at insert index
                             ' 5 ends up at index 4.
-                            If dropInfo.DragInfo.SourceIndex > dropInfo.InsertIndex Then
+                            If dropInfo.DragInfo.VisualSource IsNot dropInfo.VisualTarget OrElse dropInfo.DragInfo.SourceIndex >= dropInfo.InsertIndex Then
                                 CType(dropInfo.VisualTarget, ListView).SelectedIndex = dropInfo.InsertIndex
                             Else
                                 CType(dropInfo.VisualTarget, ListView).SelectedIndex = dropInfo.InsertIndex - 1
