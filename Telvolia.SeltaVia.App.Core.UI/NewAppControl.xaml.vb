@@ -95,7 +95,7 @@ Partial Public Class NewAppControl
         End If
 
         If _demo_apps.Any Then
-            If apps.Any Then AppTemplates.Add(New AppTemplate() With {.IsSeparator = True, .Title = ""})
+            If AppTemplates.Any Then AppTemplates.Add(New AppTemplate() With {.IsSeparator = True, .Title = ""})
 
             AppTemplates.Add(New AppTemplate() With {.IsSeparator = True, .Title = "--- Beispiel-Apps ---"})
 
