@@ -273,6 +273,7 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                         If Not String.IsNullOrWhiteSpace(System.Drawing.ColorTranslator.ToHtml(Me.App.Layout.SchemaColor1)) Then
                             lbl.SetBinding(TextBlock.ForegroundProperty, New Binding("App.Layout.SchemaColor1") With {.Mode = BindingMode.OneWay, .Converter = New StringToBrush()})
                         End If
+                        pnlControls.Children.Add(lbl)
 
                         Dim dg = New DataGrid() With {.HeadersVisibility = DataGridHeadersVisibility.All, .AutoGenerateColumns = False, .IsReadOnly = True, .Margin = New Thickness(0, 8, 0, 0)}
                         For Each f As FormControlDesigner In element.FormControls.Where(Function(f1) f1.ShowInRepeatOverview)
