@@ -455,7 +455,24 @@ Public Class OptionsAdminDialog
                 If e.EditAction = DataGridEditAction.Cancel Then
                     DirectCast(e.EditingElement, TextBox).Text = DirectCast(dta, DataList).Name
                 ElseIf TypeOf e.EditingElement Is TextBox Then
-                    DirectCast(dta, DataList).Name = DirectCast(e.EditingElement, TextBox).Text
+                    Dim new_name = DirectCast(e.EditingElement, TextBox).Text
+
+                    ' Same rules as for a new list: no empty name and no name already used by
+                    ' another real list. Otherwise the stored name is put back.
+                    If String.IsNullOrWhiteSpace(new_name) Then
+                        DirectCast(e.EditingElement, TextBox).Text = DirectCast(dta, DataList).Name
+                        Return
+                    End If
+
+                    Dim existing = Account.DataLists.Where(Function(f) f IsNot dta AndAlso f.Name.Trim().ToLower() = new_name.Trim().ToLower() AndAlso Not f.IsDemoList AndAlso Not f.IsTemplateList).FirstOrDefault()
+
+                    If existing IsNot Nothing Then
+                        MsgBox(Strings.GlobalDataLists_NameExist, MsgBoxStyle.Critical, Strings.GlobalDataLists_Caption)
+                        DirectCast(e.EditingElement, TextBox).Text = DirectCast(dta, DataList).Name
+                        Return
+                    End If
+
+                    DirectCast(dta, DataList).Name = new_name
 
                     UpdateDataLists(dta)
                 End If
