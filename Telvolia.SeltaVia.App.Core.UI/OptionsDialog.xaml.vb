@@ -386,7 +386,7 @@ Public Class OptionsDialog
             End If
         Catch ex As Exception
         End Try
-        ' Both branches write Element.DataListId, so this command needs an Element. A mapped list
+        ' Both branches write Element.DataListId when an Element is set. A mapped list
         ' loaded with no filter locks the dialog and links the element to the shared list. Any
         ' other load unlinks it.
         If DataList.HasMapping AndAlso String.IsNullOrWhiteSpace(_filter_target) Then
@@ -394,13 +394,15 @@ Public Class OptionsDialog
             TargetColumn.Visibility = Visibility.Collapsed
             colEdit.Visibility = Visibility.Collapsed
 
-            Me.Element.DataListId = DataList.Id
-            MsgBox("Die globale Werteliste wurde dem Baustein zugeordnet.", MsgBoxStyle.Information, Telvolia.SeltaVia.App.Core.Resources.Strings.AppDesigner_Title)
+            If Me.Element IsNot Nothing Then
+                Me.Element.DataListId = DataList.Id
+                MsgBox("Die globale Werteliste wurde dem Baustein zugeordnet.", MsgBoxStyle.Information, Telvolia.SeltaVia.App.Core.Resources.Strings.AppDesigner_Title)
+            End If
         Else
             IsReadOnlyMode = False
             colEdit.Visibility = Visibility.Visible
             TargetColumn.Visibility = Visibility.Visible
-            Me.Element.DataListId = Nothing
+            If Me.Element IsNot Nothing Then Me.Element.DataListId = Nothing
         End If
         e.Handled = True
     End Sub
