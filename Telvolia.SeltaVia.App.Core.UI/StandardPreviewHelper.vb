@@ -394,8 +394,12 @@ Public Class StandardPreviewHelper
                                                                   Dim tmpPath = IO.Path.GetFullPath(IO.Path.Combine(tempDir, fileName))
                                                                   Dim tmpDir = IO.Path.GetDirectoryName(tmpPath)
                                                                   If tmpDir IsNot Nothing AndAlso String.Equals(tmpDir.TrimEnd(IO.Path.DirectorySeparatorChar, IO.Path.AltDirectorySeparatorChar), tempDir.TrimEnd(IO.Path.DirectorySeparatorChar, IO.Path.AltDirectorySeparatorChar), StringComparison.OrdinalIgnoreCase) Then
-                                                                      File.WriteAllBytes(tmpPath, bstr)
-                                                                      System.Diagnostics.Process.Start(tmpPath)
+                                                                      Try
+                                                                          File.WriteAllBytes(tmpPath, bstr)
+                                                                          System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo(tmpPath) With {.UseShellExecute = True})
+                                                                      Catch ex As IOException
+                                                                          _logger.Error("Could not write temp file for preview", ex)
+                                                                      End Try
                                                                   End If
                                                               End If
                                                           End If
@@ -688,7 +692,7 @@ Public Class StandardPreviewHelper
                 End Select
             Next
         Catch ex As Exception
-
+            _logger.Error("Exception while adding controls to preview", ex)
         End Try
     End Sub
 
