@@ -128,7 +128,7 @@ Public Class TextEditorDialog
             Dim text = lb.SelectedValue.Content
             Dim index As Integer = txtEditor.CaretIndex
             txtEditor.Text = txtEditor.Text.Insert(index, text & "##")
-            txtEditor.CaretIndex = index + text.Length + 3
+            txtEditor.CaretIndex = index + text.Length + 2
             ' Focus returns to the editor, which lost it when the list took focus.
             txtEditor.Focus()
         End If
