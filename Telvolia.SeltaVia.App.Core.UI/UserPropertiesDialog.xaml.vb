@@ -68,8 +68,8 @@ Partial Public Class UserPropertiesDialog
             Return _account
         End Get
         Set(value As Model.Account)
-            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("Account"))
             _account = value
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("Account"))
         End Set
     End Property
 
