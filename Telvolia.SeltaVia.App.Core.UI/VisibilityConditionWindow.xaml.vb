@@ -110,7 +110,7 @@ Public Class VisibilityConditionWindow
                 Case Definitions.VisibilityConditionModeEnum.report
                     Return MsgText & " - " & t
                 Case Definitions.VisibilityConditionModeEnum.report_table_row
-                    Return MsgText & "- " & t
+                    Return MsgText & " - " & t
                 Case Else
                     Return MsgText & " - " & t
             End Select
@@ -537,6 +537,8 @@ Public Class VisibilityConditionWindow
             ' editor.
             condition.Operators = Operators.ToList
             condition.SourceType = Definitions.ConditionSourceTypeEnum.default
+            condition.Values = New Dictionary(Of String, String)
+            condition.CustomValues = New Dictionary(Of String, String)
         End If
         condition.Operator = Op
         ' Every list built above is non-empty, so First does not throw here.
