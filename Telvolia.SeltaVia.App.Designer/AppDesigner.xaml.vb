@@ -117,9 +117,12 @@ Partial Public Class MainWindow
                                         'new app
                                         t_load_app.Id = System.Guid.Empty
                                         ' The Id is cleared so the copy does not share the
-                                        ' existing app's Id. The suffix is appended once and is
-                                        ' not checked again against the other app names.
+                                        ' existing app's Id. If the suffixed name is taken too,
+                                        ' the current time is appended.
                                         t_load_app.Name = String.Concat(t_load_app.Name, " (Kopie)")
+                                        If ((From c_app In configControlNew.Apps Where (c_app.Name = t_load_app.Name)).Any) Then
+                                            t_load_app.Name &= " " & DateTime.Now.ToString("dd.MM.yyyy HH:mm:ss")
+                                        End If
                                         t_load_app.HasUnsavedChanges = True
                                         Me.App = t_load_app
                                         configControlNew.AddApp(Me.App)
@@ -282,7 +285,9 @@ Partial Public Class MainWindow
 #Region "override mapping BEGIN"
         t_mapping.AppName = mapping.AppName
         t_mapping.MappingType = mapping.MappingType
-        t_mapping.TaskMapping.AppNameField = mapping.TaskMapping.AppNameField
+        If (Not (t_mapping.TaskMapping) Is Nothing AndAlso Not (mapping.TaskMapping) Is Nothing) Then
+            t_mapping.TaskMapping.AppNameField = mapping.TaskMapping.AppNameField
+        End If
         t_mapping.XmlVersion = mapping.XmlVersion
         t_mapping.ModifiedAt = DateTime.Now
         t_mapping.Name = mapping.Name
@@ -316,7 +321,7 @@ Partial Public Class MainWindow
         If (mapping.IsTaskMapping AndAlso t_mapping.TaskMapping Is Nothing) Then
             t_mapping.TaskMapping = New TaskMapping
         End If
-        If (Not (t_mapping.TaskMapping) Is Nothing) Then
+        If (Not (t_mapping.TaskMapping) Is Nothing AndAlso Not (mapping.TaskMapping) Is Nothing) Then
             t_mapping.TaskMapping.AppNameField = mapping.TaskMapping.AppNameField
             t_mapping.TaskMapping.AppNameValue = mapping.TaskMapping.AppNameValue
             t_mapping.TaskMapping.Table = mapping.TaskMapping.Table
@@ -330,7 +335,7 @@ Partial Public Class MainWindow
                 t_mapping.TaskMapping.TaskProperties.Add(c_task_property)
             Next
         End If
-        If (Not (t_mapping.DataListMapping) Is Nothing) Then
+        If (Not (t_mapping.DataListMapping) Is Nothing AndAlso Not (mapping.DataListMapping) Is Nothing) Then
             ' The hash is reset, not taken from the loaded mapping.
             t_mapping.DataListMapping.DataListHash = ""
             t_mapping.DataListMapping.DataListTable = mapping.DataListMapping.DataListTable
