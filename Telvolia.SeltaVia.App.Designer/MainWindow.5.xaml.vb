@@ -256,6 +256,9 @@ Partial Public Class MainWindow
                                       End Sub
 
             AddHandler worker.RunWorkerCompleted, Sub(s, f)
+                                                      If f.Error IsNot Nothing Then
+                                                          Xceed.Wpf.Toolkit.MessageBox.Show($"Fehler beim Initialisieren.{vbCrLf}{f.Error.Message}", "Initialisierung", MessageBoxButton.OK, MessageBoxImage.Error)
+                                                      End If
                                                   End Sub
 
             Busy("Initialisiere Stage 1")
