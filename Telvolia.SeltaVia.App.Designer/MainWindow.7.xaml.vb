@@ -140,11 +140,16 @@ Partial Public Class MainWindow
             Dim groupsResult As Result = CCService.GetGroups(Account)
             ' GetGroups has already returned at this point, so a failed call leaves the
             ' existing groups in place. An empty result leaves the list cleared.
-            Account.Groups.Clear()
-            If groupsResult.Groups.Any() Then
-                Account.Groups = groupsResult.Groups
+            If groupsResult.Success AndAlso groupsResult.Groups IsNot Nothing Then
+                Account.Groups.Clear()
+                If groupsResult.Groups.Any() Then
+                    Account.Groups = groupsResult.Groups
+                End If
+            Else
+                _logger.Error("Error while loading groups: " & groupsResult.ErrorString)
             End If
         Catch ex As Exception
+            _logger.Error("Exception while loading groups", ex)
         End Try
         ' Reached even when the data list or group loading failed.
         HandleAppCount(e.Result.Apps.Count)
