@@ -249,7 +249,7 @@ Public Class MyDefaultGroupDropHandler
             End If
 
             ' Make the moved item selected after sorting elements
-            If dropInfo.DragInfo.SourceIndex > dropInfo.InsertIndex Then
+            If dropInfo.DragInfo.VisualSource IsNot dropInfo.VisualTarget OrElse dropInfo.DragInfo.SourceIndex >= dropInfo.InsertIndex Then
                 CType(dropInfo.VisualTarget, ListBox).SelectedIndex = dropInfo.InsertIndex
             Else
                 ' Moving down, removing the source shifts later items up. For example, source 1
