@@ -46,12 +46,16 @@ Public Class MyDataTableDropHandler
             ' The values are copied before the original row is removed, because the dragged item
             ' wraps that row.
             newSourceDataRow.ItemArray = sourceData.Row.ItemArray
+            Dim insertIndex As Integer = dropInfo.UnfilteredInsertIndex
+            If sourceDataTable.Rows.IndexOf(sourceData.Row) < insertIndex Then
+                insertIndex -= 1
+            End If
             sourceDataTable.Rows.Remove(sourceData.Row)
-            sourceDataTable.Rows.InsertAt(newSourceDataRow, dropInfo.UnfilteredInsertIndex - 1)
+            sourceDataTable.Rows.InsertAt(newSourceDataRow, insertIndex)
             ' Rebuilds the displayed items so the row shows at its new position.
             dg.Items.Refresh()
         Catch ex As Exception
-
+            MsgBox(ex.Message, vbCritical)
         End Try
 
     End Sub
@@ -245,7 +249,7 @@ Public Class MyDefaultGroupDropHandler
             End If
 
             ' Make the moved item selected after sorting elements
-            If dropInfo.DragInfo.SourceIndex > dropInfo.InsertIndex Then
+            If dropInfo.DragInfo.VisualSource IsNot dropInfo.VisualTarget OrElse dropInfo.DragInfo.SourceIndex >= dropInfo.InsertIndex Then
                 CType(dropInfo.VisualTarget, ListBox).SelectedIndex = dropInfo.InsertIndex
             Else
                 ' Moving down, removing the source shifts later items up. For example, source 1
