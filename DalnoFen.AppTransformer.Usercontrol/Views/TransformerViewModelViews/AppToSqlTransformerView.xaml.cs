@@ -6,7 +6,7 @@ using System.Windows.Input;
 namespace DalnoFen.AppTransformer.Usercontrol.Views.TransformerViewModelViews
 {
     /// <summary>
-    /// Interaction logic for AppToSqlTransformerView .xaml
+    /// Interaction logic for AppToSqlTransformerView.xaml
     /// </summary>
     public partial class AppToSqlTransformerView : UserControl
     {
