@@ -868,7 +868,6 @@ Partial Public Class OneSiteOneQuestionPreviewControl
 
                         pnlControls.Children.Add(evaluated_text)
 
-                        ' Ticket #628
                         Dim hasUnsavedChanges As Boolean = Me.App.HasUnsavedChanges
                         ' Removes text from from text-element after preview
                         element.BeforeText = ""

@@ -347,9 +347,8 @@ Partial Public Class MainWindow
         End If
         Try
             t_mapping.Database.ConnectionString = mapping.Database.ConnectionString
-            'MOD Bug 8140 Ursache des Wechselns Immer-Nie bei ConnectionString
+            'Ursache des Wechselns Immer-Nie bei ConnectionString
             mapping.Database.ConnectionString = mapping.Database.ConnectionString
-            'Ende MOD Bug 8140 Ursache des Wechselns Immer-Nie bei ConnectionString
         Catch ex As Exception
         End Try
 #End Region 'override mapping END
