@@ -7,8 +7,8 @@ Public NotInheritable Class MultiInvertedVisibilityConverter
     Implements IMultiValueConverter
     Public Function Convert(values() As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IMultiValueConverter.Convert
 
-        ' Control type 8 is always collapsed, whatever the flag in values(0) says.
-        If values(1) IsNot Nothing AndAlso values(1) IsNot DependencyProperty.UnsetValue AndAlso values(1) = CType(8, FormControlType) Then
+        ' A group is always collapsed, whatever the flag in values(0) says.
+        If values(1) IsNot Nothing AndAlso values(1) IsNot DependencyProperty.UnsetValue AndAlso values(1) = FormControlType.Group Then
             Return Visibility.Collapsed
         End If
 
