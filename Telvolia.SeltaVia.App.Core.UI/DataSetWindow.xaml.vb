@@ -563,7 +563,6 @@ Partial Public Class DataSetWindow
     Private Sub Button_Click_2(sender As Object, e As RoutedEventArgs)
         Dim dv As DataView = dgDataSet.ItemsSource
 
-        Dim curCount As Integer = dv.Table.Columns.Count - 1
         Dim colName = Guid.NewGuid.ToString
 
         Dim tmpl3 As New DataGridTextColumn

@@ -112,7 +112,6 @@ Partial Public Class DeleteControl
         Dim bw As New BackgroundWorker
         AddHandler bw.DoWork, Sub(s As Object, e As DoWorkEventArgs)
                                   SetBusy("Lade Benutzerzuordnungen")
-                                  Dim all_users As List(Of User) = Account.Users.ToList()
                                   e.Result = CCService.GetUsersByAppId(Account, App.Id.Value)
                               End Sub
         AddHandler bw.RunWorkerCompleted,

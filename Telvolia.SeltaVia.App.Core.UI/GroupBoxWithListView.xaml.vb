@@ -257,10 +257,6 @@ Public Class GroupBoxWithListView
         ' Set the flag to true before unselecting
         Me._ignore_change = True
         Try
-            Dim listViews As IEnumerable(Of ListView) = list.OfType(Of ListView)()
-            Dim listBoxes As IEnumerable(Of ListBox) = list.OfType(Of ListBox)()
-            Dim listBoxItems As IEnumerable(Of ListBoxItem) = list.OfType(Of ListBoxItem)()
-
             For Each lv As ListView In list.OfType(Of ListView)
                 lv.UnselectAll()
             Next

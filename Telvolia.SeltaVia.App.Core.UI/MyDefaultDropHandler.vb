@@ -109,7 +109,6 @@ Public Class MyDefaultDropHandler
 
                 If TypeOf CType(dropInfo.VisualTarget, ListView).DataContext Is PagesListViewControl Then
                     Dim fc As FormControlDesigner = dropInfo.DragInfo.Data
-                    Dim fcName As String = fc.Id.ToString()
                     app = CType(CType(dropInfo.VisualTarget, ListView).DataContext, PagesListViewControl).App
                     ' Without an app there is nothing to check, so the drop is cancelled.
                     If app Is Nothing Then Return
@@ -235,7 +234,6 @@ Public Class MyDefaultDropHandler
                     If TypeOf (dropInfo.DragInfo.VisualSource) Is ListView AndAlso (TryCast(dropInfo.DragInfo.VisualSource, ListView)).Name = "lvRepeat" Then
                         Dim fc As FormControlDesigner = dropInfo.DragInfo.Data
                         Dim lvRepeat As ListView = dropInfo.DragInfo.VisualSource
-                        Dim lvRepeatName As String = lvRepeat.Name
                         Dim sourceItems As ObservableCollection(Of IFormControl) = lvRepeat.ItemsSource
                         Dim hasTargets As Boolean = False
 

@@ -266,7 +266,6 @@ Partial Public Class OneSiteOneQuestionPreviewControl
                         repeat_count.Text = "( " & element.Minimum & " / " & element.Maximum & " )"
                         repeat_count.HorizontalAlignment = System.Windows.HorizontalAlignment.Center
                         repeat_count.FontSize = 10
-                        Dim amount As TextBlock = repeat_count
                         pnlControls.Children.Add(repeat_count)
 
                         Dim lbl = New TextBlock() With {.Text = "n. " & element.ItemDescription, .Margin = New Thickness(0, 4, 0, 4)}

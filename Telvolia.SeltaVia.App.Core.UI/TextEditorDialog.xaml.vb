@@ -117,7 +117,6 @@ Public Class TextEditorDialog
     End Sub
 
     Private Sub varListbox_MouseLeftButtonDown(sender As Object, e As Input.MouseButtonEventArgs)
-        Dim sel_var = sender.SelectedValue
         AddSelectionToText(CType(sender, ListBox))
         varPopup.IsOpen = False
         e.Handled = True

@@ -95,8 +95,6 @@ Partial Public Class MainWindow
         Dim b As New BackgroundWorker
 
         AddHandler b.DoWork, Sub(s1, e1)
-                                 Dim mappingArg = CType(e1.Argument, DalnoFen.Models.Pris.Mapping)
-
                                  ' The mapping is fetched by the Id of the current mapping. The
                                  ' result is Nothing when the server returns no mapping for it.
                                  e1.Result = MappingService.GetMappingById(Account, Me.Mapping.Id.Value).Mappings.FirstOrDefault
