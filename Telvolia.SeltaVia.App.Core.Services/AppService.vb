@@ -418,60 +418,46 @@ Public Class AppService
 
         If el.Type = FormControlType.Repeat Then
             For Each r_fi As FormControlDesigner In el.FormControls
-                Dim r_fic = GetFormControlCopy(r_fi)
-                HandleFormControlToJson(r_fi, r_fic)
-                If IsElementWithContent(r_fic) Then
-                    ' The rewritten child values are copied into the matching child of the copy,
-                    ' found by Id. Unmatched children are skipped.
-                    Dim fic = (From c In copy.FormControls Where c.Id = r_fi.Id).FirstOrDefault()
-                    If fic IsNot Nothing Then
-                        fic.Values.Clear()
-                        For Each v In r_fic.Values
-                            fic.Values.Add(v)
-                        Next
-                    End If
-                End If
+                CopyChildValues(r_fi, copy.FormControls)
             Next
         End If
 
         If el.Type = FormControlType.Group Then
             For Each g_fi As FormControlDesigner In el.FormControls
-                Dim g_fic = GetFormControlCopy(g_fi)
-                HandleFormControlToJson(g_fi, g_fic)
-                If IsElementWithContent(g_fic) Then
-                    Dim gfc = (From c In copy.FormControls Where c.Id = g_fi.Id).FirstOrDefault()
-                    If gfc IsNot Nothing Then
-                        gfc.Values.Clear()
-                        For Each v In g_fic.Values
-                            gfc.Values.Add(v)
+                CopyChildValues(g_fi, copy.FormControls)
+                If g_fi.Type = FormControlType.Repeat Then
+                    ' The values reach the copy only through the group's matching repeater
+                    ' and then the child, both found by Id.
+                    Dim gc = (From c In copy.FormControls Where c.Id = g_fi.Id).FirstOrDefault()
+                    If gc IsNot Nothing Then
+                        For Each r_fi As FormControlDesigner In g_fi.FormControls
+                            CopyChildValues(r_fi, gc.FormControls)
                         Next
                     End If
-                End If
-                If g_fi.Type = FormControlType.Repeat Then
-                    For Each r_fi As FormControlDesigner In g_fi.FormControls
-                        Dim r_fic = GetFormControlCopy(r_fi)
-                        HandleFormControlToJson(r_fi, r_fic)
-                        If IsElementWithContent(r_fic) Then
-                            ' The values reach the copy only through the group's matching repeater
-                            ' and then the child, both found by Id.
-                            Dim gc = (From c In copy.FormControls Where c.Id = g_fi.Id).FirstOrDefault()
-                            If gc IsNot Nothing Then
-                                Dim fic = (From c In gc.FormControls Where c.Id = r_fi.Id).FirstOrDefault()
-                                If fic IsNot Nothing Then
-                                    fic.Values.Clear()
-                                    For Each v In r_fic.Values
-                                        fic.Values.Add(v)
-                                    Next
-                                End If
-                            End If
-                        End If
-                    Next
                 End If
             Next
         End If
 
         Return JsonService.Serialize(copy)
     End Function
+
+    ''' <summary>
+    ''' The child's values, rewritten from its Content, are copied into the matching child of the
+    ''' copy, found by Id. Unmatched children are skipped.
+    ''' </summary>
+    Private Sub CopyChildValues(child As FormControlDesigner, copy_children As IList(Of IFormControl))
+        Dim child_copy = GetFormControlCopy(child)
+        HandleFormControlToJson(child, child_copy)
+        If IsElementWithContent(child_copy) Then
+            Dim fic = (From c In copy_children Where c.Id = child.Id).FirstOrDefault()
+            If fic IsNot Nothing Then
+                fic.Values.Clear()
+                For Each v In child_copy.Values
+                    fic.Values.Add(v)
+                Next
+            End If
+        End If
+    End Sub
 
     ''' <summary>
     ''' This reads el and writes copy. Non-empty Content becomes the single default value, and empty
