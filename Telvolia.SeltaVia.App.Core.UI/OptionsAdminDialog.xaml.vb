@@ -175,9 +175,8 @@ Public Class OptionsAdminDialog
             Return
         End If
 
-        ' The duplicate check trims and lowercases both sides and looks only at real lists, so
-        ' " Farben " collides with "farben". The name itself is saved untrimmed.
-        Dim dta = Account.DataLists.Where(Function(f) f.Name.Trim().ToLower() = name.Trim().ToLower() And (Not f.IsDemoList AndAlso Not f.IsTemplateList)).FirstOrDefault()
+        ' The name itself is saved untrimmed.
+        Dim dta = FindRealListNamed(name, Nothing)
 
         If dta IsNot Nothing Then
             MsgBox(Strings.GlobalDataLists_NameExist, MsgBoxStyle.Critical, Strings.GlobalDataLists_Caption)
@@ -464,7 +463,7 @@ Public Class OptionsAdminDialog
                         Return
                     End If
 
-                    Dim existing = Account.DataLists.Where(Function(f) f IsNot dta AndAlso f.Name.Trim().ToLower() = new_name.Trim().ToLower() AndAlso Not f.IsDemoList AndAlso Not f.IsTemplateList).FirstOrDefault()
+                    Dim existing = FindRealListNamed(new_name, dta)
 
                     If existing IsNot Nothing Then
                         MsgBox(Strings.GlobalDataLists_NameExist, MsgBoxStyle.Critical, Strings.GlobalDataLists_Caption)
@@ -479,6 +478,14 @@ Public Class OptionsAdminDialog
             End If
         End If
     End Sub
+
+    ''' <summary>
+    ''' The real list other than except whose name matches. Both sides are trimmed and lowercased,
+    ''' so " Farben " collides with "farben"; demo and template lists are not looked at.
+    ''' </summary>
+    Private Function FindRealListNamed(name As String, except As DataList) As DataList
+        Return Account.DataLists.Where(Function(f) f IsNot except AndAlso f.Name.Trim().ToLower() = name.Trim().ToLower() AndAlso Not f.IsDemoList AndAlso Not f.IsTemplateList).FirstOrDefault()
+    End Function
 
     Private Sub UpdateDataLists(datalist As DataList)
         If datalist IsNot Nothing AndAlso Account IsNot Nothing Then
