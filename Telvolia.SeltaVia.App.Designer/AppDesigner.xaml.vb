@@ -285,9 +285,6 @@ Partial Public Class MainWindow
 #Region "override mapping BEGIN"
         t_mapping.AppName = mapping.AppName
         t_mapping.MappingType = mapping.MappingType
-        If (Not (t_mapping.TaskMapping) Is Nothing AndAlso Not (mapping.TaskMapping) Is Nothing) Then
-            t_mapping.TaskMapping.AppNameField = mapping.TaskMapping.AppNameField
-        End If
         t_mapping.XmlVersion = mapping.XmlVersion
         t_mapping.ModifiedAt = DateTime.Now
         t_mapping.Name = mapping.Name
