@@ -169,9 +169,10 @@ Public Class UsersDialog
     ''' </summary>
     Private Function FilterPredicate(item As Model.User) As Boolean
         If Not String.IsNullOrWhiteSpace(_searchText) Then
-            If item.Firstname.ToLower.Contains(_searchText.ToLower) Then Return True
-            If item.Email.ToLower.Contains(_searchText.ToLower) Then Return True
-            If item.Name.ToLower.Contains(_searchText.ToLower) Then Return True
+            Dim search = _searchText.ToLower
+            If item.Firstname.ToLower.Contains(search) Then Return True
+            If item.Email.ToLower.Contains(search) Then Return True
+            If item.Name.ToLower.Contains(search) Then Return True
             If item.UserId.Contains(_searchText) Then Return True
             Return False
         End If
