@@ -20,8 +20,8 @@ namespace PellaNia.SyncTool {
         /// <summary>
         /// Turns the input fields of one result into mapped items, recursing into detail, repeat
         /// and group fields. Rows for those nested fields go into resultList as separate grid
-        /// results rather than into the returned list. Any exception discards everything built so
-        /// far and yields an empty list.
+        /// results rather than into the returned list. Any exception is passed on, so the caller
+        /// counts the result as failed instead of writing it incomplete.
         /// </summary>
         private List<MappedItem> LinkResults(List<IInputControl> inputFields, List<IMapItem> mappedItems, List<MappedResult> resultList, List<IMapItem> defaultValues, List<IRelation> relations, string resultId, int repeatListItemIndex = 0, bool isRepeatControl = false) {
 			var linkedResults = new List<MappedItem>();
@@ -386,9 +386,8 @@ namespace PellaNia.SyncTool {
 			}
 			catch (Exception)
 			{
-				// A failure anywhere, including in a nested call, drops all items of this level; a
-				// parent then adds a grid result with no items.
-				return new List<MappedItem>();
+				// A failure anywhere, including in a nested call, fails the whole result.
+				throw;
 			}
 		}
     }

@@ -139,6 +139,17 @@ namespace SyncTool.Tests
 		}
 
 		[Fact]
+		public void ResultThatCannotBeLinkedFailsInsteadOfLinkingEmpty()
+		{
+			var mapItems = new List<IMapItem> { new MapItem { Field = "PersonName", SourceName = "Name", Table = "Person" } };
+			// A calculation value without a target cannot be linked.
+			var inputs = new List<IInputControl> { Field("Name", ResultDataTypeEnum.String, "Anna"), Field("Total", ResultDataTypeEnum.Calculation, "12") };
+
+			var error = Assert.Throws<TargetInvocationException>(() => LinkResults(inputs, mapItems, new List<MappedResult>()));
+			Assert.IsType<NullReferenceException>(error.InnerException);
+		}
+
+		[Fact]
 		public void ResultWithoutSuccessMarkerIsUnprocessedAndGetsATryMarker()
 		{
 			var manager = new ProcessingManager(ViewModel());
