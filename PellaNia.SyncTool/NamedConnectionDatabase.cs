@@ -25,14 +25,14 @@ namespace PellaNia.SyncTool
 		public Task<int> ExecuteAsync(string sql, params object[] args) => base.ExecuteAsync(sql, args);
 
 		/// <summary>
-		/// Reads all rows of the query into a table.
+		/// Reads all rows of the query into a table; the arguments fill @0, @1, ... in order.
 		/// </summary>
-		public async Task<DataTable> FetchDataTableAsync(string sql)
+		public async Task<DataTable> FetchDataTableAsync(string sql, params object[] args)
 		{
 			await OpenSharedConnectionAsync();
 			try
 			{
-				using (var command = CreateCommand(Connection, CommandType.Text, sql))
+				using (var command = CreateCommand(Connection, CommandType.Text, sql, args))
 				using (var reader = await command.ExecuteReaderAsync())
 				{
 					var dataTable = new DataTable();

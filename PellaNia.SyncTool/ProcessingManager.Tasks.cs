@@ -41,12 +41,10 @@ namespace PellaNia.SyncTool
 
                 foreach (var table in mapping.Tables)
                 {
-                    // The From and To dates are put straight into the SQL text and are not bound
-                    // as parameters, so how they appear in the query depends on the current
-                    // culture's date format. Both passes build this same query, so each row in the
-                    // date range is read by both of them.
+                    // The From and To dates are bound as parameters. Both passes build this same
+                    // query, so each row in the date range is read by both of them.
                     var sqlCommand = $"SELECT * FROM {table.Name}" +
-                        $" WHERE CAST({mapping.mappingCondition?.TimeStampField} AS DATE) BETWEEN {mapping.mappingCondition?.From.Date} AND {mapping.mappingCondition?.To.Date}";
+                        $" WHERE CAST({mapping.mappingCondition?.TimeStampField} AS DATE) BETWEEN @0 AND @1";
 
                     // Get all entries from database
                     DataTable dataTable;
@@ -55,25 +53,29 @@ namespace PellaNia.SyncTool
                     {
                         db.CommandTimeout = 600;
 
-                        dataTable = await db.FetchDataTableAsync(sqlCommand);
+                        dataTable = await db.FetchDataTableAsync(sqlCommand, mapping.mappingCondition?.From.Date, mapping.mappingCondition?.To.Date);
                     }
 
                     // For each entry found create a task
                     foreach (DataRow dataRow in dataTable.Rows)
                     {
-                        // The TaskData field must hold a TaskData object. A DBNull value here
-                        // makes the cast throw, and this pass has no null check, unlike the second
-                        // pass.
+                        // The TaskData field must hold a TaskData object; a row without one is
+                        // skipped, as in the second pass.
+                        if (dataRow[mapping.TaskMapping.TaskDataField] == DBNull.Value) continue;
+
                         var taskData = (TaskData)dataRow[mapping.TaskMapping.TaskDataField];
 
                         string externalTaskId = dataRow[table.PrimaryKeyField].ToString();
 
-                        // A null ReferenceId is passed on as Guid.Empty, so every such row is
-                        // written to the same file name, and each one overwrites the one before
-                        // it.
-                        var task = CreateTask(taskData, mapping, dataRow["ReferenceId"] == DBNull.Value ? default(Guid) : (Guid)dataRow["ReferenceId"]);
-                        // CreateTask can return null when it catches an exception. This assignment
-                        // would then throw, and the throw ends the whole method.
+                        // A null ReferenceId gets a fresh one, so each such row has its own file name.
+                        var task = CreateTask(taskData, mapping, dataRow["ReferenceId"] == DBNull.Value ? Guid.NewGuid() : (Guid)dataRow["ReferenceId"]);
+                        // CreateTask returns null when it catches an exception; it has logged it.
+                        if (task == null)
+                        {
+                            _summary.NotCreatedTaskCount++;
+                            continue;
+                        }
+
                         task.Id = dataRow["PortalTaskId"] == DBNull.Value ? default(Guid?) : (Guid)dataRow["PortalTaskId"];
 
                         task.StartPersist = dataRow["TaskStartPersist"] == DBNull.Value ? default(DateTimeOffset?) : (DateTimeOffset)dataRow["TaskStartPersist"];
@@ -84,9 +86,9 @@ namespace PellaNia.SyncTool
                         string json = task.ToJson();
 
                         //check if task is published
-                        if (task.Id == null)
+                        if (task.Id != null)
                         {
-                            //Then add unpublished task reference ids to database
+                            //Then add answered task reference ids to database
                             using (Database db = new Database("MyConnection"))
                             {
                                 db.CommandTimeout = 600;
@@ -121,7 +123,7 @@ namespace PellaNia.SyncTool
                 foreach (var table in mapping.Tables)
                 {
                     var sqlCommand = $"SELECT * FROM {table.Name}" +
-                        $" WHERE CAST({mapping.mappingCondition?.TimeStampField} AS DATE) BETWEEN {mapping.mappingCondition?.From.Date} AND {mapping.mappingCondition?.To.Date}";
+                        $" WHERE CAST({mapping.mappingCondition?.TimeStampField} AS DATE) BETWEEN @0 AND @1";
 
                     // Get all entries from database
                     DataTable dataTable;
@@ -130,18 +132,15 @@ namespace PellaNia.SyncTool
                     {
                         db.CommandTimeout = 600;
 
-                        dataTable = await db.FetchDataTableAsync(sqlCommand);
+                        dataTable = await db.FetchDataTableAsync(sqlCommand, mapping.mappingCondition?.From.Date, mapping.mappingCondition?.To.Date);
                     }
 
                     // For each entry found create a task
                     foreach (DataRow dataRow in dataTable.Rows)
                     {
                         // First check if a publishable task exists in this database row
-                        if (dataRow["TaskData"] == DBNull.Value) continue;
+                        if (dataRow[mapping.TaskMapping.TaskDataField] == DBNull.Value) continue;
 
-                        // The null check above reads the column "TaskData", but this cast reads
-                        // mapping.TaskMapping.TaskDataField. The check only protects the cast when
-                        // the two names are the same.
                         var taskData = (TaskData)dataRow[mapping.TaskMapping.TaskDataField];
 
                         string externalTaskId = dataRow[table.PrimaryKeyField].ToString();
@@ -150,9 +149,15 @@ namespace PellaNia.SyncTool
                         // again get a new file and a new TaskReferenceId each time.
                         var task = CreateTask(taskData, mapping, Guid.NewGuid());
 
-                        // Last() throws if CreateTask added no data entries, and the whole task
-                        // throws if CreateTask returned null.
-                        task.Data.Last().CanDelete = false;
+                        if (task == null)
+                        {
+                            _summary.NotCreatedTaskCount++;
+                            continue;
+                        }
+
+                        // A task without data entries has no last entry to keep.
+                        if (task.Data.Count > 0)
+                            task.Data.Last().CanDelete = false;
 
                         task.StartPersist = dataRow["TaskStartPersist"] == DBNull.Value ? default(DateTimeOffset?) : (DateTimeOffset)dataRow["TaskStartPersist"];
 
@@ -367,7 +372,8 @@ namespace PellaNia.SyncTool
                     {
                         var signatureImage = new SignatureImage()
                         {
-                            SignatureData = JsonConvert.DeserializeObject<PointF[]>(taskData.TaskDataEntries.FirstOrDefault(de => de.IndexName == "PointsStorage")?.Value),
+                            // Without a points entry the signature keeps only its image.
+                            SignatureData = JsonConvert.DeserializeObject<PointF[]>(taskData.TaskDataEntries.FirstOrDefault(de => de.IndexName == "PointsStorage")?.Value ?? "null"),
                             Image = taskData.TaskDataEntries.FirstOrDefault(de => de.IndexName == "SignatureArray")?.Value
                         };
 

@@ -150,6 +150,19 @@ namespace SyncTool.Tests
 		}
 
 		[Fact]
+		public void SignatureWithoutPointsIsSentWithItsImage()
+		{
+			var taskData = new TaskData();
+			taskData.TaskDataEntries.Add(new PellaNia.SyncTool.TaskProperty { Name = "Unterschrift", SqlDataType = typeof(SignatureImage) });
+			taskData.TaskDataEntries.Add(new PellaNia.SyncTool.TaskProperty { Name = "Unterschrift", IndexName = "SignatureArray", Value = "iVBORw0=" });
+			var mapping = new Mapping { AppName = "Inspection", TaskMapping = new TaskMapping { Table = "Jobs" } };
+
+			var task = (DalnoFen.Models.Tasks.Task)Call(new ProcessingManager(), "CreateTask", taskData, mapping, Guid.NewGuid(), null);
+
+			Assert.Equal("iVBORw0=", Newtonsoft.Json.JsonConvert.DeserializeObject<SignatureImage>(task.Data.First().Value).Image);
+		}
+
+		[Fact]
 		public void ResultWithoutSuccessMarkerIsUnprocessedAndGetsATryMarker()
 		{
 			var manager = new ProcessingManager(ViewModel());
