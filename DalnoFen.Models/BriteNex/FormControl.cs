@@ -1329,8 +1329,8 @@ namespace DalnoFen.Models.BriteNex
                         }
                     }
 
-                    // check AND-Link
-                    if (VisibilityCondition.Link == LinkTypeEnum.AND && !conditionsResult.LastOrDefault())
+                    // check AND-Link; while no condition has a result yet, there is nothing to check
+                    if (VisibilityCondition.Link == LinkTypeEnum.AND && conditionsResult.Any() && !conditionsResult.LastOrDefault())
                     {
                         IsVisible = !VisibilityCondition.IsVisible;
                         Console.WriteLine(InputFieldName + " set to " + IsVisible);

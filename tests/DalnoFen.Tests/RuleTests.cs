@@ -89,6 +89,8 @@ namespace DalnoFen.Tests
             Assert.True(VisibleAfter(LinkTypeEnum.AND, TextboxMode.IsSingleLine, ("b", OperatorTypeEnum.EQUALS, "x")));
             Assert.False(VisibleAfter(LinkTypeEnum.AND, TextboxMode.IsSingleLine, ("b", OperatorTypeEnum.EQUALS, "x"), ("b", OperatorTypeEnum.EQUALS, "y")));
             Assert.True(VisibleAfter(LinkTypeEnum.OR, TextboxMode.IsSingleLine, ("b", OperatorTypeEnum.EQUALS, "y"), ("b", OperatorTypeEnum.EQUALS, "x")));
+            // a condition on a field that is not among the inputs gives no result and changes nothing
+            Assert.True(VisibleAfter(LinkTypeEnum.AND, TextboxMode.IsSingleLine, ("fehlt", OperatorTypeEnum.EQUALS, "x")));
             // numeric text mode compares as numbers: 10 > 9
             Assert.True(VisibleAfter(LinkTypeEnum.AND, TextboxMode.IsNumeric, ("a", OperatorTypeEnum.GREATER, "9")));
             Assert.False(VisibleAfter(LinkTypeEnum.AND, TextboxMode.IsNumeric, ("a", OperatorTypeEnum.LENGTHGREATER, "2")));
