@@ -2,6 +2,7 @@ using DalnoFen.Interfaces.Tasks;
 using DalnoFen.Types;
 using Newtonsoft.Json;
 using System;
+using System.Collections;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 
@@ -460,7 +461,7 @@ namespace DalnoFen.Models.Tasks
             // below within other.Data.
             var check = other != null &&
                 AllowCancelation == other.AllowCancelation &&
-                AppIcon == other.AppIcon &&
+                StructuralComparisons.StructuralEqualityComparer.Equals(AppIcon, other.AppIcon) &&
                 AppTitle == other.AppTitle &&
                 AppId == other.AppId &&
                 // CreatedAt is QM only

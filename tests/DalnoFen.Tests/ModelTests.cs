@@ -46,6 +46,7 @@ namespace DalnoFen.Tests
             Assert.True(new DoneItem { Field = "Erledigt", Value = "1" } == new DoneItem { Field = "Erledigt", Value = "1" });
             Assert.True(new Table { Name = "Kopf", PrimaryKeyField = "ID" } == new Table { Name = "Kopf", PrimaryKeyField = "ID" });
             Assert.False(new Table { Name = "Kopf" } == new Table { Name = "Pos" });
+            Assert.True(new Models.Tasks.Task { AppIcon = new byte[] { 1, 2 } } == new Models.Tasks.Task { AppIcon = new byte[] { 1, 2 } });
         }
 
         [Fact]
