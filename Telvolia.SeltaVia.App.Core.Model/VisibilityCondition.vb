@@ -41,8 +41,14 @@ Partial Public Class VisibilityCondition
             Return _conditions
         End Get
         Set(value As IList(Of DalnoFen.Interfaces.BriteNex.ICondition))
-            ' Replacing the whole list raises only PropertyChanged, not ControlChanged.
+            ' Replacing the whole list raises only PropertyChanged, not ControlChanged. The
+            ' conditions it already holds get the same listener as added ones.
             _conditions = value
+            If value IsNot Nothing Then
+                For Each item As Condition In value
+                    AddHandler item.PropertyChanged, AddressOf Condition_PropertyChanged
+                Next
+            End If
             RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(NameOf(Conditions)))
         End Set
     End Property

@@ -20,4 +20,17 @@ Public Class VisibilityConditionTests
 
         Assert.Equal(3, changes)
     End Sub
+
+    <Fact>
+    Public Sub ConditionsOfAnAssignedListCountAsControlChanges()
+        Dim visibility As New VisibilityCondition
+        Dim condition As New Condition
+        visibility.Conditions = New ObjectModel.ObservableCollection(Of DalnoFen.Interfaces.BriteNex.ICondition) From {condition}
+        Dim changes = 0
+        AddHandler visibility.ControlChanged, Sub(deep) changes += 1
+
+        condition.Value = "Ja"
+
+        Assert.Equal(1, changes)
+    End Sub
 End Class
