@@ -15,10 +15,9 @@ Public NotInheritable Class BooleanNullableConverter
     ''' <returns>Wenn Parameter true ist, dann wird true bei allen "Nothing"-Werten übergeben.
     ''' Ansonsten wird false bei Nothing übergeben</returns>
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
-        Dim parameterValue As Boolean = True
-        ' TryParse overwrites the initial True with False whenever the parameter is missing or not
-        ' "true"/"false".
-        Boolean.TryParse(parameter, parameterValue)
+        Dim parameterValue As Boolean
+        ' A missing parameter, or one that is not "true"/"false", counts as the default True.
+        If Not Boolean.TryParse(parameter, parameterValue) Then parameterValue = True
 
         ' A boxed Boolean matches here. Nothing does not match and falls through to return the
         ' parameter value.
@@ -41,13 +40,13 @@ Public NotInheritable Class BooleanNullableConverter
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Dim parameterValue As Boolean = True
-        Boolean.TryParse(parameter, parameterValue)
+        Dim parameterValue As Boolean
+        If Not Boolean.TryParse(parameter, parameterValue) Then parameterValue = True
         If TypeOf (value) Is Boolean Then
             Dim Ergebnis As Boolean = CType(value, Boolean)
-            ' If the incoming state equals the parameter, the result is Nothing. Otherwise the
-            ' result is the parameter, for example true with value false gives true.
-            If parameterValue = Ergebnis Then
+            ' A checked button gives the parameter, for example true gives true; an unchecked one
+            ' gives Nothing.
+            If Not Ergebnis Then
                 Return Nothing
             Else
                 Return parameterValue
