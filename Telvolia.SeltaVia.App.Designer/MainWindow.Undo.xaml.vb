@@ -191,6 +191,7 @@ Partial Public Class MainWindow
                                                      ' from the list and deselected.
                                                      configControlNew.Apps.Remove(Me.App)
                                                      Me.App = Nothing
+                                                     Me.Busy("")
                                                      Return
 
                                                  Else
